@@ -1,0 +1,392 @@
+Partial Module modFAT32
+    Private Sub CopyLostFileFAT32(ByVal cNd As dynNode, ByVal CopyDestination As String, ByVal bPathType As Boolean)
+        Dim fs As New System.IO.FileStream(CopyDestination, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.None)
+        Dim bytChkAllocBuff() As Byte
+        Dim bNextCluExist As Boolean
+        Dim curEntryOffset As Integer
+        Dim CalculateSize As String
+        Dim tmpFSize As Long
+        Dim nxtCluNum As Long
+        Dim fSize As Long
+        Dim tmpBytes() As Byte
+        Dim tmpSectNum As Long
+        Dim tmpSectOff As Long
+        Dim lenCluLink As Integer
+        Dim bytFileBuff() As Byte
+        Dim nxtSectNum As Long
+        Dim trSize As Integer
+        Try
+
+            bNextCluExist = True
+            TenMillionBytesToCluster = (2097152 \ drvFul.bytesPerSector) \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+            tmpSectOff = cNd.startCluNumFAT32
+            fSize = cNd.fileSize
+            CalculateSize = cNd.text
+            If fSize = 0 Then
+                If fs IsNot Nothing Then fs.Close()
+                Return
+            End If
+
+            ReDim bytFileBuff(2097152 - 1)
+            ReDim tmpBytes(drvFul.bytesPerSector - 1)
+
+            Do
+                tmpSectNum = (4 * tmpSectOff) \ drvFul.bytesPerSector
+                curEntryOffset = 4 * tmpSectOff - drvFul.bytesPerSector * tmpSectNum
+                nxtSectNum = drvFul.TABLE(cNd.pPart - 1).tableHeadSectorFAT32 + tmpSectNum
+                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                    ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
+                    If fs IsNot Nothing Then
+                        fs.Close()
+                        IO.File.Delete(CopyDestination)
+                    End If
+                    Return
+                Else
+                    If ReadFile(hDisk, tmpBytes, drvFul.bytesPerSector, 0, 0) = 0 Then
+                        ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while reading sector data" & vbCrLf
+                        If fs IsNot Nothing Then
+                            fs.Close()
+                            IO.File.Delete(CopyDestination)
+                        End If
+                        Return
+                    End If
+                End If
+                nxtSectNum = drvFul.TABLE(cNd.pPart - 1).sectorNumRootFolderFAT32 + _
+                    (tmpSectOff - drvFul.DBR(cNd.pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+                lenCluLink = 0
+                Do
+                    If curEntryOffset + lenCluLink * 4 >= drvFul.bytesPerSector Then GoTo NextSectCopy
+                    nxtCluNum = CLng(tmpBytes(curEntryOffset + lenCluLink * 4)) + _
+                        CLng(tmpBytes(curEntryOffset + lenCluLink * 4 + 1)) * 256& + _
+                        CLng(tmpBytes(curEntryOffset + lenCluLink * 4 + 2)) * 65536& + _
+                        CLng(tmpBytes(curEntryOffset + lenCluLink * 4 + 3)) * 16777216&
+                    If ((nxtCluNum >= &HFFFFFF8& And nxtCluNum <= &HFFFFFFF&)) Then
+                        GoTo NextNoCluCopy
+                    ElseIf nxtCluNum - tmpSectOff <> lenCluLink + 1 Then
+                        GoTo NextAnySectCopy
+                    End If
+                    lenCluLink = lenCluLink + 1
+                    If lenCluLink = TenMillionBytesToCluster Then Exit Do
+                    Application.DoEvents()
+                Loop
+                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                    ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
+                    If fs IsNot Nothing Then
+                        fs.Close()
+                        IO.File.Delete(CopyDestination)
+                    End If
+                    Return
+                End If
+                If ReadFile(hDisk, bytFileBuff, 2097152, 0, 0) = 0 Then
+                    ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while reading sector data" & vbCrLf
+                    If fs IsNot Nothing Then
+                        fs.Close()
+                        IO.File.Delete(CopyDestination)
+                    End If
+                    Return
+                Else
+                    Do While Not fs.CanWrite
+                        Application.DoEvents()
+                    Loop
+                    fs.Write(bytFileBuff, 0, 2097152)
+                    If bPathType Then
+                        myPathType.accCopyFileSize += 2097152
+                        myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke
+                        tmpFSize += 2097152
+                        frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
+                    Else
+                        myFileType.accCopyFileSize += 2097152
+                        myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke
+                        tmpFSize += 2097152
+                        frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
+                    End If
+                End If
+                tmpSectOff = nxtCluNum
+                Application.DoEvents()
+                Continue Do
+NextAnySectCopy:
+                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                    ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
+                    If fs IsNot Nothing Then
+                        fs.Close()
+                        IO.File.Delete(CopyDestination)
+                    End If
+                    Return
+                Else
+                    trSize = (lenCluLink + 1) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * drvFul.bytesPerSector
+                    ReDim bytChkAllocBuff(trSize - 1)
+                    If ReadFile(hDisk, bytChkAllocBuff, trSize, 0, 0) = 0 Then
+                        ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while reading sector data" & vbCrLf
+                        If fs IsNot Nothing Then
+                            fs.Close()
+                            IO.File.Delete(CopyDestination)
+                        End If
+                        Return
+                    Else
+                        Do While Not fs.CanWrite
+                            Application.DoEvents()
+                        Loop
+                        fs.Write(bytChkAllocBuff, 0, trSize)
+                        If bPathType Then
+                            myPathType.accCopyFileSize += trSize
+                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke
+                            tmpFSize += trSize
+                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
+                        Else
+                            myFileType.accCopyFileSize += trSize
+                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke
+                            tmpFSize += trSize
+                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
+                        End If
+                        tmpSectOff = nxtCluNum
+                        Continue Do
+                    End If
+                End If
+NextNoCluCopy:
+                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                    ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
+                    If fs IsNot Nothing Then
+                        fs.Close()
+                        IO.File.Delete(CopyDestination)
+                    End If
+                    Return
+                Else
+                    trSize = (lenCluLink + 1) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * drvFul.bytesPerSector
+                    If ReadFile(hDisk, bytFileBuff, trSize, 0, 0) = 0 Then
+                        ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while reading sector data" & vbCrLf
+                        If fs IsNot Nothing Then
+                            fs.Close()
+                            IO.File.Delete(CopyDestination)
+                        End If
+                        Return
+                    Else
+                        Do While Not fs.CanWrite
+                            Application.DoEvents()
+                        Loop
+                        fs.Write(bytFileBuff, 0, fSize - tmpFSize)
+                        If bPathType Then
+                            myPathType.accCopyFileSize += (fSize - tmpFSize)
+                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke
+                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
+                        Else
+                            myFileType.accCopyFileSize += (fSize - tmpFSize)
+                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke
+                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
+                        End If
+                        Exit Do
+                    End If
+                End If
+NextSectCopy:
+                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                    ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
+                    If fs IsNot Nothing Then
+                        fs.Close()
+                        IO.File.Delete(CopyDestination)
+                    End If
+                    Return
+                Else
+                    trSize = lenCluLink * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * drvFul.bytesPerSector
+                    ReDim bytChkAllocBuff(trSize - 1)
+                    If ReadFile(hDisk, bytChkAllocBuff, trSize, 0, 0) = 0 Then
+                        ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while reading sector data" & vbCrLf
+                        If fs IsNot Nothing Then
+                            fs.Close()
+                            IO.File.Delete(CopyDestination)
+                        End If
+                        Return
+                    Else
+                        Do While Not fs.CanWrite
+                            Application.DoEvents()
+                        Loop
+                        fs.Write(bytChkAllocBuff, 0, trSize)
+                        If bPathType Then
+                            myPathType.accCopyFileSize += trSize
+                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke
+                            tmpFSize += trSize
+                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
+                        Else
+                            myFileType.accCopyFileSize += trSize
+                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke
+                            tmpFSize += trSize
+                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
+                        End If
+                        tmpSectOff = nxtCluNum
+                        Application.DoEvents()
+                    End If
+                End If
+            Loop
+
+            If fs IsNot Nothing Then fs.Close()
+
+        Catch exc As Exception
+            ErrInfo += "modFAT32<CopyLostFileFAT32>: " & exc.ToString & vbCrLf
+            If fs IsNot Nothing Then
+                fs.Close()
+                IO.File.Delete(CopyDestination)
+            End If
+        End Try
+    End Sub
+    Public Function ExtractLostFileFAT32(ByVal cNd As dynNode) As Byte()
+        Dim prtStart As IntPtr
+        Dim bytFileBuff() As Byte
+        Dim tmpPtr As Integer
+        Dim tmpHandle As System.Runtime.InteropServices.GCHandle
+        Dim bytReturn() As Byte = Nothing
+        If cNd.fileSize = 0 Then Return bytReturn
+        ReDim bytReturn(cNd.fileSize - 1)
+        ReDim bytFileBuff(2097152 - 1)
+        Try
+
+            Dim nxtSectNum As Long
+            nxtSectNum = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
+                         drvFul.DBR(cNd.pPart - 1).reservedSectors
+            If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                ErrInfo += "modFAT32<ExtractLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
+                GoTo ReturnWithNothing
+            End If
+            Dim bytTableBuff(drvFul.DBR(cNd.pPart - 1).sectorsPerFAT32Table * drvFul.bytesPerSector - 1) As Byte
+            If ReadFile(hDisk, bytTableBuff, drvFul.DBR(cNd.pPart - 1).sectorsPerFAT32Table * drvFul.bytesPerSector, 0, 0) = 0 Then
+                ErrInfo += "modFAT32<ExtractLostFileFAT32>: " & "Some errors have been occured while reading sector data" & vbCrLf
+                GoTo ReturnWithNothing
+            End If
+            ' 5.get table in cluster head link;
+            Dim tmpTableCluLink As TableCluLinkFAT32 = GetTableCluLink(bytTableBuff, cNd.startCluNumFAT32)
+            bytTableBuff = Nothing
+            bytTableBuff = Nothing
+            ' 6.get file;
+            Dim i As Integer
+            Dim cpyLen As Long
+            TenMillionBytesToCluster = (2097152 \ drvFul.bytesPerSector) \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+            For i = 0 To tmpTableCluLink.numCluLink - 1
+NextTenMillionlCopy:
+                If tmpTableCluLink.lenCluLink(i) >= TenMillionBytesToCluster Then
+                    Application.DoEvents()
+                    pgValue += CInt(40 * 1000 * 1024& * 1024& \ cNd.fileSize)
+                    nxtSectNum = drvFul.TABLE(cNd.pPart - 1).sectorNumRootFolderFAT32 + _
+                            (tmpTableCluLink.headCluLink(i) - drvFul.DBR(cNd.pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+                    If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                        ErrInfo += "modFAT32<ExtractLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
+                        GoTo ReturnWithNothing
+                    Else
+                        If ReadFile(hDisk, bytFileBuff, 2097152, 0, 0) = 0 Then
+                            ErrInfo += "modFAT32<ExtractLostFileFAT32>: " & "Some errors have been occured while reading sector data" & vbCrLf
+                            GoTo ReturnWithNothing
+                        Else
+                            tmpHandle = System.Runtime.InteropServices.GCHandle.Alloc(bytFileBuff, Runtime.InteropServices.GCHandleType.Pinned)
+                            prtStart = tmpHandle.AddrOfPinnedObject
+                            System.Runtime.InteropServices.Marshal.Copy(prtStart, bytReturn, tmpPtr, 2097152)
+                            tmpPtr += 2097152
+                            tmpTableCluLink.headCluLink(i) += TenMillionBytesToCluster
+                            tmpTableCluLink.lenCluLink(i) -= TenMillionBytesToCluster
+                            GoTo NextTenMillionlCopy
+                        End If
+                    End If
+                ElseIf tmpTableCluLink.lenCluLink(i) <> 0 Then
+                    nxtSectNum = drvFul.TABLE(cNd.pPart - 1).sectorNumRootFolderFAT32 + _
+                            (tmpTableCluLink.headCluLink(i) - drvFul.DBR(cNd.pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+                    If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                        ErrInfo += "modFAT32<ExtractLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
+                        GoTo ReturnWithNothing
+                    Else
+                        If ReadFile(hDisk, bytFileBuff, tmpTableCluLink.lenCluLink(i) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * drvFul.bytesPerSector, 0, 0) = 0 Then
+                            ErrInfo += "modFAT32<ExtractLostFileFAT32>: " & "Some errors have been occured while reading sector data" & vbCrLf
+                            GoTo ReturnWithNothing
+                        Else
+                            tmpHandle = System.Runtime.InteropServices.GCHandle.Alloc(bytFileBuff, Runtime.InteropServices.GCHandleType.Pinned)
+                            prtStart = tmpHandle.AddrOfPinnedObject
+                            cpyLen = CLng(tmpTableCluLink.lenCluLink(i)) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * drvFul.bytesPerSector
+                            If cpyLen > bytFileBuff.Length Then cpyLen = bytFileBuff.Length
+                            If cpyLen > cNd.fileSize - tmpPtr Then cpyLen = cNd.fileSize - tmpPtr
+                            System.Runtime.InteropServices.Marshal.Copy(prtStart, bytReturn, tmpPtr, CInt(cpyLen))
+                            tmpPtr += CInt(cpyLen)
+                            tmpTableCluLink.headCluLink(i) += tmpTableCluLink.lenCluLink(i)
+                            tmpTableCluLink.lenCluLink(i) -= tmpTableCluLink.lenCluLink(i)
+                            GoTo NextBigClusID
+                        End If
+                    End If
+                End If
+NextBigClusID:
+            Next
+        Catch exc As Exception
+            ErrInfo += "modFAT32<ExtractLostFileFAT32>: " & exc.ToString & vbCrLf
+        End Try
+        bytFileBuff = Nothing
+        bytFileBuff = Nothing
+        If tmpHandle.IsAllocated Then tmpHandle.Free()
+        prtStart = Nothing
+        tmpHandle = Nothing
+        Return bytReturn
+ReturnWithNothing:
+        Return bytReturn
+    End Function
+    Public Function ExtractDeletedFileFAT32(ByVal cNd As dynNode) As Byte()
+        Dim prtStart As IntPtr
+        Dim bytFileBuff() As Byte
+        Dim tmpPtr As Integer
+        Dim tmpHandle As System.Runtime.InteropServices.GCHandle
+        Dim bytReturn() As Byte = Nothing
+        If cNd.fileSize = 0 Then Return bytReturn
+        ReDim bytReturn(cNd.fileSize - 1)
+        Try
+
+            Dim tmpSectOff As Long, tpfSize As Long, tpfTenMil As Integer, tpfOdd As Integer
+            Dim i As Integer, nxtSectNum As Long
+            TenMillionBytesToCluster = (2097152 \ drvFul.bytesPerSector) \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+            tmpSectOff = cNd.startCluNumFAT32
+            tpfSize = (cNd.fileSize - 1) \ (drvFul.bytesPerSector * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster) + 1
+            tpfTenMil = (tpfSize - 1) \ TenMillionBytesToCluster
+            tpfOdd = tpfSize - tpfTenMil * TenMillionBytesToCluster
+            nxtSectNum = drvFul.TABLE(cNd.pPart - 1).sectorNumRootFolderFAT32 + _
+                        (tmpSectOff - TenMillionBytesToCluster - drvFul.DBR(cNd.pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+            ReDim bytFileBuff(2097152 - 1)
+            For i = 0 To tpfTenMil - 1
+                Application.DoEvents()
+                pgValue += CInt(40 * 1000 * 1024& * 1024& \ cNd.fileSize)
+                nxtSectNum += TenMillionBytesToCluster * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                    ErrInfo += "modFAT32<ExtractDeletedFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
+                    GoTo ReturnWithNothing
+                Else
+                    If ReadFile(hDisk, bytFileBuff, 2097152, 0, 0) = 0 Then
+                        ErrInfo += "modFAT32<ExtractDeletedFileFAT32>: " & "Some errors have been occured while reading sector data" & vbCrLf
+                        GoTo ReturnWithNothing
+                    Else
+                        tmpHandle = System.Runtime.InteropServices.GCHandle.Alloc(bytFileBuff, Runtime.InteropServices.GCHandleType.Pinned)
+                        prtStart = tmpHandle.AddrOfPinnedObject
+                        System.Runtime.InteropServices.Marshal.Copy(prtStart, bytReturn, tmpPtr, 2097152)
+                        tmpPtr += 2097152
+                    End If
+                End If
+            Next
+            If tpfOdd > 0 Then
+                nxtSectNum += TenMillionBytesToCluster * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                    ErrInfo += "modFAT32<ExtractDeletedFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
+                    GoTo ReturnWithNothing
+                Else
+                    If ReadFile(hDisk, bytFileBuff, tpfOdd * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * drvFul.bytesPerSector, 0, 0) = 0 Then
+                        ErrInfo += "modFAT32<ExtractDeletedFileFAT32>: " & "Some errors have been occured while reading sector data" & vbCrLf
+                        GoTo ReturnWithNothing
+                    Else
+                        tmpHandle = System.Runtime.InteropServices.GCHandle.Alloc(bytFileBuff, Runtime.InteropServices.GCHandleType.Pinned)
+                        prtStart = tmpHandle.AddrOfPinnedObject
+                        System.Runtime.InteropServices.Marshal.Copy(prtStart, bytReturn, tmpPtr, cNd.fileSize - tmpPtr)
+                        tmpPtr = cNd.fileSize - tmpPtr
+                    End If
+                End If
+            End If
+
+        Catch exc As Exception
+            ErrInfo += "modFAT32<ExtractDeletedFileFAT32>: " & exc.ToString & vbCrLf
+        End Try
+        bytFileBuff = Nothing
+        bytFileBuff = Nothing
+        If tmpHandle.IsAllocated Then tmpHandle.Free()
+        prtStart = Nothing
+        tmpHandle = Nothing
+        Return bytReturn
+ReturnWithNothing:
+        Return bytReturn
+    End Function
+
+End Module

@@ -174,7 +174,7 @@ Public Class dynNodes
         End If
     End Sub
 
-    Default Public Overloads ReadOnly Property item(Optional ByVal IndexOrKey As Object = 0L) As dynNode
+    Default Public Overloads ReadOnly Property item(ByVal IndexOrKey As Object) As dynNode
         Get
             Dim IDX As Integer
             Dim temp As dynNode = Nothing

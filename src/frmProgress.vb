@@ -196,6 +196,7 @@ Public Class frmProgress
             End If
             ScanDisk() 'search each sector node in the system
             ScanFolderFile() 'scan each sector node in the system
+            FixRecyclerFolderFileInfoNTFS() 'restore the original names of recycled files
             If CloseDisk() = False Then 'can't close disk handle successfully
                 System.Windows.Forms.MessageBox.Show(lanProgress(10), "GetLostData 3.6", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
                 End
@@ -210,6 +211,26 @@ Public Class frmProgress
             System.Windows.Forms.MessageBox.Show(lanProgress(11), "GetLostData 3.6", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
             End
         End Try
+    End Sub
+    'search the picked partition (quick or deep scan) or the whole lost disk for lost and deleted records
+    Private Sub ScanDisk()
+        Dim startSector As Long = 0
+        Dim nSectors As Long = drvFast(pDrvFast - 1).tSectors
+
+        BeginTm = Now
+        InitScan()
+        If pPartFast <> -1 And bDeepScan = False Then
+            ScanPartialPartition()
+        Else
+            If pPartFast <> -1 Then
+                startSector = drvFast(pDrvFast - 1).MBR(pPartFast - 1).absoluteSectorsNum + drvFast(pDrvFast - 1).MBR(pPartFast - 1).logicalStartSectors
+                nSectors = drvFast(pDrvFast - 1).MBR(pPartFast - 1).logicalSectorsVolume
+            End If
+            myPathType.tProg = nSectors
+            ScanFullDisk(nSectors, 0, nSectors, startSector)
+        End If
+        finishScanNTFS()
+        FixFolderFileInfo()
     End Sub
     'Fix each sector node file infomation in the system
     Private Sub FixFolderFileInfo()

@@ -10,6 +10,10 @@ Module modIcon
         LostFile
         DeletedFile
         LocalDisk
+        Folder = LostFolder
+        RecoverableFile = DeletedFile
+        ClosedFolder = LostFolder
+        FolderOpenClosed = LostFolder
     End Enum
 
 End Module

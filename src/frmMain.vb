@@ -106,8 +106,6 @@ Public Class frmMain
                 End If
             End If
 
-            Me.Text = "GetLostData 3.6"
-
             mnuFile.Text = lanProgress(0)
             mnuBuyNow.Text = lanMain(1)
             mnuLicense.Text = lanRegister(3)

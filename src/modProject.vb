@@ -523,7 +523,7 @@ Module modProject
         s = System.Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE")
         ' PROCESSOR_ARCHITECTURE gives the bitness of the running process, so a 32-bit process on
         ' 64-bit Windows is recorded as 32bit. An empty or missing value also counts as 32bit.
-        BitArchitecture = IIf(String.IsNullOrEmpty(s) Or
+        BitArchitecture = IIf(String.IsNullOrEmpty(s) OrElse
                               (String.Compare(s, 0, "x86", 0, 3, True) = 0), _
                               "32bit", "64bit")
         ' Appends one line, such as "en-US Windows7 64bit", to ErrInfo so the error log carries

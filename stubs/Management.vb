@@ -98,7 +98,8 @@ Namespace Global.System.Management
             volume.Add("Caption", caption)
             If Encoding.ASCII.GetString(boot, 3, 4) = "NTFS" Then
                 Dim clusterBytes As Long = BitConverter.ToUInt16(boot, 11) * CLng(boot(13))
-                Dim recordBytes As Integer = If(CSByte(boot(64)) < 0, 1 << -CSByte(boot(64)), CInt(boot(64) * clusterBytes))
+                Dim recordSize As Integer = If(boot(64) > 127, boot(64) - 256, boot(64))
+                Dim recordBytes As Integer = If(recordSize < 0, 1 << -recordSize, CInt(recordSize * clusterBytes))
                 Dim record() As Byte = ReadSector(image, first + (BitConverter.ToInt64(boot, 48) * clusterBytes + 3 * recordBytes) \ 512, recordBytes)
                 Dim label As String = ""
                 Dim attribute As Integer = BitConverter.ToUInt16(record, 20)
@@ -115,7 +116,8 @@ Namespace Global.System.Management
                 volume.Add("VolumeSerialNumber", BitConverter.ToUInt32(boot, 72).ToString("X8"))
             Else
                 volume.Add("FileSystem", "FAT32")
-                volume.Add("VolumeName", Encoding.ASCII.GetString(boot, 71, 11).Trim())
+                Dim label As String = Encoding.ASCII.GetString(boot, 71, 11).Trim()
+                volume.Add("VolumeName", If(label = "NO NAME", "", label))
                 volume.Add("Size", CLng(BitConverter.ToUInt32(boot, 32)) * BitConverter.ToUInt16(boot, 11))
                 volume.Add("VolumeSerialNumber", BitConverter.ToUInt32(boot, 67).ToString("X8"))
             End If

@@ -8,17 +8,19 @@ Imports NUnit.Framework.Internal
 ' An argument is a test name (or part of one) to run alone.
 Module TestMain
 
+    Private ReadOnly stdout As IO.TextWriter = Console.Out
+
     Private Class Listener
         Implements ITestListener
         Public Sub TestStarted(test As ITest) Implements ITestListener.TestStarted
         End Sub
         Public Sub TestFinished(result As ITestResult) Implements ITestListener.TestFinished
             If result.Test.IsSuite Then Return
-            Console.WriteLine("{0} {1}", result.ResultState.Status, result.Test.FullName)
-            If result.ResultState.Status = TestStatus.Failed Then Console.WriteLine(result.Message & vbLf & result.StackTrace)
+            stdout.WriteLine("{0} {1}", result.ResultState.Status, result.Test.FullName)
+            If result.ResultState.Status = TestStatus.Failed Then stdout.WriteLine(result.Message & vbLf & result.StackTrace)
         End Sub
         Public Sub TestOutput(output As TestOutput) Implements ITestListener.TestOutput
-            Console.Write(output.Text)
+            stdout.Write(output.Text)
         End Sub
         Public Sub SendMessage(message As TestMessage) Implements ITestListener.SendMessage
         End Sub

@@ -76,7 +76,7 @@ mdeltree $f "::/Old Folder"
 
 # NTFS, written through ntfs-3g; a recycled file is a $I/$R pair in $RECYCLE.BIN\<SID>.
 truncate -s $((ntfssize * 512)) ntfs.img
-mkntfs -F -Q -q -H 255 -S 63 -L NTFSDISK --partition-start $ntfsstart ntfs.img
+mkntfs -F -Q -q -H 255 -S 63 -L NTFSDISK --partition-start $ntfsstart ntfs.img 2>/dev/null
 mkdir -p mnt; ntfs-3g ntfs.img mnt
 ( cd files/ntfs && find . -type d -exec mkdir -p "../../mnt/{}" \; && find . -type f -exec cp -p "{}" "../../mnt/{}" \; )
 sid='S-1-5-21-1004336348-1177238915-682003330-1000'

@@ -370,9 +370,10 @@ Public Class frmMain
                     Application.DoEvents()
                 End While
             End If
-            Application.Exit()
         Catch ex As Exception
             ErrInfo = ErrInfo & "frmMain<Shutdown>: " & ex.ToString & vbCrLf
+        Finally
+            Application.Exit()
         End Try
     End Sub
 

@@ -2,11 +2,17 @@
 ' registration state), shared by the tests that drive it.
 Module Program
     Private loaded As Boolean
+    Private WithEvents messageTimer As New Timer With {.Interval = 50}
+
+    ''' <summary>The texts of the message boxes shown so far; each is answered with Answer.</summary>
+    Public ReadOnly Messages As New List(Of String)
+    Public Answer As DialogResult = DialogResult.OK
 
     Public ReadOnly Property Main As frmMain
         Get
             Dim form As frmMain = GetLostData.My.MyProject.Forms.frmMain
             If Not loaded Then
+                messageTimer.Start()
                 form.Show()
                 Application.DoEvents()
                 loaded = True
@@ -20,6 +26,54 @@ Module Program
             Return GetLostData.My.MyProject.Forms.frmProgress
         End Get
     End Property
+
+    ''' <summary>
+    ''' A scan as btnScan / btnDeepScan start it: disk and partition picked (partition -1 = the
+    ''' whole disk), then the progress window runs ScanSystem and closes.
+    ''' </summary>
+    Public Sub Scan(disk As Integer, partition As Integer, deep As Boolean)
+        Dim form As frmMain = Program.Main
+        pDrvFast = disk
+        pPartFast = partition
+        bDeepScan = deep
+        progType = PROGRESS_TYPE.SCAN_SYSTEM_PROGRESS
+        Progress.ShowDialog()
+    End Sub
+
+    ''' <summary>The node at a path of node texts below root, or Nothing.</summary>
+    Public Function Find(root As dynNode, ParamArray path As String()) As dynNode
+        Dim node As dynNode = root
+        For Each text As String In path
+            Dim child As dynNode = Nothing
+            For i As Integer = 1 To node.nodes.count
+                If node.nodes(i).text = text Then child = node.nodes(i) : Exit For
+            Next
+            If child Is Nothing Then Return Nothing
+            node = child
+        Next
+        Return node
+    End Function
+
+    Private Sub messageTimer_Tick(sender As Object, e As EventArgs) Handles messageTimer.Tick
+        For Each box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+            Messages.Add(CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box)))
+            box.DialogResult = Answer
+        Next
+    End Sub
+
+    ''' <summary>A control of a form by its name.</summary>
+    Public Function Part(Of T As Control)(form As Form, name As String) As T
+        Return CType(form.Controls.Find(name, True)(0), T)
+    End Function
+
+    ''' <summary>Lets the program's timers and events run until done() holds (at most 10 s).</summary>
+    Public Sub WaitFor(done As Func(Of Boolean))
+        Dim until As Date = Now.AddSeconds(10)
+        Do Until done() OrElse Now > until
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
 
     ''' <summary>The originals that make-images.sh copied into the images.</summary>
     Public Function Original(path As String) As String

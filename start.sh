@@ -8,5 +8,5 @@ if [ -z "${GETLOSTDATA_DISKS:-}" ]; then
   [ -f "$here/tests/images/disk1.img" ] || "$here/tests/make-images.sh" >/dev/null
   export GETLOSTDATA_DISKS="$here/tests/images/disk0.img:$here/tests/images/disk1.img"
 fi
-export MONO_IOMAP=all PATH="$here/stubs:$PATH"
+export MONO_IOMAP=all
 exec mono "$here/src/bin/Debug/net48/GetLostData.exe" "$@"

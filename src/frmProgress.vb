@@ -287,16 +287,16 @@ Public Class frmProgress
 
         ' The sum of all MFT runs in sectors becomes the progress total before any run is scanned.
         For i = 0 To drvFul.MFT(0).pMFT - 1
-            tSector += drvFul.MFT(0).lenRecNumMFT(i) * drvFul.DBR(0).sectorsPerCluster
+            tSector += drvFul.MFT(0).lenRecNumMFT(i) * drvFul.DBR(0).sectorsPerFileRecord
         Next i
         myPathType.tProg = tSector
         For iMFT = 0 To drvFul.MFT(0).pMFT - 1
-            llSectorNum = drvFul.MFT(0).lenRecNumMFT(iMFT) * drvFul.DBR(0).sectorsPerCluster
+            llSectorNum = drvFul.MFT(0).lenRecNumMFT(iMFT) * drvFul.DBR(0).sectorsPerFileRecord
             llPhyLogiSector = drvFul.DBR(0).absoluteSectorsNum + drvFul.MFT(0).cluMFT(iMFT)
             If iMFT = 0 Then
                 ScanFullDisk(llSectorNum, 0, tSector, llPhyLogiSector)
             Else
-                ScanFullDisk(llSectorNum, drvFul.MFT(0).lenRecNumMFT(iMFT - 1) * drvFul.DBR(0).sectorsPerCluster, tSector, llPhyLogiSector)
+                ScanFullDisk(llSectorNum, drvFul.MFT(0).lenRecNumMFT(iMFT - 1) * drvFul.DBR(0).sectorsPerFileRecord, tSector, llPhyLogiSector)
             End If
         Next iMFT
     End Sub

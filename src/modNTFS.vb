@@ -1820,6 +1820,134 @@ errHandler:
         handleExtractByte = Nothing
     End Function
 
+    '*** Save folder record found by the scan ***
+    'A record goes first into the temporary records; a full block of them, or on the closing call
+    '(parent record number -1) what is left of them, is handed on to the records sorted by parent
+    Public Function SaveFolderNTFS(ByVal BFRN As BLK_FILE_REC_NTFS, ByVal pPartition As Integer) As Integer
+        Const functionReturnValueOnError As Integer = -1
+        SaveFolderNTFS = functionReturnValueOnError
+
+        Try
+            Dim recDir As New REC_DIR_NTFS
+            recDir.fRecNum = BFRN.curFileRecordNumber
+            recDir.fNameFileRec = BFRN.curFileName
+            recDir.fModifiedTime = BFRN.curModifiedTime
+            recDir.parRecNum = BFRN.curParentRecordNumber
+            If BFRN.curFileDirectoryFlag = FILE_DIR_FLAG_NTFS.LOST_DIR Then
+                SaveTmpRecDirNTFS(recDir, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecDir, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nLostRecDir, _
+                drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.tmpLostRecDir, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nTmpLostRecDir)
+            ElseIf BFRN.curFileDirectoryFlag = FILE_DIR_FLAG_NTFS.DEL_DIR Then
+                SaveTmpRecDirNTFS(recDir, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.delRecDir, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nDelRecDir, _
+                drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.tmpDelRecDir, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nTmpDelRecDir)
+            Else
+                Exit Function
+            End If
+            SaveFolderNTFS = 0
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modNTFS<SaveFolderNTFS>: " & ex.ToString & vbCrLf
+        End Try
+    End Function
+
+    '*** Save file record found by the scan ***
+    Public Sub SaveFileNTFS(ByVal BFRN As BLK_FILE_REC_NTFS, ByVal pMFT As Integer, ByVal pPartition As Integer)
+        Try
+            Dim recFile As New REC_FILE_NTFS
+            recFile.fRecNum = BFRN.curFileRecordNumber
+            recFile.fNameFileRec = BFRN.curFileName
+            recFile.fModifiedTime = BFRN.curModifiedTime
+            recFile.parRecNum = BFRN.curParentRecordNumber
+            recFile.pMFT = pMFT
+            recFile.fSize = BFRN.curFileRealSize
+            If BFRN.curFileDirectoryFlag = FILE_DIR_FLAG_NTFS.LOST_FILE Then
+                SaveTmpRecFileNTFS(recFile, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecFile, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nLostRecFile, _
+                drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.tmpLostRecFile, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nTmpLostRecFile)
+            ElseIf BFRN.curFileDirectoryFlag = FILE_DIR_FLAG_NTFS.DEL_FILE Then
+                SaveTmpRecFileNTFS(recFile, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.delRecFile, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nDelRecFile, _
+                drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.tmpDelRecFile, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nTmpDelRecFile)
+            End If
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modNTFS<SaveFileNTFS>: " & ex.ToString & vbCrLf
+        End Try
+    End Sub
+
+    Private Sub SaveTmpRecDirNTFS(ByVal recDir As REC_DIR_NTFS, ByRef sortDir() As REC_DIR_NTFS, ByRef numSortDir As Integer, ByRef tmpDir() As REC_DIR_NTFS, ByRef numTmpDir As Integer)
+        Try
+            If recDir.parRecNum <> -1S Then
+                If numTmpDir Mod 10S = 0S Then
+                    ReDim Preserve tmpDir(numTmpDir + 9S)
+                End If
+                tmpDir(numTmpDir) = recDir
+                numTmpDir = numTmpDir + 1S
+            End If
+            If numTmpDir = 0S Or (numTmpDir < TmpRecordNumNTFS And recDir.parRecNum <> -1S) Then
+                Exit Sub
+            End If
+            'Sort the temporary records by parent record number
+            Dim keyParent(numTmpDir - 1S) As Long
+            For i As Integer = 0S To numTmpDir - 1S
+                keyParent(i) = tmpDir(i).parRecNum
+            Next
+            Array.Sort(keyParent, tmpDir, 0, numTmpDir)
+            'Merge them with the sorted records
+            Dim mergeDir(numSortDir + numTmpDir - 1S) As REC_DIR_NTFS
+            Dim j As Integer = 0S
+            Dim k As Integer = 0S
+            For i As Integer = 0S To numSortDir + numTmpDir - 1S
+                If k >= numTmpDir OrElse (j < numSortDir AndAlso sortDir(j).parRecNum <= tmpDir(k).parRecNum) Then
+                    mergeDir(i) = sortDir(j)
+                    j = j + 1S
+                Else
+                    mergeDir(i) = tmpDir(k)
+                    k = k + 1S
+                End If
+            Next
+            sortDir = mergeDir
+            numSortDir = numSortDir + numTmpDir
+            numTmpDir = 0S
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modNTFS<SaveTmpRecDirNTFS>: " & ex.ToString & vbCrLf
+        End Try
+    End Sub
+
+    Private Sub SaveTmpRecFileNTFS(ByVal recFile As REC_FILE_NTFS, ByRef sortFile() As REC_FILE_NTFS, ByRef numSortFile As Integer, ByRef tmpFile() As REC_FILE_NTFS, ByRef numTmpFile As Integer)
+        Try
+            If recFile.parRecNum <> -1S Then
+                If numTmpFile Mod 10S = 0S Then
+                    ReDim Preserve tmpFile(numTmpFile + 9S)
+                End If
+                tmpFile(numTmpFile) = recFile
+                numTmpFile = numTmpFile + 1S
+            End If
+            If numTmpFile = 0S Or (numTmpFile < TmpRecordNumNTFS And recFile.parRecNum <> -1S) Then
+                Exit Sub
+            End If
+            'Sort the temporary records by parent record number
+            Dim keyParent(numTmpFile - 1S) As Long
+            For i As Integer = 0S To numTmpFile - 1S
+                keyParent(i) = tmpFile(i).parRecNum
+            Next
+            Array.Sort(keyParent, tmpFile, 0, numTmpFile)
+            'Merge them with the sorted records
+            Dim mergeFile(numSortFile + numTmpFile - 1S) As REC_FILE_NTFS
+            Dim j As Integer = 0S
+            Dim k As Integer = 0S
+            For i As Integer = 0S To numSortFile + numTmpFile - 1S
+                If k >= numTmpFile OrElse (j < numSortFile AndAlso sortFile(j).parRecNum <= tmpFile(k).parRecNum) Then
+                    mergeFile(i) = sortFile(j)
+                    j = j + 1S
+                Else
+                    mergeFile(i) = tmpFile(k)
+                    k = k + 1S
+                End If
+            Next
+            sortFile = mergeFile
+            numSortFile = numSortFile + numTmpFile
+            numTmpFile = 0S
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modNTFS<SaveTmpRecFileNTFS>: " & ex.ToString & vbCrLf
+        End Try
+    End Sub
+
     '*** Fix the unexisted but lost and deleted folder info ***
     Public Sub FixFolderFileInfoNTFS()
         Try
@@ -1844,6 +1972,132 @@ errHandler:
             ErrInfo = ErrInfo & "modNTFS<FixFolderFileInfoNTFS>: " & ex.ToString & vbCrLf
         End Try
     End Sub
+
+    '*** Group the lost folders by parent record number, lostDir(0) is the root ***
+    Public Sub FixLostFolderInfoNTFS(ByVal pPartition As Integer)
+        Try
+            Dim i As Integer = 0S
+            Dim pDir As Integer
+            Dim folderScope As SortScope
+            Do While i < drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nLostRecDir
+                folderScope = GetFolderScope(drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecDir(i).parRecNum, _
+                drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nLostRecDir, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecDir)
+                pDir = GetLostDirNTFS(drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecDir(i).parRecNum, pPartition)
+                drvFul.PartDirFileNTFS(pPartition - 1S).lostDir(pDir).nLostRecDir = folderScope.Finish - folderScope.Begin + 1S
+                ReDim drvFul.PartDirFileNTFS(pPartition - 1S).lostDir(pDir).lostRecDir(folderScope.Finish - folderScope.Begin)
+                Array.Copy(drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecDir, folderScope.Begin, _
+                drvFul.PartDirFileNTFS(pPartition - 1S).lostDir(pDir).lostRecDir, 0S, folderScope.Finish - folderScope.Begin + 1S)
+                i = folderScope.Finish + 1S
+            Loop
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modNTFS<FixLostFolderInfoNTFS>: " & ex.ToString & vbCrLf
+        End Try
+    End Sub
+
+    '*** Put the lost files into the groups of their parent record number ***
+    Public Sub FixLostFileInfoNTFS(ByVal pPartition As Integer)
+        Try
+            Dim i As Integer = 0S
+            Dim pDir As Integer
+            Dim fileScope As SortScope
+            Do While i < drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nLostRecFile
+                fileScope = GetFileScope(drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecFile(i).parRecNum, _
+                drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nLostRecFile, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecFile)
+                pDir = GetLostDirNTFS(drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecFile(i).parRecNum, pPartition)
+                drvFul.PartDirFileNTFS(pPartition - 1S).lostDir(pDir).nLostRecFile = fileScope.Finish - fileScope.Begin + 1S
+                ReDim drvFul.PartDirFileNTFS(pPartition - 1S).lostDir(pDir).lostRecFile(fileScope.Finish - fileScope.Begin)
+                Array.Copy(drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecFile, fileScope.Begin, _
+                drvFul.PartDirFileNTFS(pPartition - 1S).lostDir(pDir).lostRecFile, 0S, fileScope.Finish - fileScope.Begin + 1S)
+                i = fileScope.Finish + 1S
+            Loop
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modNTFS<FixLostFileInfoNTFS>: " & ex.ToString & vbCrLf
+        End Try
+    End Sub
+
+    '*** Group the deleted folders by parent record number, delDir(0) is the root ***
+    Public Sub FixDeletedFolderInfoNTFS(ByVal pPartition As Integer)
+        Try
+            Dim i As Integer = 0S
+            Dim pDir As Integer
+            Dim folderScope As SortScope
+            Do While i < drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nDelRecDir
+                folderScope = GetFolderScope(drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.delRecDir(i).parRecNum, _
+                drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nDelRecDir, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.delRecDir)
+                pDir = GetDelDirNTFS(drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.delRecDir(i).parRecNum, pPartition)
+                drvFul.PartDirFileNTFS(pPartition - 1S).delDir(pDir).nDelRecDir = folderScope.Finish - folderScope.Begin + 1S
+                ReDim drvFul.PartDirFileNTFS(pPartition - 1S).delDir(pDir).delRecDir(folderScope.Finish - folderScope.Begin)
+                Array.Copy(drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.delRecDir, folderScope.Begin, _
+                drvFul.PartDirFileNTFS(pPartition - 1S).delDir(pDir).delRecDir, 0S, folderScope.Finish - folderScope.Begin + 1S)
+                i = folderScope.Finish + 1S
+            Loop
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modNTFS<FixDeletedFolderInfoNTFS>: " & ex.ToString & vbCrLf
+        End Try
+    End Sub
+
+    '*** Put the deleted files into the groups of their parent record number ***
+    Public Sub FixDeletedFileInfoNTFS(ByVal pPartition As Integer)
+        Try
+            Dim i As Integer = 0S
+            Dim pDir As Integer
+            Dim fileScope As SortScope
+            Do While i < drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nDelRecFile
+                fileScope = GetFileScope(drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.delRecFile(i).parRecNum, _
+                drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nDelRecFile, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.delRecFile)
+                pDir = GetDelDirNTFS(drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.delRecFile(i).parRecNum, pPartition)
+                drvFul.PartDirFileNTFS(pPartition - 1S).delDir(pDir).nDelRecFile = fileScope.Finish - fileScope.Begin + 1S
+                ReDim drvFul.PartDirFileNTFS(pPartition - 1S).delDir(pDir).delRecFile(fileScope.Finish - fileScope.Begin)
+                Array.Copy(drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.delRecFile, fileScope.Begin, _
+                drvFul.PartDirFileNTFS(pPartition - 1S).delDir(pDir).delRecFile, 0S, fileScope.Finish - fileScope.Begin + 1S)
+                i = fileScope.Finish + 1S
+            Loop
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modNTFS<FixDeletedFileInfoNTFS>: " & ex.ToString & vbCrLf
+        End Try
+    End Sub
+
+    'Group of lost folders and files with this parent record number, a new one if none yet
+    Private Function GetLostDirNTFS(ByVal parentRecordNum As Long, ByVal pPartition As Integer) As Integer
+        GetLostDirNTFS = -1S
+        Try
+            For i As Integer = 0S To drvFul.PartDirFileNTFS(pPartition - 1S).nLostDir - 1S
+                If drvFul.PartDirFileNTFS(pPartition - 1S).lostDir(i).parRecNum = parentRecordNum Then
+                    GetLostDirNTFS = i
+                    Exit Function
+                End If
+            Next
+            If drvFul.PartDirFileNTFS(pPartition - 1S).nLostDir Mod 10S = 0S Then
+                ReDim Preserve drvFul.PartDirFileNTFS(pPartition - 1S).lostDir(drvFul.PartDirFileNTFS(pPartition - 1S).nLostDir + 9S)
+            End If
+            drvFul.PartDirFileNTFS(pPartition - 1S).lostDir(drvFul.PartDirFileNTFS(pPartition - 1S).nLostDir).parRecNum = parentRecordNum
+            drvFul.PartDirFileNTFS(pPartition - 1S).nLostDir = drvFul.PartDirFileNTFS(pPartition - 1S).nLostDir + 1S
+            GetLostDirNTFS = drvFul.PartDirFileNTFS(pPartition - 1S).nLostDir - 1S
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modNTFS<GetLostDirNTFS>: " & ex.ToString & vbCrLf
+        End Try
+    End Function
+
+    'Group of deleted folders and files with this parent record number, a new one if none yet
+    Private Function GetDelDirNTFS(ByVal parentRecordNum As Long, ByVal pPartition As Integer) As Integer
+        GetDelDirNTFS = -1S
+        Try
+            For i As Integer = 0S To drvFul.PartDirFileNTFS(pPartition - 1S).nDelDir - 1S
+                If drvFul.PartDirFileNTFS(pPartition - 1S).delDir(i).parRecNum = parentRecordNum Then
+                    GetDelDirNTFS = i
+                    Exit Function
+                End If
+            Next
+            If drvFul.PartDirFileNTFS(pPartition - 1S).nDelDir Mod 10S = 0S Then
+                ReDim Preserve drvFul.PartDirFileNTFS(pPartition - 1S).delDir(drvFul.PartDirFileNTFS(pPartition - 1S).nDelDir + 9S)
+            End If
+            drvFul.PartDirFileNTFS(pPartition - 1S).delDir(drvFul.PartDirFileNTFS(pPartition - 1S).nDelDir).parRecNum = parentRecordNum
+            drvFul.PartDirFileNTFS(pPartition - 1S).nDelDir = drvFul.PartDirFileNTFS(pPartition - 1S).nDelDir + 1S
+            GetDelDirNTFS = drvFul.PartDirFileNTFS(pPartition - 1S).nDelDir - 1S
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modNTFS<GetDelDirNTFS>: " & ex.ToString & vbCrLf
+        End Try
+    End Function
 
     '*** Proceed folder and file to the screen ***
     Public Sub ProcessFolderFileNTFS()
@@ -1930,6 +2184,7 @@ errHandler:
                     Application.DoEvents()
                     frmProgress.DisplayProgressBar(lanNTFS(6) & ": " & cNdChi.text, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") & "%", True)
                 End If
+                CreateNodeNTFS(foldersNTFS.lostRecFile(i), ImageIndex.LostFile, pPartition)
             Next
         Catch ex As Exception
             ErrInfo = ErrInfo & "modNTFS<GetLostFolderFileUnderLostNodeNTFS>: " & ex.ToString & vbCrLf
@@ -1972,6 +2227,7 @@ errHandler:
                     Application.DoEvents()
                     frmProgress.DisplayProgressBar(lanNTFS(8) & ": " & cNdChi.text, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") & "%", True)
                 End If
+                CreateNodeNTFS(foldersNTFS.lostRecFile(i), ImageIndex.DeletedFile, pPartition)
             Next
         Catch ex As Exception
             ErrInfo = ErrInfo & "modNTFS<GetLostFolderUnderDelNodeNTFS>: " & ex.ToString & vbCrLf
@@ -2018,11 +2274,70 @@ errHandler:
                     Application.DoEvents()
                     frmProgress.DisplayProgressBar(lanNTFS(8) & ": " & cNdChi.text, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") & "%", True)
                 End If
+                CreateNodeNTFS(foldersNTFS.delRecFile(i), ImageIndex.DeletedFile, pPartition)
             Next
         Catch ex As Exception
             ErrInfo = ErrInfo & "modNTFS<GetDelFolderFileUnderDelNodeNTFS>: " & ex.ToString & vbCrLf
         End Try
     End Sub
+
+    '* Pseduo Folder & File ( children node on the summit of scatter nodes, whose parent folder was not found ) *
+    Public Sub GetLostFolderFileUnderScatterNodeNTFS(ByRef foldersNTFS As LOST_DIR_NTFS, ByVal scatter As SCATTER_NUM, ByVal pPartition As Integer)
+        Try
+            Dim cNdSca As dynNode = GetScatterNodeNTFS(foldersNTFS.parRecNum, "LN", drvFul.PartDirFileNTFS(pPartition - 1S).cNdLost, 1, pPartition)
+            GetLostFolderFileUnderLostNodeNTFS(foldersNTFS, cNdSca, pPartition)
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modNTFS<GetLostFolderFileUnderScatterNodeNTFS>: " & ex.ToString & vbCrLf
+        End Try
+    End Sub
+
+    Public Sub GetDelFolderFileUnderScatterNodeNTFS(ByRef foldersNTFS As DEL_DIR_NTFS, ByVal scatter As SCATTER_NUM, ByVal pPartition As Integer)
+        Try
+            Dim cNdSca As dynNode = GetScatterNodeNTFS(foldersNTFS.parRecNum, "DN", drvFul.PartDirFileNTFS(pPartition - 1S).cNdDeleted, 2, pPartition)
+            GetDelFolderFileUnderDelNodeNTFS(foldersNTFS, cNdSca, pPartition)
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modNTFS<GetDelFolderFileUnderScatterNodeNTFS>: " & ex.ToString & vbCrLf
+        End Try
+    End Sub
+
+    'Placeholder folder for a missing parent under the lost or deleted node, made once and kept in scaDir,
+    'so that the lost and deleted groups of the same parent share it
+    Private Function GetScatterNodeNTFS(ByVal parentRecordNum As Long, ByVal keyHead As String, ByRef cNdParent As dynNode, ByVal imgIdx As Integer, ByVal pPartition As Integer) As dynNode
+        GetScatterNodeNTFS = Nothing
+        Try
+            For i As Integer = 0S To drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nScaDir - 1S
+                If drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.scaDir(i).fRecNum = parentRecordNum Then
+                    GetScatterNodeNTFS = drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.scaDir(i).cNdMy
+                    Exit Function
+                End If
+            Next
+            'A deleted record may have a lost parent folder: take its name, else the record number
+            Dim cNdChi As dynNode = cNdParent.nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, keyHead & myPathType.nRecKey, "MFT_" & parentRecordNum)
+            cNdChi.mTime = "N/A"
+            For i As Integer = 0S To drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nLostRecDir - 1S
+                If drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecDir(i).fRecNum = parentRecordNum Then
+                    cNdChi.text = drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecDir(i).fNameFileRec
+                    cNdChi.mTime = drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecDir(i).fModifiedTime
+                    Exit For
+                End If
+            Next
+            cNdChi.dirMark = True
+            cNdChi.chkBoxChecked = True
+            cNdChi.fileRecNumNTFS = parentRecordNum
+            cNdChi.imgIndex = imgIdx
+            myPathType.pProg = myPathType.pProg + 1
+            myPathType.nRecKey = myPathType.nRecKey + 1
+            If drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nScaDir Mod 10S = 0S Then
+                ReDim Preserve drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.scaDir(drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nScaDir + 9S)
+            End If
+            drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.scaDir(drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nScaDir).fRecNum = parentRecordNum
+            drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.scaDir(drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nScaDir).cNdMy = cNdChi
+            drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nScaDir = drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nScaDir + 1S
+            GetScatterNodeNTFS = cNdChi
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modNTFS<GetScatterNodeNTFS>: " & ex.ToString & vbCrLf
+        End Try
+    End Function
 
     '* Pseduo Folder & File ( children node on the summit of non-root nodes ) *
     Private Sub CreateLostFolderFileUnderLostParentNTFS(ByRef foldersNTFS As LOST_DIR_NTFS, ByVal pointer As Integer, ByVal pPartition As Integer)
@@ -2370,6 +2685,8 @@ errHandler:
     Public Const MFTRecordNum As Integer = 24
     'Size of sectors per file record
     Public Const MFTSectorsPerFileRecord As Integer = 512
+    'Temporary records kept before they are handed on to the records sorted by parent record number
+    Public Const TmpRecordNumNTFS As Integer = 1000
 
     Public Structure BLK_FILE_REC_NTFS
         Public firstSectorsNum As Long

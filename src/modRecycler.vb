@@ -30,6 +30,8 @@ Module modRecycler
             Dim cNdS_R As dynNode = Nothing
             Dim pDR As Integer
             For pDR = 0 To tPartFul - 1
+                ' A partition with no NTFS records (a FAT32 one) has no cNdLost node.
+                If drvFul.PartDirFileNTFS(pDR).cNdLost Is Nothing Then Continue For
 
                 iFileCount = drvFul.PartDirFileNTFS(pDR).cNdLost.nodes.count
 
@@ -317,9 +319,11 @@ Module modRecycler
                         ' is case-sensitive, unlike the one used when collecting.
                         Do While j <= jCount
                             If VB.Left(cNdS_XXXX_.nodes(j).text, 2) = "$I" Then
+                                RecycleFileTypeNodeNTFS(cNdS_XXXX_.nodes(j), True)
                                 cNdS_XXXX_.nodes.Remove(cNdS_XXXX_.nodes(j).key)
                                 jCount = jCount - 1
                             Else
+                                RecycleFileTypeNodeNTFS(cNdS_XXXX_.nodes(j), False)
                                 j = j + 1
                             End If
                         Loop
@@ -334,6 +338,34 @@ Module modRecycler
         End Try
         Return retValue
     End Function
+
+    ''' <summary>
+    ''' CreateNodeNTFS filed each file in the "by file type" tree before this pass. The node filed
+    ''' there for the same record as cNd takes cNd's restored name, or goes with it (bRemove).
+    ''' </summary>
+    Private Sub RecycleFileTypeNodeNTFS(ByVal cNd As dynNode, ByVal bRemove As Boolean)
+        Try
+            Dim i, j, k As Integer
+            Dim cNdType As dynNode
+            For i = 0 To myFileType.nSecNd - 1
+                For j = 0 To myFileType.SecNd(i).nNd - 1
+                    For k = 1 To myFileType.SecNd(i).Nd(j).nodes.count
+                        cNdType = myFileType.SecNd(i).Nd(j).nodes(k)
+                        If cNdType.pPart = cNd.pPart And cNdType.fileRecNumNTFS = cNd.fileRecNumNTFS And cNdType.dirMark = False Then
+                            If bRemove Then
+                                myFileType.SecNd(i).Nd(j).nodes.Remove(cNdType.key)
+                            Else
+                                cNdType.text = cNd.text
+                            End If
+                            Exit Sub
+                        End If
+                    Next
+                Next
+            Next
+        Catch ex As Exception
+            ErrInfo = ErrInfo + "modRecycler<RecycleFileTypeNodeNTFS>: " + ex.ToString + vbCrLf
+        End Try
+    End Sub
 
     Private Function Collect_RECYCLEBIN_INFO2_NTFS(ByVal cNdS_ As dynNode) As Boolean
         Dim retValue As Boolean = False

@@ -1302,7 +1302,7 @@ Default_Exit:
     ''' Files are grouped in myFileType by a category taken from their extension, then by the
     ''' extension itself.
     ''' </summary>
-    Private Sub CreateNodeNTFS(ByVal recFile As REC_FILE_NTFS, ByVal imgIdx As ImageIndex, ByVal pPart As Integer)
+    Public Sub CreateNodeNTFS(ByVal recFile As REC_FILE_NTFS, ByVal imgIdx As ImageIndex, ByVal pPart As Integer)
         ' InStrRev gives 0 when the name has no dot, and a trailing dot also yields an empty
         ' extension.
         Dim i As Integer = InStrRev(recFile.fNameFileRec, ".")

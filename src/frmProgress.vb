@@ -182,6 +182,7 @@ Public Class frmProgress
     End Sub
 
     Private Sub tmrClose_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tmrClose.Tick
+        Me.tmrClose.Enabled = False
         Me.Close()
     End Sub
 
@@ -883,15 +884,16 @@ Public Class frmProgress
                 lblPercent.Text = Percent
             End If
             If bPathType Then
-                ' Grows the total by 10% at a time, using integer division, until it is at least
-                ' the current position. For example, 1000 becomes 1100. This keeps the bar value
-                ' below at or under Maximum when more items turn up than were counted.
+                ' Grows the total by 10% plus one at a time, using integer division, until it is at
+                ' least the current position. For example, 1000 becomes 1101, and 8 becomes 9. This
+                ' keeps the bar value below at or under Maximum when more items turn up than were
+                ' counted.
                 Do While myPathType.pProg > myPathType.tProg
-                    myPathType.tProg += myPathType.tProg * 10 \ 100
+                    myPathType.tProg += myPathType.tProg * 10 \ 100 + 1
                 Loop
             Else
                 Do While myFileType.pProg > myFileType.tProg
-                    myFileType.tProg += myFileType.tProg * 10 \ 100
+                    myFileType.tProg += myFileType.tProg * 10 \ 100 + 1
                 Loop
             End If
             ' Elapsed time is counted in whole seconds from BeginTm, which each job sets when it

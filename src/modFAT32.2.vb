@@ -126,6 +126,197 @@ Partial Module modFAT32
         End Try
         Return myCluLink
     End Function
+    ''' <summary>
+    ''' Decodes the directory cluster that CheckFolderFileRecordFAT32 found at buffer(pos), at
+    ''' sector on the disk, in the current partition. A head page ("." and "..") opens the lost
+    ''' and deleted groups of its folder, the cluster in "." being their parCluNum, and is kept as
+    ''' a CluHeadFAT32 with that parCluNum, ".." as startCluNum and its last record as cluBottom.
+    ''' A link page, whose folder is not known yet, is kept with its records as a CluLinkFAT32
+    ''' for FixFolderFileMoreCluster, with its first and last records as cluTop and cluBottom.
+    ''' flag False leaves the deleted entries out.
+    ''' </summary>
+    Public Sub ParseOneClusterFAT32(ByRef buffer() As Byte, ByVal sector As Long, ByVal pos As Integer, ByVal pageType As CluPageTypeFAT32, ByVal flag As Boolean)
+        Dim myCluHead As CluHeadFAT32
+        Dim myCluLink As CluLinkFAT32
+        Dim nEntries As Integer
+        Try
+            nEntries = (drvFul.DBR(pPartFul - 1).sectorsPerCluster * drvFul.bytesPerSector) \ 32
+            If pageType = CluPageTypeFAT32.HeadPage Then
+                myCluHead = GetClusterLastRecordFAT32(buffer, pos)
+                ' The cluster fields of "." (this folder) and ".." (its parent, 0 for the root):
+                ' high word at bytes 20-21, low word at 26-27.
+                myCluHead.parCluNum = 65536L * (buffer(pos + 20) + 256 * buffer(pos + 21)) + buffer(pos + 26) + 256 * buffer(pos + 27)
+                myCluHead.startCluNum = 65536L * (buffer(pos + 52) + 256 * buffer(pos + 53)) + buffer(pos + 58) + 256 * buffer(pos + 59)
+                myCluHead.sectorsNum = sector
+                myCluHead.cluTop.lenLink = 1
+                myCluHead.cluTop.fNameShort = "."
+                myCluHead.cluTop.createdTime = GetFileCreatedTimeFAT32(buffer, pos, 13)
+                myCluHead.cluTop.firstRecordType = CluFirstRecTypeFAT32.CluFirstRecFull
+                myCluLink = New CluLinkFAT32
+                GetClusterRecordsFAT32(buffer, pos, nEntries, flag, myCluLink)
+                AddFolderFileGroupFAT32(pPartFul, myCluHead.parCluNum, myCluHead.parCluNum, myCluLink, True)
+                drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.nCluHeadFAT32 += 1
+                ReDim Preserve drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.clusHeadFAT32(drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.nCluHeadFAT32 - 1)
+                drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.clusHeadFAT32(drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.nCluHeadFAT32 - 1) = myCluHead
+            ElseIf pageType = CluPageTypeFAT32.LinkPage Then
+                myCluLink = CreateClusterLinkPageFAT32(buffer, pos)
+                myCluLink.sectorsNum = sector
+                myCluLink.linkFixStatus = CluFixStatusFAT32.unFix
+                ' A first record begun in the previous cluster is decoded with the part of its
+                ' long name found here; FixFolderFileMoreCluster completes it.
+                GetClusterRecordsFAT32(buffer, pos, nEntries, flag, myCluLink)
+                drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.nCluLinkFAT32 += 1
+                ReDim Preserve drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.clusLinkFAT32(drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.nCluLinkFAT32 - 1)
+                drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.clusLinkFAT32(drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.nCluLinkFAT32 - 1) = myCluLink
+            End If
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modFAT32<ParseOneClusterFAT32>: " & ex.ToString & vbNewLine
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Decodes the complete records among nEntries 32-byte entries from pos into the lost and
+    ''' deleted lists of cluLink. A record is the run of long-name entries (0F) before a short
+    ''' entry: the long name is kept when the run's checksum fits the short name (or the entry is
+    ''' deleted, E5, its first byte lost), else the 8.3 name is used; the 10 bit marks a folder.
+    ''' "." and "..", volume labels and entries whose times do not decode are passed over, and so
+    ''' is a long-name run cut off by the end. A first byte of 0 ends the listing. flag False
+    ''' leaves the deleted entries out.
+    ''' </summary>
+    Private Sub GetClusterRecordsFAT32(ByRef a() As Byte, ByVal pos As Integer, ByVal nEntries As Integer, ByVal flag As Boolean, ByRef cluLink As CluLinkFAT32)
+        Dim i, p, nLong, posLong As Integer
+        Dim bDel As Boolean
+        Dim fNameShort, fNameExtension, fNameLong As String
+        Dim myRecDir As REC_DIR_FAT32
+        Dim myRecFile As REC_FILE_FAT32
+        Try
+            nLong = 0
+            For i = 0 To nEntries - 1
+                p = pos + i * 32
+                If a(p) = 0 Then Exit For
+                If a(p + 11) = &HF Then
+                    If nLong = 0 Then posLong = p
+                    nLong += 1
+                    Continue For
+                End If
+                bDel = (a(p) = &HE5)
+                ' Attribute bit 8 is set in volume labels and in the CF entries passed over by
+                ' GetClusterLastRecordFAT32.
+                If a(p) <> &H2E AndAlso (a(p + 11) And &H8) = 0 AndAlso (flag Or Not bDel) AndAlso IsValidDateTimeFAT32(a, pos, i) Then
+                    fNameShort = GetFileNameShortFAT32(a, p, 0)
+                    fNameExtension = GetFileNameExtensionFAT32(a, p, 8)
+                    fNameLong = ""
+                    If nLong > 0 AndAlso (bDel OrElse ChkSumFAT32(System.Text.Encoding.ASCII.GetString(a, p, 11)) = a(posLong + 13)) Then
+                        fNameLong = GetFileNameLongFAT32(a, posLong, nLong)
+                    End If
+                    If fNameLong.Length = 0 Then
+                        If fNameExtension.Length = 0 Then fNameLong = fNameShort Else fNameLong = fNameShort & "." & fNameExtension
+                    End If
+                    If fNameShort.Length <> 0 Then
+                        If (a(p + 11) And &H10) = &H10 Then
+                            myRecDir = New REC_DIR_FAT32
+                            myRecDir.startCluNum = 65536L * (a(p + 20) + 256 * a(p + 21)) + a(p + 26) + 256 * a(p + 27)
+                            myRecDir.fNameShort = fNameShort
+                            myRecDir.fNameExtension = fNameExtension
+                            myRecDir.fNameLong = fNameLong
+                            myRecDir.fCreatedTime = GetFileCreatedTimeFAT32(a, p, 13)
+                            myRecDir.fVisitedTime = GetFileVisitedTimeFAT32(a, p, 18)
+                            myRecDir.fModifiedTime = GetFileModifiedTimeFAT32(a, p, 22)
+                            If bDel Then
+                                cluLink.nDelDir += 1
+                                ReDim Preserve cluLink.delDir(cluLink.nDelDir - 1)
+                                cluLink.delDir(cluLink.nDelDir - 1) = myRecDir
+                            Else
+                                cluLink.nLostDir += 1
+                                ReDim Preserve cluLink.lostDir(cluLink.nLostDir - 1)
+                                cluLink.lostDir(cluLink.nLostDir - 1) = myRecDir
+                            End If
+                        Else
+                            myRecFile = New REC_FILE_FAT32
+                            myRecFile.startCluNum = 65536L * (a(p + 20) + 256 * a(p + 21)) + a(p + 26) + 256 * a(p + 27)
+                            myRecFile.fNameShort = fNameShort
+                            myRecFile.fNameExtension = fNameExtension
+                            myRecFile.fNameLong = fNameLong
+                            myRecFile.fCreatedTime = GetFileCreatedTimeFAT32(a, p, 13)
+                            myRecFile.fVisitedTime = GetFileVisitedTimeFAT32(a, p, 18)
+                            myRecFile.fModifiedTime = GetFileModifiedTimeFAT32(a, p, 22)
+                            ' Size: four little-endian bytes at 28.
+                            myRecFile.fSize = CLng(a(p + 28)) + CLng(a(p + 29)) * 256 + CLng(a(p + 30)) * 65536 + CLng(a(p + 31)) * 16777216
+                            If bDel Then
+                                cluLink.nDelFile += 1
+                                ReDim Preserve cluLink.delFile(cluLink.nDelFile - 1)
+                                cluLink.delFile(cluLink.nDelFile - 1) = myRecFile
+                            Else
+                                cluLink.nLostFile += 1
+                                ReDim Preserve cluLink.lostFile(cluLink.nLostFile - 1)
+                                cluLink.lostFile(cluLink.nLostFile - 1) = myRecFile
+                            End If
+                        End If
+                    End If
+                End If
+                nLong = 0
+            Next
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modFAT32<GetClusterRecordsFAT32>: " & ex.ToString & vbNewLine
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Adds the records of cluLink, with parCluNum as their parent, to the lost and the deleted
+    ''' group of the folder parCluNum in partition pPart (1-based). bNewGroup True, or no group for
+    ''' that folder yet, appends a new pair of groups, so lostDir(k) and delDir(k) always belong to
+    ''' one folder. Returns k.
+    ''' </summary>
+    Private Function AddFolderFileGroupFAT32(ByVal pPart As Integer, ByVal parCluNum As Long, ByVal headStartCluNum As Long, ByRef cluLink As CluLinkFAT32, ByVal bNewGroup As Boolean) As Integer
+        Dim k, i As Integer
+        k = 0
+        Try
+            k = drvFul.PartDirFileFAT32(pPart - 1).nLostDir
+            If Not bNewGroup Then
+                For i = 0 To drvFul.PartDirFileFAT32(pPart - 1).nLostDir - 1
+                    If drvFul.PartDirFileFAT32(pPart - 1).lostDir(i).parCluNum = parCluNum Then
+                        k = i
+                        Exit For
+                    End If
+                Next
+            End If
+            If k = drvFul.PartDirFileFAT32(pPart - 1).nLostDir Then
+                drvFul.PartDirFileFAT32(pPart - 1).nLostDir += 1
+                ReDim Preserve drvFul.PartDirFileFAT32(pPart - 1).lostDir(k)
+                drvFul.PartDirFileFAT32(pPart - 1).lostDir(k).parCluNum = parCluNum
+                drvFul.PartDirFileFAT32(pPart - 1).lostDir(k).headStartCluNum = headStartCluNum
+                drvFul.PartDirFileFAT32(pPart - 1).nDelDir += 1
+                ReDim Preserve drvFul.PartDirFileFAT32(pPart - 1).delDir(k)
+                drvFul.PartDirFileFAT32(pPart - 1).delDir(k).parCluNum = parCluNum
+                drvFul.PartDirFileFAT32(pPart - 1).delDir(k).headStartCluNum = headStartCluNum
+            End If
+            For i = 0 To cluLink.nLostDir - 1
+                cluLink.lostDir(i).parCluNum = parCluNum
+                drvFul.PartDirFileFAT32(pPart - 1).lostDir(k).nLostRecDir += 1
+                ReDim Preserve drvFul.PartDirFileFAT32(pPart - 1).lostDir(k).lostRecDir(drvFul.PartDirFileFAT32(pPart - 1).lostDir(k).nLostRecDir - 1)
+                drvFul.PartDirFileFAT32(pPart - 1).lostDir(k).lostRecDir(drvFul.PartDirFileFAT32(pPart - 1).lostDir(k).nLostRecDir - 1) = cluLink.lostDir(i)
+            Next
+            For i = 0 To cluLink.nLostFile - 1
+                cluLink.lostFile(i).parCluNum = parCluNum
+                drvFul.PartDirFileFAT32(pPart - 1).lostDir(k).nLostRecFile += 1
+                ReDim Preserve drvFul.PartDirFileFAT32(pPart - 1).lostDir(k).lostRecFile(drvFul.PartDirFileFAT32(pPart - 1).lostDir(k).nLostRecFile - 1)
+                drvFul.PartDirFileFAT32(pPart - 1).lostDir(k).lostRecFile(drvFul.PartDirFileFAT32(pPart - 1).lostDir(k).nLostRecFile - 1) = cluLink.lostFile(i)
+            Next
+            For i = 0 To cluLink.nDelDir - 1
+                cluLink.delDir(i).parCluNum = parCluNum
+                drvFul.PartDirFileFAT32(pPart - 1).delDir(k).nDelRecDir += 1
+                ReDim Preserve drvFul.PartDirFileFAT32(pPart - 1).delDir(k).delRecDir(drvFul.PartDirFileFAT32(pPart - 1).delDir(k).nDelRecDir - 1)
+                drvFul.PartDirFileFAT32(pPart - 1).delDir(k).delRecDir(drvFul.PartDirFileFAT32(pPart - 1).delDir(k).nDelRecDir - 1) = cluLink.delDir(i)
+            Next
+            For i = 0 To cluLink.nDelFile - 1
+                cluLink.delFile(i).parCluNum = parCluNum
+                drvFul.PartDirFileFAT32(pPart - 1).delDir(k).nDelRecFile += 1
+                ReDim Preserve drvFul.PartDirFileFAT32(pPart - 1).delDir(k).delRecFile(drvFul.PartDirFileFAT32(pPart - 1).delDir(k).nDelRecFile - 1)
+                drvFul.PartDirFileFAT32(pPart - 1).delDir(k).delRecFile(drvFul.PartDirFileFAT32(pPart - 1).delDir(k).nDelRecFile - 1) = cluLink.delFile(i)
+            Next
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modFAT32<AddFolderFileGroupFAT32>: " & ex.ToString & vbNewLine
+        End Try
+        Return k
+    End Function
     Public Sub ScanFAT32PartialPartition()
         Dim myClusterNum As Long = drvFul.TABLE(0).sectorNumRootFolderFAT32
         Dim myRootCluster As Long = drvFul.DBR(0).clusterNumRootFolderFAT32
@@ -216,6 +407,49 @@ Partial Module modFAT32
             Loop Until I = drvFul.PartDirFileFAT32(0).nLostDir
         Catch ex As Exception
             ErrInfo = ErrInfo & "modFAT32<ScanFAT32PartialPartition>:" & ex.ToString & vbNewLine
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Reads one folder of the current partition: its first cluster at startSector, then the
+    ''' clusters of its chain at nextClusterSectors (GetNextClusterSectorNumber; Nothing for a
+    ''' one-cluster folder) up to the first that is not a directory page, since a deleted folder's
+    ''' chain is free in the table. Appends one lost and one deleted group for it, so the caller
+    ''' finds them last: parCluNum is the folder's cluster, ROOT_RECORD_NUM_FAT32 for the root.
+    ''' flag False leaves the deleted entries out.
+    ''' </summary>
+    Public Sub ParseClusterFAT32(ByVal startSector As Long, ByVal nextClusterSectors() As Long, ByVal flag As Boolean)
+        Dim cluBytes, nClu As Integer
+        Dim cluBuf() As Byte
+        Dim dirBuf() As Byte = Nothing
+        Dim mySector, myCluNum, myParCluNum As Long
+        Dim myCluLink As New CluLinkFAT32
+        Try
+            cluBytes = drvFul.DBR(pPartFul - 1).sectorsPerCluster * drvFul.bytesPerSector
+            ReDim cluBuf(cluBytes - 1)
+            nClu = 0
+            Do
+                If nClu = 0 Then mySector = startSector Else mySector = nextClusterSectors(nClu - 1)
+                If Not FxSetFilePointer(hDisk, mySector * drvFul.bytesPerSector, FILE_BEGIN) Then
+                    ErrInfo = ErrInfo & "modFAT32<ParseClusterFAT32>: Some errors have been occured while setting file pointer" & vbNewLine
+                    Exit Do
+                End If
+                If ReadFile(hDisk, cluBuf, cluBytes, 0, 0) = 0 Then
+                    ErrInfo = ErrInfo & "modFAT32<ParseClusterFAT32>: Some errors have been occured while reading sector data" & vbNewLine
+                    Exit Do
+                End If
+                If nClu > 0 AndAlso CheckFolderFileRecordFAT32(cluBuf, mySector, 0) <> CluPageTypeFAT32.LinkPage Then Exit Do
+                nClu += 1
+                ReDim Preserve dirBuf(nClu * cluBytes - 1)
+                Array.Copy(cluBuf, 0, dirBuf, (nClu - 1) * cluBytes, cluBytes)
+            Loop While nextClusterSectors IsNot Nothing AndAlso nClu <= nextClusterSectors.Length
+            ' The records of all clusters are decoded as one listing, so a record split across a
+            ' cluster boundary is read whole.
+            If nClu > 0 Then GetClusterRecordsFAT32(dirBuf, 0, nClu * cluBytes \ 32, flag, myCluLink)
+            myCluNum = (startSector - drvFul.TABLE(pPartFul - 1).sectorNumRootFolderFAT32) \ drvFul.DBR(pPartFul - 1).sectorsPerCluster + drvFul.DBR(pPartFul - 1).clusterNumRootFolderFAT32
+            If startSector = drvFul.TABLE(pPartFul - 1).sectorNumRootFolderFAT32 Then myParCluNum = ROOT_RECORD_NUM_FAT32 Else myParCluNum = myCluNum
+            AddFolderFileGroupFAT32(pPartFul, myParCluNum, myCluNum, myCluLink, True)
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modFAT32<ParseClusterFAT32>: " & ex.ToString & vbNewLine
         End Try
     End Sub
     Private Function GetFileNameLongFAT32(ByRef Data() As Byte, ByVal pos As Integer, ByVal lenLongfNameRec As Integer) As String

@@ -12,21 +12,21 @@ Partial Module modFAT32
         Dim J As Integer
 
         Dim bBuf() As Byte
-        ReDim bBuf(drvFast(pDrvFast - 1).DBR(0).BytesPerSector - 1)
+        ReDim bBuf(drvFast(pDrvFast - 1).DBR(pPartFast - 1).BytesPerSector - 1)
 
         Try
             Dim iStartSector As Long
             ' First sector of the cluster. For example, root folder sector 8192, root cluster 2, 8
             ' sectors per cluster and cluster 10 give 8192 + 8 * 8 = 8256; the byte position is
             ' that sector times BytesPerSector.
-            iStartSector = (drvFast(pDrvFast - 1).TABLE(0).sectorNumRootFolderFAT32 + _
-              (CluNum - drvFast(pDrvFast - 1).DBR(0).clusterNumRootFolderFAT32) * drvFast(pDrvFast - 1).DBR(0).sectorsPerCluster)
+            iStartSector = (drvFast(pDrvFast - 1).TABLE(pPartFast - 1).sectorNumRootFolderFAT32 + _
+              (CluNum - drvFast(pDrvFast - 1).DBR(pPartFast - 1).clusterNumRootFolderFAT32) * drvFast(pDrvFast - 1).DBR(pPartFast - 1).sectorsPerCluster)
 
-            If Not FxSetFilePointer(hDisk, iStartSector * drvFast(pDrvFast - 1).DBR(0).BytesPerSector, FILE_BEGIN) Then
+            If Not FxSetFilePointer(hDisk, iStartSector * drvFast(pDrvFast - 1).DBR(pPartFast - 1).BytesPerSector, FILE_BEGIN) Then
                 ErrInfo = ErrInfo + "modFAT32<CheckClusterValid>: Some errors have been occured while setting file pointer" & vbCrLf
                 Exit Function
             End If
-            If ReadFile(hDisk, bBuf, drvFast(pDrvFast - 1).DBR(0).BytesPerSector, 0, 0) = 0 Then
+            If ReadFile(hDisk, bBuf, drvFast(pDrvFast - 1).DBR(pPartFast - 1).BytesPerSector, 0, 0) = 0 Then
                 ErrInfo = ErrInfo + "modFAT32<CheckClusterValid>: Some errors have been occured while reading sector data" & vbCrLf
                 Exit Function
             End If
@@ -47,7 +47,7 @@ Partial Module modFAT32
             ' One sector holds BytesPerSector \ 32 entries, 16 for 512-byte sectors. Byte 11 of
             ' each entry is the attribute, and every accepting branch needs the entry's first byte
             ' to be non-zero.
-            For I = 0 To drvFast(pDrvFast - 1).DBR(0).BytesPerSector \ 32 - 1
+            For I = 0 To drvFast(pDrvFast - 1).DBR(pPartFast - 1).BytesPerSector \ 32 - 1
                 ' Check whether a valid folder/file.
                 If (bBuf(11 + I * 32) = 8) And (bBuf(12 + I * 32) = 0) And (bBuf(I * 32) <> 0) Then ' normal
                     ' Attribute 8 is the volume label. One is allowed per sector; a second one
@@ -90,7 +90,7 @@ Partial Module modFAT32
                     ' starts at I, so this entry and every later one must have its first four
                     ' bytes zero, or the cluster is rejected. Attribute 0 in entry 0 falls to the
                     ' final Else instead.
-                    For J = I To drvFast(pDrvFast - 1).DBR(0).BytesPerSector \ 32 - 1
+                    For J = I To drvFast(pDrvFast - 1).DBR(pPartFast - 1).BytesPerSector \ 32 - 1
                         If Not ((bBuf(J * 32) = 0) And (bBuf(J * 32 + 1) = 0) _
                         And (bBuf(J * 32 + 2) = 0) And (bBuf(J * 32 + 3) = 0)) Then Exit Function
                     Next
@@ -103,6 +103,69 @@ Partial Module modFAT32
             CheckClusterValid = True
         Catch ex As Exception
             ErrInfo = ErrInfo + "modFAT32<CheckClusterValid>: " & ex.ToString & vbCrLf
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The in-buffer twin of CheckClusterValid, for the sector at buffer(pos) of a scan: HeadPage
+    ''' when it starts with "." and "..", LinkPage when every entry of the sector passes the same
+    ''' tests, InvalidLinkPage otherwise. Before it answers a directory page it makes a FAT32
+    ''' partition current through ExtractFAT32, so that pPartFul points at it.
+    ''' </summary>
+    Public Function CheckFolderFileRecordFAT32(ByRef buffer() As Byte, ByVal sector As Long, ByVal pos As Integer) As CluPageTypeFAT32
+        Dim I As Integer
+        Dim J As Integer
+        Dim bParentCluFound As Boolean
+
+        CheckFolderFileRecordFAT32 = CluPageTypeFAT32.InvalidLinkPage
+        Try
+            If (buffer(pos) = 46) And (buffer(pos + 1) = 32) And (buffer(pos + 2) = 32) And (buffer(pos + 3) = 32) And _
+                (buffer(pos + 4) = 32) And (buffer(pos + 32) = 46) And (buffer(pos + 33) = 46) And _
+                (buffer(pos + 34) = 32) And (buffer(pos + 35) = 32) And (buffer(pos + 36) = 32) Then
+                ExtractFAT32(sector)
+                Return CluPageTypeFAT32.HeadPage
+            End If
+
+            bParentCluFound = False
+            For I = 0 To drvFul.bytesPerSector \ 32 - 1
+                If (buffer(pos + 11 + I * 32) = 8) And (buffer(pos + 12 + I * 32) = 0) And (buffer(pos + I * 32) <> 0) Then ' volume label
+                    If Not bParentCluFound Then
+                        bParentCluFound = True
+                    Else
+                        Exit Function
+                    End If
+                ElseIf (buffer(pos + 11 + I * 32) = 207) And (buffer(pos + 12 + I * 32) = 0) And (buffer(pos + I * 32) <> 0) Then
+                ElseIf (buffer(pos + 11 + I * 32) = 15) And (buffer(pos + 12 + I * 32) = 0) And (buffer(pos + I * 32) <> 0) Then ' long name
+                ElseIf ((buffer(pos + 11 + I * 32) = 16) Or (buffer(pos + 11 + I * 32) = 20) Or _
+                (buffer(pos + 11 + I * 32) = 21) Or (buffer(pos + 11 + I * 32) = 22) Or _
+                (buffer(pos + 11 + I * 32) = 48)) _
+                And ((buffer(pos + 12 + I * 32) = 0) Or (buffer(pos + 12 + I * 32) = 8) Or _
+                (buffer(pos + 12 + I * 32) = 64)) _
+                And (buffer(pos + I * 32) <> 0) Then ' folder
+                    If Not IsValidDateTimeFAT32(buffer, pos, I) Then Exit Function
+                ElseIf ((buffer(pos + 11 + I * 32) = 32) Or (buffer(pos + 11 + I * 32) = 33) Or _
+                (buffer(pos + 11 + I * 32) = 34) Or (buffer(pos + 11 + I * 32) = 38) Or _
+                (buffer(pos + 11 + I * 32) = 39)) _
+                And ((buffer(pos + 12 + I * 32) = 0) Or (buffer(pos + 12 + I * 32) = 8) Or _
+                (buffer(pos + 12 + I * 32) = 16) Or (buffer(pos + 12 + I * 32) = 24) Or _
+                (buffer(pos + 12 + I * 32) = 64)) _
+                And (buffer(pos + I * 32) <> 0) Then ' normal file
+                    If Not IsValidDateTimeFAT32(buffer, pos, I) Then Exit Function
+                ElseIf (buffer(pos + 11 + I * 32) = 0) And (buffer(pos + 12 + I * 32) = 0) And (I <> 0) Then
+                    ' The end of the listing: the rest of the sector must be empty.
+                    For J = I To drvFul.bytesPerSector \ 32 - 1
+                        If Not ((buffer(pos + J * 32) = 0) And (buffer(pos + J * 32 + 1) = 0) _
+                        And (buffer(pos + J * 32 + 2) = 0) And (buffer(pos + J * 32 + 3) = 0)) Then Exit Function
+                    Next
+                    Exit For
+                Else
+                    Exit Function
+                End If
+            Next
+            ExtractFAT32(sector)
+            CheckFolderFileRecordFAT32 = CluPageTypeFAT32.LinkPage
+        Catch ex As Exception
+            ErrInfo = ErrInfo + "modFAT32<CheckFolderFileRecordFAT32>: " & ex.ToString & vbCrLf
         End Try
     End Function
 
@@ -188,6 +251,134 @@ Partial Module modFAT32
         End Try
     End Function
 
+    ''' <summary>
+    ''' Joins each link page of partition pPart (1-based) to the folder it continues: the root or
+    ''' a head page's folder when the FAT chain from its first cluster reaches the page, else the
+    ''' folder of the page just before it on the disk when a record is split across the boundary
+    ''' (that page ends in part of a long name, this one starts with the rest and the checksums
+    ''' agree). The split record gets its whole long name, the page's records go into the folder's
+    ''' lost and deleted groups and the page is marked fixed. A page matched neither way still
+    ''' becomes a group, its own cluster as parCluNum, whose parent the tree will not find.
+    ''' </summary>
+    Public Sub FixFolderFileMoreCluster(ByVal pPart As Integer)
+        Dim I As Integer
+        Dim J As Integer
+        Dim K As Integer
+        Dim nLink As Integer
+        Dim ownerCluNum() As Long
+        Dim prevSector() As Long
+        Dim bJoined() As Boolean
+        Dim chainSectors() As Long
+        Dim lastSector As Long
+        Dim myCluBottom As CluBottomFAT32
+        Try
+            nLink = drvFul.PartDirFileFAT32(pPart - 1).recDirFile.nCluLinkFAT32
+            If nLink = 0 Then Exit Sub
+            ReDim ownerCluNum(nLink - 1)
+            ReDim prevSector(nLink - 1)
+            ReDim bJoined(nLink - 1)
+            ' By chain. The root's first cluster is a link page itself; a head page's chain goes on
+            ' from the head. K = -1 stands for the root.
+            For K = -1 To drvFul.PartDirFileFAT32(pPart - 1).recDirFile.nCluHeadFAT32 - 1
+                If K = -1 Then
+                    lastSector = -1
+                    chainSectors = GetNextClusterSectorNumber(pPart, drvFul.DBR(pPart - 1).clusterNumRootFolderFAT32)
+                    If chainSectors Is Nothing Then ReDim chainSectors(-1)
+                    ReDim Preserve chainSectors(chainSectors.Length)
+                    Array.Copy(chainSectors, 0, chainSectors, 1, chainSectors.Length - 1)
+                    chainSectors(0) = drvFul.TABLE(pPart - 1).sectorNumRootFolderFAT32
+                Else
+                    lastSector = drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusHeadFAT32(K).sectorsNum
+                    chainSectors = GetNextClusterSectorNumber(pPart, drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusHeadFAT32(K).parCluNum)
+                    If chainSectors Is Nothing Then ReDim chainSectors(-1)
+                End If
+                For J = 0 To chainSectors.Length - 1
+                    For I = 0 To nLink - 1
+                        If Not bJoined(I) AndAlso drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusLinkFAT32(I).sectorsNum = chainSectors(J) Then
+                            bJoined(I) = True
+                            prevSector(I) = lastSector
+                            If K = -1 Then
+                                ownerCluNum(I) = ROOT_RECORD_NUM_FAT32
+                            Else
+                                ownerCluNum(I) = drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusHeadFAT32(K).parCluNum
+                            End If
+                            Exit For
+                        End If
+                    Next
+                    lastSector = chainSectors(J)
+                Next
+            Next
+            ' By the split record, page after page in disk order, so that the page before is
+            ' settled first; an unmatched page becomes the folder of its own cluster.
+            For I = 0 To nLink - 1
+                If Not bJoined(I) Then
+                    prevSector(I) = drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusLinkFAT32(I).sectorsNum - drvFul.DBR(pPart - 1).sectorsPerCluster
+                    For K = 0 To drvFul.PartDirFileFAT32(pPart - 1).recDirFile.nCluHeadFAT32 - 1
+                        If drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusHeadFAT32(K).sectorsNum = prevSector(I) AndAlso _
+                            SplitRecordFitsFAT32(drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusHeadFAT32(K).cluBottom, drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusLinkFAT32(I).cluTop) Then
+                            ownerCluNum(I) = drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusHeadFAT32(K).parCluNum
+                            bJoined(I) = True
+                        End If
+                    Next
+                    For J = 0 To nLink - 1
+                        If Not bJoined(I) AndAlso J <> I AndAlso (J < I OrElse bJoined(J)) AndAlso drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusLinkFAT32(J).sectorsNum = prevSector(I) AndAlso _
+                            SplitRecordFitsFAT32(drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusLinkFAT32(J).cluBottom, drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusLinkFAT32(I).cluTop) Then
+                            ownerCluNum(I) = ownerCluNum(J)
+                            bJoined(I) = True
+                        End If
+                    Next
+                    If Not bJoined(I) Then
+                        prevSector(I) = -1
+                        ownerCluNum(I) = (drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusLinkFAT32(I).sectorsNum - drvFul.TABLE(pPart - 1).sectorNumRootFolderFAT32) \ drvFul.DBR(pPart - 1).sectorsPerCluster + drvFul.DBR(pPart - 1).clusterNumRootFolderFAT32
+                    End If
+                End If
+            Next
+            For I = 0 To nLink - 1
+                ' The split record is the page's first: its name begins here (fNameLongLeft, empty
+                ' when only the short entry is here) and ends in the page before.
+                If prevSector(I) <> -1 Then
+                    myCluBottom = New CluBottomFAT32
+                    For K = 0 To drvFul.PartDirFileFAT32(pPart - 1).recDirFile.nCluHeadFAT32 - 1
+                        If drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusHeadFAT32(K).sectorsNum = prevSector(I) Then myCluBottom = drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusHeadFAT32(K).cluBottom
+                    Next
+                    For J = 0 To nLink - 1
+                        If drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusLinkFAT32(J).sectorsNum = prevSector(I) Then myCluBottom = drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusLinkFAT32(J).cluBottom
+                    Next
+                    With drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusLinkFAT32(I)
+                        If SplitRecordFitsFAT32(myCluBottom, .cluTop) Then
+                            Select Case .firstCluRecType
+                                Case CluTypeFAT32.LostDir : If .nLostDir > 0 Then .lostDir(0).fNameLong = .cluTop.fNameLongLeft & myCluBottom.fNameLong
+                                Case CluTypeFAT32.DelDir : If .nDelDir > 0 Then .delDir(0).fNameLong = .cluTop.fNameLongLeft & myCluBottom.fNameLong
+                                Case CluTypeFAT32.LostFile : If .nLostFile > 0 Then .lostFile(0).fNameLong = .cluTop.fNameLongLeft & myCluBottom.fNameLong
+                                Case CluTypeFAT32.DelFile : If .nDelFile > 0 Then .delFile(0).fNameLong = .cluTop.fNameLongLeft & myCluBottom.fNameLong
+                            End Select
+                        End If
+                    End With
+                End If
+                If ownerCluNum(I) = ROOT_RECORD_NUM_FAT32 Then
+                    AddFolderFileGroupFAT32(pPart, ownerCluNum(I), drvFul.DBR(pPart - 1).clusterNumRootFolderFAT32, drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusLinkFAT32(I), False)
+                Else
+                    AddFolderFileGroupFAT32(pPart, ownerCluNum(I), ownerCluNum(I), drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusLinkFAT32(I), False)
+                End If
+                If bJoined(I) Then drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusLinkFAT32(I).linkFixStatus = CluFixStatusFAT32.Fixed
+            Next
+        Catch ex As Exception
+            ErrInfo = ErrInfo + "modFAT32<FixFolderFileMoreCluster>: " & ex.ToString & vbCrLf
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Whether a record is split between a page ending in cluBottom and the next starting with
+    ''' cluTop: the last record lacks its short entry (and maybe some long-name parts), the first
+    ''' is the rest of one, and where both hold long-name parts their checksums agree.
+    ''' </summary>
+    Private Function SplitRecordFitsFAT32(ByVal cluBottom As CluBottomFAT32, ByVal cluTop As CluTopFAT32) As Boolean
+        If cluBottom.lastRecordType <> CluLastRecTypeFAT32.CluLastRecSpan And cluBottom.lastRecordType <> CluLastRecTypeFAT32.CluLastRecOnlyLong And _
+            cluBottom.lastRecordType <> CluLastRecTypeFAT32.CluLastRecDel Then Return False
+        If cluTop.firstRecordType <> CluFirstRecTypeFAT32.CluFirstRecSpan And cluTop.firstRecordType <> CluFirstRecTypeFAT32.CluFirstRecDelSpan And _
+            cluTop.firstRecordType <> CluFirstRecTypeFAT32.CluFirstRecOnlyShort Then Return False
+        Return cluTop.lenLink < 2 OrElse cluTop.chkSum = cluBottom.chkSum
+    End Function
     ' Matches deleted folders whose high cluster word is zero to a parent cluster,
     ' then matches the deleted files to their clusters.
     Private Sub FixHighClusterNumberZero(ByVal pPart As Integer)
@@ -288,9 +479,9 @@ Partial Module modFAT32
                         ' Files with a known extension are matched by their file header, the rest
                         ' by size.
                         If fileHeadID <> FILEHEAD_ID_FAT32.H_ELSE Then
-                            FileHeadMatchFAT32(fileHeadID, drvFul.PartDirFileFAT32(pPart - 1).delDir(I).delRecFile(J), drvFul.PartDirFileFAT32(pPart - 1).lostDir(I).headStartCluNum)
+                            FileHeadMatchFAT32(fileHeadID, drvFul.PartDirFileFAT32(pPart - 1).delDir(I).delRecFile(J), drvFul.PartDirFileFAT32(pPart - 1).delDir(I).headStartCluNum)
                         Else
-                            FileSizeMatchWithoutHeadFAT32(drvFul.PartDirFileFAT32(pPart - 1).delDir(I).delRecFile(J), drvFul.PartDirFileFAT32(pPart - 1).lostDir(I).headStartCluNum)
+                            FileSizeMatchWithoutHeadFAT32(drvFul.PartDirFileFAT32(pPart - 1).delDir(I).delRecFile(J), drvFul.PartDirFileFAT32(pPart - 1).delDir(I).headStartCluNum)
                         End If
                     End If
                 Next

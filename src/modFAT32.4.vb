@@ -122,6 +122,85 @@ Partial Module modFAT32
         End Try
     End Sub
     ''' <summary>
+    ''' Places a lost folder's records whose parent folder was not found under the node that
+    ''' GetScatterNodeFAT32 gives for that parent, as GetLostFolderFileUnderLostNodeFAT32 does
+    ''' under a found one.
+    ''' </summary>
+    Public Sub GetLostFolderFileUnderScatterNodeFAT32(ByRef foldersFAT32 As LOST_DIR_FAT32, ByVal scatter As SCATTER_NUM, ByVal pPart As Integer)
+        Try
+            GetLostFolderFileUnderLostNodeFAT32(foldersFAT32, GetScatterNodeFAT32(foldersFAT32.parCluNum, scatter, False, pPart), pPart)
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modFAT32<GetLostFolderFileUnderScatterNodeFAT32>: " & ex.ToString & vbNewLine
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Same for a deleted folder's records, as GetDelFolderFileUnderDelNodeFAT32 does.
+    ''' </summary>
+    Public Sub GetDelFolderFileUnderScatterNodeFAT32(ByRef foldersFAT32 As DEL_DIR_FAT32, ByVal scatter As SCATTER_NUM, ByVal pPart As Integer)
+        Try
+            GetDelFolderFileUnderDelNodeFAT32(foldersFAT32, GetScatterNodeFAT32(foldersFAT32.parCluNum, scatter, True, pPart), pPart)
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modFAT32<GetDelFolderFileUnderScatterNodeFAT32>: " & ex.ToString & vbNewLine
+        End Try
+    End Sub
+    ''' <summary>
+    ''' The placeholder folder standing in for parent folder parCluNum of a deleted (bDel) or lost
+    ''' group: the one registered for it in scaRecDelDirFAT32 or scaRecLostDirFAT32, else a new
+    ''' one under the partition's deleted or lost node, keyed "DF" or "LF" and nRecKey, and
+    ''' registered, so that later groups with the same parent share it. With FullScatter it takes
+    ''' the name and time of a live folder with that cluster (a deleted group's parent was only
+    ''' looked for among deleted folders); else it is named lanNTFS(7) or lanNTFS(5) and the
+    ''' cluster.
+    ''' </summary>
+    Private Function GetScatterNodeFAT32(ByVal parCluNum As Long, ByVal scatter As SCATTER_NUM, ByVal bDel As Boolean, ByVal pPart As Integer) As dynNode
+        Dim cNdScatter As dynNode = Nothing
+        Dim i, j As Integer
+        Try
+            If bDel Then
+                For i = 0 To drvFul.PartDirFileFAT32(pPart - 1).recDirFile.nScaRecDelDirFAT32 - 1
+                    If drvFul.PartDirFileFAT32(pPart - 1).recDirFile.scaRecDelDirFAT32(i).startCluNum = parCluNum Then Return drvFul.PartDirFileFAT32(pPart - 1).recDirFile.scaRecDelDirFAT32(i).cNdMy
+                Next
+                cNdScatter = drvFul.PartDirFileFAT32(pPart - 1).cNdDeleted.nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, "DF" & myPathType.nRecKey, lanNTFS(7) & " " & parCluNum)
+                cNdScatter.imgIndex = ImageIndex.DeletedFolder
+            Else
+                For i = 0 To drvFul.PartDirFileFAT32(pPart - 1).recDirFile.nScaRecLostDirFAT32 - 1
+                    If drvFul.PartDirFileFAT32(pPart - 1).recDirFile.scaRecLostDirFAT32(i).startCluNum = parCluNum Then Return drvFul.PartDirFileFAT32(pPart - 1).recDirFile.scaRecLostDirFAT32(i).cNdMy
+                Next
+                cNdScatter = drvFul.PartDirFileFAT32(pPart - 1).cNdLost.nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, "LF" & myPathType.nRecKey, lanNTFS(5) & " " & parCluNum)
+                cNdScatter.imgIndex = ImageIndex.Folder
+            End If
+            cNdScatter.dirMark = True
+            cNdScatter.chkBoxChecked = True
+            cNdScatter.mTime = "N/A"
+            cNdScatter.startCluNumFAT32 = parCluNum
+            myPathType.nRecKey = myPathType.nRecKey + 1
+            If scatter = SCATTER_NUM.FullScatter Then
+                For i = 0 To drvFul.PartDirFileFAT32(pPart - 1).nLostDir - 1
+                    For j = 0 To drvFul.PartDirFileFAT32(pPart - 1).lostDir(i).nLostRecDir - 1
+                        If drvFul.PartDirFileFAT32(pPart - 1).lostDir(i).lostRecDir(j).startCluNum = parCluNum Then
+                            cNdScatter.text = drvFul.PartDirFileFAT32(pPart - 1).lostDir(i).lostRecDir(j).fNameLong
+                            cNdScatter.mTime = drvFul.PartDirFileFAT32(pPart - 1).lostDir(i).lostRecDir(j).fModifiedTime
+                        End If
+                    Next
+                Next
+            End If
+            If bDel Then
+                drvFul.PartDirFileFAT32(pPart - 1).recDirFile.nScaRecDelDirFAT32 += 1
+                ReDim Preserve drvFul.PartDirFileFAT32(pPart - 1).recDirFile.scaRecDelDirFAT32(drvFul.PartDirFileFAT32(pPart - 1).recDirFile.nScaRecDelDirFAT32 - 1)
+                drvFul.PartDirFileFAT32(pPart - 1).recDirFile.scaRecDelDirFAT32(drvFul.PartDirFileFAT32(pPart - 1).recDirFile.nScaRecDelDirFAT32 - 1).startCluNum = parCluNum
+                drvFul.PartDirFileFAT32(pPart - 1).recDirFile.scaRecDelDirFAT32(drvFul.PartDirFileFAT32(pPart - 1).recDirFile.nScaRecDelDirFAT32 - 1).cNdMy = cNdScatter
+            Else
+                drvFul.PartDirFileFAT32(pPart - 1).recDirFile.nScaRecLostDirFAT32 += 1
+                ReDim Preserve drvFul.PartDirFileFAT32(pPart - 1).recDirFile.scaRecLostDirFAT32(drvFul.PartDirFileFAT32(pPart - 1).recDirFile.nScaRecLostDirFAT32 - 1)
+                drvFul.PartDirFileFAT32(pPart - 1).recDirFile.scaRecLostDirFAT32(drvFul.PartDirFileFAT32(pPart - 1).recDirFile.nScaRecLostDirFAT32 - 1).startCluNum = parCluNum
+                drvFul.PartDirFileFAT32(pPart - 1).recDirFile.scaRecLostDirFAT32(drvFul.PartDirFileFAT32(pPart - 1).recDirFile.nScaRecLostDirFAT32 - 1).cNdMy = cNdScatter
+            End If
+        Catch ex As Exception
+            ErrInfo = ErrInfo & "modFAT32<GetScatterNodeFAT32>: " & ex.ToString & vbNewLine
+        End Try
+        Return cNdScatter
+    End Function
+    ''' <summary>
     ''' Adds a lost folder's subdirectories and files as checked children of cNdParent. Every node
     ''' gets key "DF" plus nRecKey, which is bumped per node so keys stay unique.
     ''' </summary>

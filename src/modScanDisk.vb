@@ -495,6 +495,7 @@ Static_Section:
                 ElseIf drvFul.DBR(pPartFul - 1).partitionType = DBR_FILE_SYSTEM_FLAGS.PARTITION_FAT32 Then
                     'FAT32 partition process
                     drvFul.MBR(pPartFul - 1).partitionType = MBR_FILE_SYSTEM_FLAGS.PARTITION_FAT32
+                    drvFul.MBR(pPartFul - 1).logicalSectorsVolume = drvFul.DBR(pPartFul - 1).totalSectorsFAT32Partition
                     drvFul.TABLE(pPartFul - 1).lastSectorFAT32 = drvFul.DBR(pPartFul - 1).totalSectorsFAT32Partition
                     Dim secNum As Long
                     ' The first sector after the reserved area is read directly from the disk to

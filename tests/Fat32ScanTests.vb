@@ -34,8 +34,8 @@ Public Class Fat32ScanTests
             Assert.That(Files(volume), [Is].EquivalentTo(byPath), "by path, deep " & deep)
             Assert.That(Files(myFileType.RtNd), [Is].EquivalentTo(byType), "by type, deep " & deep)
             Assert.AreEqual("D", Left(Find(volume, "Deleted", "Old Folder").key, 1))
-            ' Only the deep scan meets the folders' head pages: Docs, Reports, Pictures, Web, Archive, Old Folder, Many.
-            Assert.AreEqual(If(deep, 7, 0), drvFul.PartDirFileFAT32(0).recDirFile.nCluHeadFAT32)
+            ' Only the deep scan meets the folders' head pages: SPARE, Docs, Reports, Pictures, Web, Archive, Old Folder, Many.
+            Assert.AreEqual(If(deep, 8, 0), drvFul.PartDirFileFAT32(0).recDirFile.nCluHeadFAT32)
             Assert.That(ErrInfo, Does.Not.Contain("modFAT32"))
         Next
     End Sub
@@ -99,7 +99,7 @@ Public Class Fat32ScanTests
             Assert.AreEqual({1, 1, docs, docs}, {.nLostDir, .nDelDir, .lostDir(0).parCluNum, .delDir(0).parCluNum})
             Dim show = Function(r As REC_FILE_FAT32) r.fNameLong & "|" & r.fSize & "|" & r.fModifiedTime & "|" & r.parCluNum
             Assert.AreEqual({"Reports"}, Names(.lostDir(0).nLostRecDir, .lostDir(0).lostRecDir, Function(r) r.fNameLong))
-            Assert.AreEqual({"notes.txt|300|2024/05/06 07:08:10|" & docs}, Names(.lostDir(0).nLostRecFile, .lostDir(0).lostRecFile, show))
+            Assert.AreEqual({"notes.txt|300|2024/05/06 07:08:10|" & docs, "fragmented report.txt|3000|2024/05/06 07:08:10|" & docs}, Names(.lostDir(0).nLostRecFile, .lostDir(0).lostRecFile, show))
             Assert.AreEqual({"deleted long named document.txt|400|2024/05/06 07:08:10|" & docs, "big deleted file.txt|9000|2024/05/06 07:08:10|" & docs},
                             Names(.delDir(0).nDelRecFile, .delDir(0).delRecFile, show))
         End With

@@ -52,6 +52,8 @@ for fs in ('fat', 'ntfs'):
     put(fs + '/Archive/deleted bundle.zip', zipped([('docs/readme.txt', text('zip readme', 2000)), ('data.bin', bytes(range(256)) * 20)]))
     put(fs + '/Old Folder/first old file.txt', text(fs + ' old first', 700))
     put(fs + '/Old Folder/second old file.txt', text(fs + ' old second', 2600))
+    if fs == 'fat':
+        put(fs + '/Docs/fragmented report.txt', text(fs + ' fragmented', 3000))
     for i in range(40):
         put(fs + '/Many/entry number %02d in a long list.txt' % i, text('%s many %02d' % (fs, i), 100 + i))
 PY
@@ -62,6 +64,8 @@ fatstart=2048; fatsize=$((40 * 2048)); ntfsstart=$((fatstart + fatsize)); ntfssi
 truncate -s $((fatsize * 512)) fat.img
 mkfs.vfat -F 32 -s 1 -h $fatstart -n FATDISK -i 1234ABCD fat.img >/dev/null
 f="-i fat.img"
+# SPARE (cluster 3) holds GAP.TMP (cluster 4), freed at the end to split a file in two.
+mmd $f ::/SPARE; head -c 512 /dev/zero > GAP.TMP; mcopy $f GAP.TMP ::/SPARE/GAP.TMP; rm GAP.TMP
 mmd $f ::/Docs ::/Docs/Reports ::/Pictures ::/Web ::/Archive "::/Old Folder" ::/Many
 for p in "Docs/Reports/Annual report for the year 2024.txt" "Docs/notes.txt" "Docs/deleted long named document.txt" \
          "Docs/big deleted file.txt" "Pictures/green.png" "Pictures/deleted blue.png" "Pictures/red.bmp" \
@@ -70,6 +74,18 @@ for p in "Docs/Reports/Annual report for the year 2024.txt" "Docs/notes.txt" "Do
   mcopy -m $f "files/fat/$p" "::/$p"
 done
 for p in files/fat/Many/*; do mcopy -m $f "$p" "::/Many/$(basename "$p")"; done
+# A live file in two pieces: GAP.TMP's cluster goes, its entry is blanked, and the next-free hint
+# of FSInfo points before it, so the file takes cluster 4 and then clusters after the last used.
+mdel $f ::/SPARE/GAP.TMP
+python3 - <<'PY'
+import struct
+with open('fat.img', 'r+b') as img:
+    boot = img.read(512)
+    reserved, fats, fatsize, fsinfo = struct.unpack_from('<H', boot, 14)[0], boot[16], struct.unpack_from('<I', boot, 36)[0], struct.unpack_from('<H', boot, 48)[0]
+    img.seek((reserved + fats * fatsize + 1) * 512 + 64); img.write(bytes(32))
+    img.seek(fsinfo * 512 + 492); img.write(struct.pack('<I', 3))
+PY
+mcopy -m $f "files/fat/Docs/fragmented report.txt" "::/Docs/fragmented report.txt"
 mdel $f "::/Docs/deleted long named document.txt" "::/Docs/big deleted file.txt" "::/Pictures/deleted blue.png" \
         "::/Web/deleted page.html" "::/Archive/deleted bundle.zip" "::/Many/entry number 07 in a long list.txt"
 mdeltree $f "::/Old Folder"

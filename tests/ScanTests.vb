@@ -14,6 +14,7 @@ Public Class ScanTests
         Assert.AreEqual(Format(quickFiles, "##,##") & " " & lanMain(21), main.stsFile.Text)
         Assert.AreEqual(9000, Find(myPathType.RtNd, "FATDISK", "Deleted", "Docs", "big deleted file.txt")?.fileSize)
         Assert.IsTrue(main.btnDeepScan.Visible AndAlso main.tvPathRecover.Nodes.Count > 0)
+        Assert.IsFalse(main.btnRecover.Enabled, "Recover is for a registered copy")
 
         main.btnDeepScan.PerformClick()
         Assert.IsNotNull(Find(myPathType.RtNd, "Local Disk", "Deleted", "Old Folder", "second old file.txt"))

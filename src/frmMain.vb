@@ -477,7 +477,7 @@ Public Class frmMain
         End Try
     End Sub
 
-    Sub EnumPathLV(ByRef Parent As dynNode, ByRef lvwObject As ListView)
+    Sub EnumPathLV(ByRef Parent As dynNode, ByVal lvwObject As ListView)
         With myPathType
             .bBlockItemCheck = True
 
@@ -496,7 +496,7 @@ Public Class frmMain
         End With
     End Sub
 
-    Sub EnumFileLV(ByRef Parent As dynNode, ByRef lvwObject As ListView)
+    Sub EnumFileLV(ByRef Parent As dynNode, ByVal lvwObject As ListView)
         With myFileType
             .bBlockItemCheck = True
 
@@ -635,12 +635,12 @@ Public Class frmMain
 
             For iNum = 1 To tempFolderListView.Items.Count
                 If myPathType.ClickColumn = ListViewColumnClick.ClickName Or myPathType.ClickColumn = ListViewColumnClick.ClickSize Then
-                    lvItem = lvwObject.Items.Add(tempFolderListView.Items.Item(iNum - 1).SubItems.Item(0).Name, tempFolderListView.Items.Item(iNum - 1).SubItems.Item(0).Text, tempFolderListView.Items.Item(iNum - 1).ImageIndex)
+                    lvItem = lvwObject.Items.Add(tempFolderListView.Items.Item(iNum - 1).Name, tempFolderListView.Items.Item(iNum - 1).SubItems.Item(0).Text, tempFolderListView.Items.Item(iNum - 1).ImageIndex)
                     lvItem.SubItems.Add("")
                     lvItem.SubItems.Add(tempFolderListView.Items.Item(iNum - 1).SubItems.Item(2).Text)
                     lvItem.Checked = tempFolderListView.Items.Item(iNum - 1).Checked
                 ElseIf myPathType.ClickColumn = ListViewColumnClick.ClickDate Then
-                    lvItem = lvwObject.Items.Add(tempFolderListView.Items.Item(iNum - 1).SubItems.Item(0).Name, tempFolderListView.Items.Item(iNum - 1).SubItems.Item(2).Text, tempFolderListView.Items.Item(iNum - 1).ImageIndex)
+                    lvItem = lvwObject.Items.Add(tempFolderListView.Items.Item(iNum - 1).Name, tempFolderListView.Items.Item(iNum - 1).SubItems.Item(2).Text, tempFolderListView.Items.Item(iNum - 1).ImageIndex)
                     lvItem.SubItems.Add("")
                     lvItem.SubItems.Add(tempFolderListView.Items.Item(iNum - 1).SubItems.Item(0).Text)
                     lvItem.Checked = tempFolderListView.Items.Item(iNum - 1).Checked
@@ -649,7 +649,7 @@ Public Class frmMain
 
             For iNum = 1 To tempFileListView.Items.Count
                 If myPathType.ClickColumn = ListViewColumnClick.ClickName Then
-                    lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
+                    lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
 
                     tmpTime = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, Long)
                     If tmpTime <> 0 Then
@@ -660,7 +660,7 @@ Public Class frmMain
                     lvItem.SubItems.Add(tempFileListView.Items.Item(iNum - 1).SubItems.Item(2).Text)
                     lvItem.Checked = tempFileListView.Items.Item(iNum - 1).Checked
                 ElseIf myPathType.ClickColumn = ListViewColumnClick.ClickSize Then
-                    lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
+                    lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
 
                     tmpTime = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Text, Long)
                     If tmpTime <> 0 Then
@@ -671,7 +671,7 @@ Public Class frmMain
                     lvItem.SubItems.Add(tempFileListView.Items.Item(iNum - 1).SubItems.Item(2).Text)
                     lvItem.Checked = tempFileListView.Items.Item(iNum - 1).Checked
                 Else
-                    lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(2).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
+                    lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(2).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
                     tmpTime = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, Long)
                     If tmpTime <> 0 Then
                         lvItem.SubItems.Add(Format((tmpTime - 1) \ 1024 + 1, "##,##") & " KB")
@@ -709,12 +709,12 @@ Public Class frmMain
 
             For iNum = 1 To tempFolderListView.Items.Count
                 If myFileType.ClickColumn = ListViewColumnClick.ClickName Or myFileType.ClickColumn = ListViewColumnClick.ClickSize Then
-                    lvItem = lvwObject.Items.Add(tempFolderListView.Items.Item(iNum - 1).SubItems.Item(0).Name, tempFolderListView.Items.Item(iNum - 1).SubItems.Item(0).Text, tempFolderListView.Items.Item(iNum - 1).ImageIndex)
+                    lvItem = lvwObject.Items.Add(tempFolderListView.Items.Item(iNum - 1).Name, tempFolderListView.Items.Item(iNum - 1).SubItems.Item(0).Text, tempFolderListView.Items.Item(iNum - 1).ImageIndex)
                     lvItem.SubItems.Add("")
                     lvItem.SubItems.Add(tempFolderListView.Items.Item(iNum - 1).SubItems.Item(2).Text)
                     lvItem.Checked = tempFolderListView.Items.Item(iNum - 1).Checked
                 ElseIf myFileType.ClickColumn = ListViewColumnClick.ClickDate Then
-                    lvItem = lvwObject.Items.Add(tempFolderListView.Items.Item(iNum - 1).SubItems.Item(0).Name, tempFolderListView.Items.Item(iNum - 1).SubItems.Item(2).Text, tempFolderListView.Items.Item(iNum - 1).ImageIndex)
+                    lvItem = lvwObject.Items.Add(tempFolderListView.Items.Item(iNum - 1).Name, tempFolderListView.Items.Item(iNum - 1).SubItems.Item(2).Text, tempFolderListView.Items.Item(iNum - 1).ImageIndex)
                     lvItem.SubItems.Add("")
                     lvItem.SubItems.Add(tempFolderListView.Items.Item(iNum - 1).SubItems.Item(0).Text)
                     lvItem.Checked = tempFolderListView.Items.Item(iNum - 1).Checked
@@ -723,7 +723,7 @@ Public Class frmMain
 
             For iNum = 1 To tempFileListView.Items.Count
                 If myFileType.ClickColumn = ListViewColumnClick.ClickName Then
-                    lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
+                    lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
 
                     tmpTime = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, Long)
                     If tmpTime <> 0 Then
@@ -734,7 +734,7 @@ Public Class frmMain
                     lvItem.SubItems.Add(tempFileListView.Items.Item(iNum - 1).SubItems.Item(2).Text)
                     lvItem.Checked = tempFileListView.Items.Item(iNum - 1).Checked
                 ElseIf myFileType.ClickColumn = ListViewColumnClick.ClickSize Then
-                    lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
+                    lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
 
                     tmpTime = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Text, Long)
                     If tmpTime <> 0 Then
@@ -745,7 +745,7 @@ Public Class frmMain
                     lvItem.SubItems.Add(tempFileListView.Items.Item(iNum - 1).SubItems.Item(2).Text)
                     lvItem.Checked = tempFileListView.Items.Item(iNum - 1).Checked
                 Else
-                    lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(2).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
+                    lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(2).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
                     tmpTime = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, Long)
                     If tmpTime <> 0 Then
                         lvItem.SubItems.Add(Format((tmpTime - 1) \ 1024 + 1, "##,##") & " KB")
@@ -1194,6 +1194,8 @@ Public Class frmMain
                     myPathType.bDblClickOnCheckBox = True
                     RemoveHandler lvPathRecover.DoubleClick, AddressOf Me.lvPathRecover_DoubleClick
                 End If
+            Else
+                myPathType.bCheckBoxClickOnListView = False
             End If
         Catch ex As Exception
             ErrInfo = ErrInfo & "frmMain<lvPathRecover_MouseDown>: " & ex.ToString & vbCrLf
@@ -1210,6 +1212,8 @@ Public Class frmMain
                     myFileType.bDblClickOnCheckBox = True
                     RemoveHandler lvFileRecover.DoubleClick, AddressOf Me.lvFileRecover_DoubleClick
                 End If
+            Else
+                myFileType.bCheckBoxClickOnListView = False
             End If
         Catch ex As Exception
             ErrInfo = ErrInfo & "frmMain<lvFileRecover_MouseDown>: " & ex.ToString & vbCrLf

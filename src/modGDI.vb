@@ -53,7 +53,7 @@ Module modGDI
                 ' A buffer that is not a readable image is caught here and shows the lanGDI(0)
                 ' hint. Extraction errors reach the outer Catch and are logged instead.
                 Try
-                    frmMain.picFileDisplay.Image = System.Drawing.Bitmap.FromStream(dstStream)
+                    frmMain.picFileDisplay.Image = New System.Drawing.Bitmap(System.Drawing.Bitmap.FromStream(dstStream))
                     SetPosition(frmMain.panView, frmMain.picFileDisplay)
                     dstStream = Nothing
                     frmMain.lblHint.Visible = False

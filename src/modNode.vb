@@ -50,15 +50,12 @@ Module modNode
                             .chkBoxChecked = cSub.chkBoxChecked
                             .imgIndex = cSub.imgIndex
                             .mTime = cSub.mTime
-                            ' Partition and record locations are copied only for path-type trees.
-                            If bPathType Then
                                 .pMFT = cSub.pMFT
                                 .pPart = cSub.pPart
                                 .startCluNumFAT32 = cSub.startCluNumFAT32
                                 .parCluNumFAT32 = cSub.parCluNumFAT32
                                 .fileRecNumNTFS = cSub.fileRecNumNTFS
                                 .parRecNumNTFS = cSub.parRecNumNTFS
-                            End If
                         End With
                         If cSub.children > 0 Then
                             Call NodeTreeDuplicate(cSub, cNew, bPathType, bFirst)
@@ -72,14 +69,12 @@ Module modNode
                             .mTime = cSub.mTime
                             ' Only files carry a size.
                             .fileSize = cSub.fileSize
-                            If bPathType Then
                                 .pMFT = cSub.pMFT
                                 .pPart = cSub.pPart
                                 .startCluNumFAT32 = cSub.startCluNumFAT32
                                 .parCluNumFAT32 = cSub.parCluNumFAT32
                                 .fileRecNumNTFS = cSub.fileRecNumNTFS
                                 .parRecNumNTFS = cSub.parRecNumNTFS
-                            End If
                         End With
                     End If
                 Next

@@ -75,6 +75,49 @@ Module Program
         Loop
     End Sub
 
+    ''' <summary>
+    ''' Calls a form's event handler as the event does: handler is "control_Event", the sender the
+    ''' control of that name.
+    ''' </summary>
+    Public Sub Raise(form As Form, handler As String, e As EventArgs)
+        Dim method As Reflection.MethodInfo = form.GetType().GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance)
+        method.Invoke(form, {form.Controls.Find(handler.Split("_"c)(0), True)(0), e})
+    End Sub
+
+    ''' <summary>
+    ''' No HTML engine runs here, so a WebBrowser drops the page it is given. This gives it a host that
+    ''' keeps the page, so that DocumentText reads back the text it was given.
+    ''' </summary>
+    Public Sub KeepPages(browser As WebBrowser)
+        Dim host As Reflection.FieldInfo = GetType(WebBrowserBase).GetField("webHost", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        host.SetValue(browser, New PageHost(host.FieldType, {""}).GetTransparentProxy())
+    End Sub
+
+    ' Answers every member of the engine's interfaces with an empty value, another such host for
+    ' an interface, and the page text for the document element's OuterHTML.
+    Private Class PageHost
+        Inherits Runtime.Remoting.Proxies.RealProxy
+        Private ReadOnly page As String()
+        Public Sub New(type As Type, page As String())
+            MyBase.New(type)
+            Me.page = page
+        End Sub
+        Public Overrides Function Invoke(msg As Runtime.Remoting.Messaging.IMessage) As Runtime.Remoting.Messaging.IMessage
+            Dim c = CType(msg, Runtime.Remoting.Messaging.IMethodCallMessage)
+            Dim type As Type = CType(c.MethodBase, Reflection.MethodInfo).ReturnType
+            Dim result As Object = Nothing
+            If c.MethodName = "set_OuterHTML" Then page(0) = CStr(c.Args(0))
+            If c.MethodName = "get_OuterHTML" Then
+                result = page(0)
+            ElseIf type.IsInterface AndAlso type.Namespace.StartsWith("Mono.WebBrowser") Then
+                result = New PageHost(type, page).GetTransparentProxy()
+            ElseIf type.IsValueType AndAlso type IsNot GetType(Void) Then
+                result = Activator.CreateInstance(type)
+            End If
+            Return New Runtime.Remoting.Messaging.ReturnMessage(result, Nothing, 0, c.LogicalCallContext, c)
+        End Function
+    End Class
+
     ''' <summary>The originals that make-images.sh copied into the images.</summary>
     Public Function Original(path As String) As String
         Return IO.Path.Combine(Environment.GetEnvironmentVariable("GETLOSTDATA_FILES"), path)

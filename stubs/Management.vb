@@ -2,8 +2,6 @@
 ' queries (modWMI.GetComputerInfoWMI, modRegistry.GetHardDiskSerialNumber) from the disk image
 ' files named in the environment variable GETLOSTDATA_DISKS (paths separated by ':'), image N being
 ' \\.\PhysicalDriveN. Volumes are the FAT32 and NTFS partitions of each image's MBR, lettered from C:.
-Imports System.IO
-Imports System.Text
 
 Namespace Global.System.Management
 
@@ -41,18 +39,18 @@ Namespace Global.System.Management
             Dim images() As String = DiskImages()
             Dim letter As Integer = Asc("C"c)
             For disk As Integer = 0 To images.Length - 1
-                Dim sectors As Long = New FileInfo(images(disk)).Length \ 512
+                Dim sectors As Long = New IO.FileInfo(images(disk)).Length \ 512
                 If query = "Select * from Win32_DiskDrive" Then
                     Dim drive As New ManagementObject
                     drive.Add("Index", disk)
-                    drive.Add("Caption", "Disk image " & Path.GetFileName(images(disk)))
+                    drive.Add("Caption", "Disk image " & IO.Path.GetFileName(images(disk)))
                     drive.Add("BytesPerSector", 512)
                     drive.Add("TotalSectors", sectors)
                     drive.Add("DeviceID", "\\.\PHYSICALDRIVE" & disk)
-                    drive.Add("PNPDeviceID", "IMAGE\DISK\" & Path.GetFileNameWithoutExtension(images(disk)).ToUpper & sectors)
+                    drive.Add("PNPDeviceID", "IMAGE\DISK\" & IO.Path.GetFileNameWithoutExtension(images(disk)).ToUpper & sectors)
                     result.Add(drive)
                 End If
-                Using image As New FileStream(images(disk), FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                Using image As New IO.FileStream(images(disk), IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
                     Dim mbr() As Byte = ReadSector(image, 0)
                     If mbr(510) <> &H55 OrElse mbr(511) <> &HAA Then Continue For
                     Dim partition As Integer = 0
@@ -83,20 +81,20 @@ Namespace Global.System.Management
             Return list.Split(":"c)
         End Function
 
-        Private Shared Function ReadSector(ByVal image As FileStream, ByVal sector As Long, Optional ByVal count As Integer = 512) As Byte()
+        Private Shared Function ReadSector(ByVal image As IO.FileStream, ByVal sector As Long, Optional ByVal count As Integer = 512) As Byte()
             Dim buffer(count - 1) As Byte
-            image.Seek(sector * 512, SeekOrigin.Begin)
+            image.Seek(sector * 512, IO.SeekOrigin.Begin)
             image.Read(buffer, 0, count)
             Return buffer
         End Function
 
         ' A volume's file system, label, size and serial number, read from its boot sector (and,
         ' for NTFS, from the $VOLUME_NAME attribute of the $Volume file record).
-        Private Shared Function LogicalDisk(ByVal image As FileStream, ByVal first As Long, ByVal caption As String) As ManagementObject
+        Private Shared Function LogicalDisk(ByVal image As IO.FileStream, ByVal first As Long, ByVal caption As String) As ManagementObject
             Dim boot() As Byte = ReadSector(image, first)
             Dim volume As New ManagementObject
             volume.Add("Caption", caption)
-            If Encoding.ASCII.GetString(boot, 3, 4) = "NTFS" Then
+            If Text.Encoding.ASCII.GetString(boot, 3, 4) = "NTFS" Then
                 Dim clusterBytes As Long = BitConverter.ToUInt16(boot, 11) * CLng(boot(13))
                 Dim recordSize As Integer = If(boot(64) > 127, boot(64) - 256, boot(64))
                 Dim recordBytes As Integer = If(recordSize < 0, 1 << -recordSize, CInt(recordSize * clusterBytes))
@@ -105,7 +103,7 @@ Namespace Global.System.Management
                 Dim attribute As Integer = BitConverter.ToUInt16(record, 20)
                 Do While attribute < recordBytes - 8 AndAlso BitConverter.ToUInt32(record, attribute) <> &HFFFFFFFFUI
                     If BitConverter.ToUInt32(record, attribute) = &H60 Then
-                        label = Encoding.Unicode.GetString(record, attribute + BitConverter.ToUInt16(record, attribute + 20), CInt(BitConverter.ToUInt32(record, attribute + 16)))
+                        label = Text.Encoding.Unicode.GetString(record, attribute + BitConverter.ToUInt16(record, attribute + 20), CInt(BitConverter.ToUInt32(record, attribute + 16)))
                         Exit Do
                     End If
                     attribute += CInt(BitConverter.ToUInt32(record, attribute + 4))
@@ -116,7 +114,7 @@ Namespace Global.System.Management
                 volume.Add("VolumeSerialNumber", BitConverter.ToUInt32(boot, 72).ToString("X8"))
             Else
                 volume.Add("FileSystem", "FAT32")
-                Dim label As String = Encoding.ASCII.GetString(boot, 71, 11).Trim()
+                Dim label As String = Text.Encoding.ASCII.GetString(boot, 71, 11).Trim()
                 volume.Add("VolumeName", If(label = "NO NAME", "", label))
                 volume.Add("Size", CLng(BitConverter.ToUInt32(boot, 32)) * BitConverter.ToUInt16(boot, 11))
                 volume.Add("VolumeSerialNumber", BitConverter.ToUInt32(boot, 67).ToString("X8"))

@@ -1,8 +1,6 @@
 ' Stand-in for SevenZipSharp (namespace SevenZip), which the package registry here does not serve.
 ' Only the members that modZipArchives and modGDI call; the work is handed to
 ' System.IO.Compression.ZipArchive, so it reads zip archives only and needs no 7z library.
-Imports System.Collections.ObjectModel
-Imports System.IO.Compression
 
 Namespace Global.SevenZip
 
@@ -26,12 +24,12 @@ Namespace Global.SevenZip
         Inherits SevenZipBase
         Implements IDisposable
 
-        Private archive As ZipArchive
+        Private archive As IO.Compression.ZipArchive
         Private entries As New List(Of ArchiveFileInfo)
 
         Public Sub New(ByVal archiveStream As IO.Stream)
-            archive = New ZipArchive(archiveStream, ZipArchiveMode.Read, True)
-            For Each entry As ZipArchiveEntry In archive.Entries
+            archive = New IO.Compression.ZipArchive(archiveStream, IO.Compression.ZipArchiveMode.Read, True)
+            For Each entry As IO.Compression.ZipArchiveEntry In archive.Entries
                 Dim isDir As Boolean = entry.FullName.EndsWith("/")
                 entries.Add(New ArchiveFileInfo With {
                     .FileName = entry.FullName.TrimEnd("/"c).Replace("/"c, "\"c),
@@ -41,15 +39,15 @@ Namespace Global.SevenZip
             Next
         End Sub
 
-        Public ReadOnly Property ArchiveFileNames As ReadOnlyCollection(Of String)
+        Public ReadOnly Property ArchiveFileNames As ObjectModel.ReadOnlyCollection(Of String)
             Get
-                Return New ReadOnlyCollection(Of String)(entries.ConvertAll(Function(e) e.FileName))
+                Return New ObjectModel.ReadOnlyCollection(Of String)(entries.ConvertAll(Function(e) e.FileName))
             End Get
         End Property
 
-        Public ReadOnly Property ArchiveFileData As ReadOnlyCollection(Of ArchiveFileInfo)
+        Public ReadOnly Property ArchiveFileData As ObjectModel.ReadOnlyCollection(Of ArchiveFileInfo)
             Get
-                Return New ReadOnlyCollection(Of ArchiveFileInfo)(entries)
+                Return New ObjectModel.ReadOnlyCollection(Of ArchiveFileInfo)(entries)
             End Get
         End Property
 

@@ -1,7 +1,3 @@
-Imports System.Threading
-Imports NUnit.Framework.Api
-Imports NUnit.Framework.Interfaces
-Imports NUnit.Framework.Internal
 
 ' Runs the tests of this assembly in its own process, so that the program's files (en.txt,
 ' libkernel32.so) are found beside the entry assembly as they are beside GetLostData.exe.

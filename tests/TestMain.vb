@@ -42,8 +42,14 @@ Module TestMain
         Dim filter As TestFilter = If(args.Length = 0, TestFilter.Empty, New NameFilter(args(0)))
         Dim result As ITestResult = runner.Run(New Listener(), filter)
         Console.WriteLine("{0} passed, {1} failed", result.PassCount, result.FailCount)
-        Environment.Exit(If(result.FailCount = 0 AndAlso result.PassCount > 0, 0, 1))
+        Console.Out.Flush()
+        ' Ends at once: Mono's Environment.Exit can hang on the forms' and test workers' threads.
+        _exit(If(result.FailCount = 0 AndAlso result.PassCount > 0, 0, 1))
         Return 0
     End Function
+
+    <Runtime.InteropServices.DllImport("libc")>
+    Private Sub _exit(status As Integer)
+    End Sub
 
 End Module

@@ -1834,10 +1834,10 @@ errHandler:
             recDir.fModifiedTime = BFRN.curModifiedTime
             recDir.parRecNum = BFRN.curParentRecordNumber
             If BFRN.curFileDirectoryFlag = FILE_DIR_FLAG_NTFS.LOST_DIR Then
-                SaveTmpRecDirNTFS(recDir, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecDir, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nLostRecDir, _
+                SaveTmpRecordNTFS(recDir, Function(r) r.parRecNum, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecDir, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nLostRecDir, _
                 drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.tmpLostRecDir, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nTmpLostRecDir)
             ElseIf BFRN.curFileDirectoryFlag = FILE_DIR_FLAG_NTFS.DEL_DIR Then
-                SaveTmpRecDirNTFS(recDir, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.delRecDir, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nDelRecDir, _
+                SaveTmpRecordNTFS(recDir, Function(r) r.parRecNum, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.delRecDir, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nDelRecDir, _
                 drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.tmpDelRecDir, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nTmpDelRecDir)
             Else
                 Exit Function
@@ -1859,10 +1859,10 @@ errHandler:
             recFile.pMFT = pMFT
             recFile.fSize = BFRN.curFileRealSize
             If BFRN.curFileDirectoryFlag = FILE_DIR_FLAG_NTFS.LOST_FILE Then
-                SaveTmpRecFileNTFS(recFile, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecFile, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nLostRecFile, _
+                SaveTmpRecordNTFS(recFile, Function(r) r.parRecNum, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.lostRecFile, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nLostRecFile, _
                 drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.tmpLostRecFile, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nTmpLostRecFile)
             ElseIf BFRN.curFileDirectoryFlag = FILE_DIR_FLAG_NTFS.DEL_FILE Then
-                SaveTmpRecFileNTFS(recFile, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.delRecFile, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nDelRecFile, _
+                SaveTmpRecordNTFS(recFile, Function(r) r.parRecNum, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.delRecFile, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nDelRecFile, _
                 drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.tmpDelRecFile, drvFul.PartDirFileNTFS(pPartition - 1S).recDirFile.nTmpDelRecFile)
             End If
         Catch ex As Exception
@@ -1870,81 +1870,42 @@ errHandler:
         End Try
     End Sub
 
-    Private Sub SaveTmpRecDirNTFS(ByVal recDir As REC_DIR_NTFS, ByRef sortDir() As REC_DIR_NTFS, ByRef numSortDir As Integer, ByRef tmpDir() As REC_DIR_NTFS, ByRef numTmpDir As Integer)
+    Private Sub SaveTmpRecordNTFS(Of T)(ByVal rec As T, ByVal parentOf As Func(Of T, Long), ByRef sortRec() As T, ByRef numSortRec As Integer, ByRef tmpRec() As T, ByRef numTmpRec As Integer)
         Try
-            If recDir.parRecNum <> -1S Then
-                If numTmpDir Mod 10S = 0S Then
-                    ReDim Preserve tmpDir(numTmpDir + 9S)
+            If parentOf(rec) <> -1S Then
+                If numTmpRec Mod 10S = 0S Then
+                    ReDim Preserve tmpRec(numTmpRec + 9S)
                 End If
-                tmpDir(numTmpDir) = recDir
-                numTmpDir = numTmpDir + 1S
+                tmpRec(numTmpRec) = rec
+                numTmpRec = numTmpRec + 1S
             End If
-            If numTmpDir = 0S Or (numTmpDir < TmpRecordNumNTFS And recDir.parRecNum <> -1S) Then
+            If numTmpRec = 0S Or (numTmpRec < TmpRecordNumNTFS And parentOf(rec) <> -1S) Then
                 Exit Sub
             End If
             'Sort the temporary records by parent record number
-            Dim keyParent(numTmpDir - 1S) As Long
-            For i As Integer = 0S To numTmpDir - 1S
-                keyParent(i) = tmpDir(i).parRecNum
+            Dim keyParent(numTmpRec - 1S) As Long
+            For i As Integer = 0S To numTmpRec - 1S
+                keyParent(i) = parentOf(tmpRec(i))
             Next
-            Array.Sort(keyParent, tmpDir, 0, numTmpDir)
+            Array.Sort(keyParent, tmpRec, 0, numTmpRec)
             'Merge them with the sorted records
-            Dim mergeDir(numSortDir + numTmpDir - 1S) As REC_DIR_NTFS
+            Dim mergeRec(numSortRec + numTmpRec - 1S) As T
             Dim j As Integer = 0S
             Dim k As Integer = 0S
-            For i As Integer = 0S To numSortDir + numTmpDir - 1S
-                If k >= numTmpDir OrElse (j < numSortDir AndAlso sortDir(j).parRecNum <= tmpDir(k).parRecNum) Then
-                    mergeDir(i) = sortDir(j)
+            For i As Integer = 0S To numSortRec + numTmpRec - 1S
+                If k >= numTmpRec OrElse (j < numSortRec AndAlso parentOf(sortRec(j)) <= parentOf(tmpRec(k))) Then
+                    mergeRec(i) = sortRec(j)
                     j = j + 1S
                 Else
-                    mergeDir(i) = tmpDir(k)
+                    mergeRec(i) = tmpRec(k)
                     k = k + 1S
                 End If
             Next
-            sortDir = mergeDir
-            numSortDir = numSortDir + numTmpDir
-            numTmpDir = 0S
+            sortRec = mergeRec
+            numSortRec = numSortRec + numTmpRec
+            numTmpRec = 0S
         Catch ex As Exception
-            ErrInfo = ErrInfo & "modNTFS<SaveTmpRecDirNTFS>: " & ex.ToString & vbCrLf
-        End Try
-    End Sub
-
-    Private Sub SaveTmpRecFileNTFS(ByVal recFile As REC_FILE_NTFS, ByRef sortFile() As REC_FILE_NTFS, ByRef numSortFile As Integer, ByRef tmpFile() As REC_FILE_NTFS, ByRef numTmpFile As Integer)
-        Try
-            If recFile.parRecNum <> -1S Then
-                If numTmpFile Mod 10S = 0S Then
-                    ReDim Preserve tmpFile(numTmpFile + 9S)
-                End If
-                tmpFile(numTmpFile) = recFile
-                numTmpFile = numTmpFile + 1S
-            End If
-            If numTmpFile = 0S Or (numTmpFile < TmpRecordNumNTFS And recFile.parRecNum <> -1S) Then
-                Exit Sub
-            End If
-            'Sort the temporary records by parent record number
-            Dim keyParent(numTmpFile - 1S) As Long
-            For i As Integer = 0S To numTmpFile - 1S
-                keyParent(i) = tmpFile(i).parRecNum
-            Next
-            Array.Sort(keyParent, tmpFile, 0, numTmpFile)
-            'Merge them with the sorted records
-            Dim mergeFile(numSortFile + numTmpFile - 1S) As REC_FILE_NTFS
-            Dim j As Integer = 0S
-            Dim k As Integer = 0S
-            For i As Integer = 0S To numSortFile + numTmpFile - 1S
-                If k >= numTmpFile OrElse (j < numSortFile AndAlso sortFile(j).parRecNum <= tmpFile(k).parRecNum) Then
-                    mergeFile(i) = sortFile(j)
-                    j = j + 1S
-                Else
-                    mergeFile(i) = tmpFile(k)
-                    k = k + 1S
-                End If
-            Next
-            sortFile = mergeFile
-            numSortFile = numSortFile + numTmpFile
-            numTmpFile = 0S
-        Catch ex As Exception
-            ErrInfo = ErrInfo & "modNTFS<SaveTmpRecFileNTFS>: " & ex.ToString & vbCrLf
+            ErrInfo = ErrInfo & "modNTFS<SaveTmpRecordNTFS>: " & ex.ToString & vbCrLf
         End Try
     End Sub
 

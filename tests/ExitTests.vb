@@ -2,7 +2,11 @@
 Public Class ExitTests
 
     ' Exiting closes every form, so each way runs in a test process of its own (ExitBy below).
+    ' The values the program writes on its first start are written here first, and put on disk:
+    ' Mono writes them only seconds after they are set, and a child would see the key without them.
     <Test> Public Sub EachWayOfExitingEndsTheProgram()
+        Dim main As frmMain = Program.Main
+        FlushKeys(Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\GetLostData"))
         For Each way In {"menu", "toolbar", "closebox"}
             Dim start As New ProcessStartInfo("mono", """" & GetType(ExitTests).Assembly.Location & """ ExitTests.ExitBy") With {.UseShellExecute = False, .RedirectStandardOutput = True}
             start.EnvironmentVariables("GETLOSTDATA_EXIT_BY") = way
@@ -11,6 +15,13 @@ Public Class ExitTests
                 Assert.IsTrue(child.WaitForExit(60000), way)
                 Assert.AreEqual(0, child.ExitCode, way & ": " & output)
             End Using
+        Next
+    End Sub
+
+    Private Shared Sub FlushKeys(key As Microsoft.Win32.RegistryKey)
+        key.Flush()
+        For Each name As String In key.GetSubKeyNames()
+            FlushKeys(key.OpenSubKey(name))
         Next
     End Sub
 

@@ -193,9 +193,10 @@ Module modMFT
                     ' Stores the run's first sector, e.g. LCN 786432 × 8 sectors per cluster =
                     ' 6291456.
                     MFT.cluMFT(i) = curDatarun.dataRun(i) * CLng(DBR.sectorsPerCluster)
-                    ' Records per run. With 8 sectors per cluster and 2 per record, that is 4
-                    ' records per cluster, so a 64-cluster run holds 256 records.
-                    MFT.lenRecNumMFT(i) = curDatarun.dataRunLen(i) * CShort(DBR.sectorsPerCluster \ DBR.sectorsPerFileRecord)
+                    ' Records per run: its sectors divided by the sectors per record. With 8
+                    ' sectors per cluster and 2 per record, a 64-cluster run holds 256 records;
+                    ' with 1 and 2, it holds 32.
+                    MFT.lenRecNumMFT(i) = curDatarun.dataRunLen(i) * DBR.sectorsPerCluster \ DBR.sectorsPerFileRecord
                 Next
                 For i = 1 To MFT.pMFT - 1 Step 1
                     ' Cumulative first record number of each run. Lengths 256 and 128 give starts

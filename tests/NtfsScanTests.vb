@@ -43,6 +43,22 @@ Public Class NtfsScanTests
         Assert.That(Listing(myFileType.RtNd).Where(Function(e) e.Contains("recycled notes") OrElse e.Contains("ABC123")), [Is].EqualTo({lanFAT32(3) & "/TXT/" & entry}))
     End Sub
 
+    ' A disk image of its own, listed for this test alone: its NTFS partition has 512-byte clusters,
+    ' smaller than its 1 KiB file records, and the quick scan still reads every $MFT run.
+    <Test> Public Sub QuickScanListsFilesWhenClustersAreSmallerThanFileRecords()
+        Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
+        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), "small-clusters.img"))
+        Try
+            Program.Main.RefreshDriveInfo()
+            Program.Scan(1, 1, False)
+            Assert.That(Listing(myPathType.RtNd).Select(Function(e) e.Split("|"c)(0)), [Is].SupersetOf(
+                {"SMALLCLUSTERS/Letters/live letter.txt", "SMALLCLUSTERS/big live file.bin", "SMALLCLUSTERS/Deleted/Letters/deleted letter.txt"}))
+        Finally
+            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", disks)
+            Program.Main.RefreshDriveInfo()
+        End Try
+    End Sub
+
     ' A partition with no records yet, trees empty, as InitScan and ScanFolderFile leave them.
     Private Shared Sub NewPartition()
         Dim form As frmMain = Program.Main

@@ -4,6 +4,8 @@
 # compare what the program recovers with the originals.
 #   disk0.img  an MBR disk: partition 1 FAT32 (label FATDISK), partition 2 NTFS (label NTFSDISK)
 #   disk1.img  the same disk with its partition table zeroed (a disk whose partitions are lost)
+#   small-clusters.img  an MBR disk whose one NTFS partition has 512-byte clusters, smaller than its
+#              1 KiB file records (given only to the tests that scan it)
 # Needs: dosfstools, mtools, ntfs-3g (mount as root), fdisk, python3.
 set -euo pipefail
 out=$(realpath -m "${1:-$(dirname "$0")/images}")
@@ -56,6 +58,9 @@ for fs in ('fat', 'ntfs'):
         put(fs + '/Docs/fragmented report.txt', text(fs + ' fragmented', 3000))
     for i in range(40):
         put(fs + '/Many/entry number %02d in a long list.txt' % i, text('%s many %02d' % (fs, i), 100 + i))
+put('small/Letters/live letter.txt', text('small live', 700))
+put('small/big live file.bin', text('small big', 250000))
+put('small/Letters/deleted letter.txt', text('small deleted', 900))
 PY
 find files -exec touch -d "$stamp" {} +
 
@@ -121,4 +126,15 @@ dd if=ntfs.img of=disk0.img bs=512 seek=$ntfsstart conv=notrunc status=none
 rm fat.img ntfs.img
 cp disk0.img disk1.img
 dd if=/dev/zero of=disk1.img bs=1 seek=446 count=64 conv=notrunc status=none
+# NTFS with 512-byte clusters, so that each file record spans two clusters.
+truncate -s $(((2048 + 16 * 2048) * 512)) small-clusters.img
+printf 'label: dos\n2048,%s,7\n' $((16 * 2048 - 2048)) | sfdisk -q small-clusters.img
+truncate -s $(((16 * 2048 - 2048) * 512)) ntfs.img
+mkntfs -F -Q -q -c 512 -H 255 -S 63 -L SMALLCLUSTERS --partition-start 2048 ntfs.img 2>/dev/null
+mkdir -p mnt; ntfs-3g ntfs.img mnt
+cp -rp files/small/. mnt/
+rm "mnt/Letters/deleted letter.txt"
+umount mnt; rmdir mnt
+dd if=ntfs.img of=small-clusters.img bs=512 seek=2048 conv=notrunc status=none
+rm ntfs.img
 echo "$out/disk0.img:$out/disk1.img"

@@ -54,7 +54,7 @@ Module modDBR
             End If
 
             'Use DBR variable to store value
-            If FormatDBR(partitionSectors, DBR) = -1 Then
+            If FormatDBR(partitionSectors, DBR) = DBR_FILE_SYSTEM_FLAGS.PARTITION_UNKNOWN Then
                 ErrInfo &= "modDBR<GetDBR>: DBR has become corrupted" & vbCrLf
                 Exit Function
             End If
@@ -278,7 +278,7 @@ Module modDBR
                 formatData.sectorsPerFileRecord = 1 'FAT does not use this data
 
                 ' Label bytes go into the even slots and the odd slots stay zero, so each
-                ' character is followed by a zero byte.
+                ' character is followed by a zero byte and the whole decodes as UTF-16.
                 Dim by(0 To 21) As Byte
                 Dim i, j As Integer
                 For i = 0 To 10
@@ -293,7 +293,7 @@ Module modDBR
                         End If
                     End If
                 Next
-                formatData.volumeNameFAT32 = Trim(System.Text.Encoding.Default.GetString(by))
+                formatData.volumeNameFAT32 = Trim(System.Text.Encoding.Unicode.GetString(by))
 
                 ReDim by(0 To 15)
                 For i = 0 To 7
@@ -306,7 +306,7 @@ Module modDBR
                         End If
                     End If
                 Next
-                formatData.fileSystemFAT32 = Trim(System.Text.Encoding.Default.GetString(by))
+                formatData.fileSystemFAT32 = Trim(System.Text.Encoding.Unicode.GetString(by))
             End If
 
         Catch ex As Exception

@@ -29,10 +29,9 @@ Partial Module modFAT32
             myFlagDel = False
             j = 0
             If a(pos + m + 8 + 3) = &HF Then 'Kiem tra long bind short
-                ' A zero upper nibble in the sequence byte means this is not the first stored
-                ' entry of its chain, so the chain began in the previous cluster and only its tail
-                ' is here.
-                If (a(pos + m) And (&HF0)) = 0 Then 'O day bi ngat vi chua doc toi ban ghi chua tran cluster truoc do
+                ' A clear 40 bit in the sequence byte means this is not the first stored entry of
+                ' its chain, so the chain began in the previous cluster and only its tail is here.
+                If (a(pos + m) And (&H40)) = 0 Then 'O day bi ngat vi chua doc toi ban ghi chua tran cluster truoc do
                     'Neu day la Long bind short, bi ngat => Trang truoc.Cluster sau
                     myCluLink.cluTop.firstRecordType = CluFirstRecTypeFAT32.CluFirstRecSpan
                     Do
@@ -55,9 +54,9 @@ Partial Module modFAT32
                             myCluLink.cluTop.firstRecordType = CluFirstRecTypeFAT32.CluFirstRecDelSpan
                         End If
                     Else
-                        ' The low nibble of the first stored entry is the number of long-name
+                        ' The low five bits of the first stored entry are the number of long-name
                         ' entries. &H43 means 3, so the short entry is at pos + 96.
-                        j = (a(pos + m) And &HF)
+                        j = (a(pos + m) And &H1F)
                         myCluLink.cluTop.firstRecordType = CluFirstRecTypeFAT32.CluFirstRecFull
                     End If
                     myCluLink.cluTop.fNameLongLeft = GetFileNameLongFAT32(a, pos + m, j)
@@ -205,7 +204,7 @@ Partial Module modFAT32
                     fNameShort = GetFileNameShortFAT32(a, p, 0)
                     fNameExtension = GetFileNameExtensionFAT32(a, p, 8)
                     fNameLong = ""
-                    If nLong > 0 AndAlso (bDel OrElse ChkSumFAT32(System.Text.Encoding.ASCII.GetString(a, p, 11)) = a(posLong + 13)) Then
+                    If nLong > 0 AndAlso (bDel OrElse ChkSumFAT32(System.Text.Encoding.GetEncoding(28591).GetString(a, p, 11)) = a(posLong + 13)) Then
                         fNameLong = GetFileNameLongFAT32(a, posLong, nLong)
                     End If
                     If fNameLong.Length = 0 Then
@@ -510,8 +509,10 @@ Partial Module modFAT32
                 GetFileNameShortFAT32 = "_"
             End If
             Do
-                If a(posRecord + posInRecord) > 127 Then
-                    ' A byte above 127 is taken with the next byte as one double-byte character.
+                If a(posRecord + posInRecord) > 127 And posInRecord < 7 And Not System.Text.Encoding.GetEncoding(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ANSICodePage).IsSingleByte Then
+                    ' A byte above 127 is taken with the next byte as one double-byte character
+                    ' where the code page has them (Chr takes none on a single-byte one); the
+                    ' name's last byte has no next byte in the name and is taken alone.
                     GetFileNameShortFAT32 = GetFileNameShortFAT32 & Chr(256 * a(posRecord + posInRecord) + a(posRecord + posInRecord + 1))
                     posInRecord = posInRecord + 2
                 ElseIf a(posRecord + posInRecord) <> &H20 Then
@@ -541,7 +542,8 @@ Partial Module modFAT32
         Try
             GetFileNameExtensionFAT32 = ""
             Do
-                If a(posRecord + posInRecord) > 127 Then
+                ' As in the name, the extension's last byte is taken alone.
+                If a(posRecord + posInRecord) > 127 And posInRecord < 10 And Not System.Text.Encoding.GetEncoding(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ANSICodePage).IsSingleByte Then
                     GetFileNameExtensionFAT32 = GetFileNameExtensionFAT32 & Chr(256 * a(posRecord + posInRecord) + a(posRecord + posInRecord + 1))
                     posInRecord = posInRecord + 2
                 ElseIf a(posRecord + posInRecord) <> &H20 Then

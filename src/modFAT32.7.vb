@@ -142,6 +142,8 @@ Partial Module modFAT32
 #Region "ChkSum"
     ''' <summary>
     ''' Returns an 8-bit checksum of the name in the range 0 to 255. An empty name returns 0.
+    ''' Each character counts as one byte (Latin-1), so the 11 bytes of a short entry, read as
+    ''' Latin-1, give the checksum its long-name entries hold.
     ''' </summary>
     Private Function ChkSumFAT32(ByVal FileName As String) As Integer
         Dim return_value As Integer = 0
@@ -150,7 +152,7 @@ Partial Module modFAT32
         Dim Size As Integer
 
         Size = FileName.Length '文字列の長さを取得
-        szAsciiByte = System.Text.Encoding.UTF8.GetBytes(FileName) 'バイト配列に変換
+        szAsciiByte = System.Text.Encoding.GetEncoding(28591).GetBytes(FileName) 'バイト配列に変換
 
         '/*ファイル名を一文字ずつ取り出し、ビットをずらしながら計算する*/
         For i As Integer = Size - 1 To 0 Step -1

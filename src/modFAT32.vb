@@ -9,8 +9,8 @@ Partial Module modFAT32
     Public Const FileRecordGap As Integer = 6
 
     ''' <summary>
-    ''' Used as lenRec for deleted long names, since a decoded record length is at most 16 (low
-    ''' nibble plus one).
+    ''' Used as lenRec for deleted long names, since a decoded record length is at most 32 (low
+    ''' five bits plus one).
     ''' </summary>
     Public Const lenDelRecGuess As Integer = 999 '//Absolutely impossible
     Public Const lenRecMax As Integer = 5
@@ -114,6 +114,14 @@ Partial Module modFAT32
                     CheckTableFAT32AndBackup = -1
                     Exit Try
                 End If
+                ' The last chunk's first sector is compared the same way.
+                For j = 0 To DBR.BytesPerSector - 1
+                    If tableSubSecBufExt(j) <> tableSubSecBakExt(j) Then
+                        ErrInfo = ErrInfo & "modFAT32<CheckTableFAT32AndBackup>: Some errors have been occured while reading sector data" & vbNewLine
+                        CheckTableFAT32AndBackup = -1
+                        Exit Try
+                    End If
+                Next
             End If
             CheckTableFAT32AndBackup = 0
         Catch ex As Exception
@@ -255,10 +263,10 @@ Partial Module modFAT32
                             ' distance. Example: directories at sectors 20000 and 20080 with
                             ' clusters 5 and 15 give 80 / 10 = 8.
                             If (((drvFul.TABLE(pPartFul - 1).sectorsFolder2 - drvFul.TABLE(pPartFul - 1).sectorsFolder1) Mod (drvFul.TABLE(pPartFul - 1).clusterFolder2 - drvFul.TABLE(pPartFul - 1).clusterFolder1)) = 0) Then
-                                drvFul.DBR(pPartFul - 1).sectorsPerCluster = (drvFul.TABLE(pPartFul - 1).sectorsFolder2 - drvFul.TABLE(pPartFul - 1).sectorsFolder1) \ (drvFul.TABLE(pPartFul - 1).clusterFolder2 - drvFul.TABLE(pPartFul - 1).clusterFolder1)
-                                ' Only a multiple of 8 is accepted; the first directory of the
-                                ' pair is then stored as the root folder.
-                                If (drvFul.DBR(pPartFul - 1).sectorsPerCluster Mod 8 = 0) Then
+                                ' Only a multiple of 8 is accepted and stored; the first directory
+                                ' of the pair is then stored as the root folder.
+                                If (((drvFul.TABLE(pPartFul - 1).sectorsFolder2 - drvFul.TABLE(pPartFul - 1).sectorsFolder1) \ (drvFul.TABLE(pPartFul - 1).clusterFolder2 - drvFul.TABLE(pPartFul - 1).clusterFolder1)) Mod 8 = 0) Then
+                                    drvFul.DBR(pPartFul - 1).sectorsPerCluster = (drvFul.TABLE(pPartFul - 1).sectorsFolder2 - drvFul.TABLE(pPartFul - 1).sectorsFolder1) \ (drvFul.TABLE(pPartFul - 1).clusterFolder2 - drvFul.TABLE(pPartFul - 1).clusterFolder1)
                                     drvFul.DBR(pPartFul - 1).clusterNumRootFolderFAT32 = drvFul.TABLE(pPartFul - 1).clusterFolder1
                                     drvFul.TABLE(pPartFul - 1).sectorNumRootFolderFAT32 = drvFul.TABLE(pPartFul - 1).sectorsFolder1
                                     If (drvFul.TABLE(pPartFul - 1).lastSectorFAT32 = 0) Then
@@ -377,10 +385,10 @@ Partial Module modFAT32
                     cluHead.cluBottom.lenHead = j
                     cluHead.cluBottom.lastRecordType = CluLastRecTypeFAT32.CluLastRecDel
                 Else
-                    ' The low nibble of the first long-name entry is its sequence number; one more
-                    ' counts the short entry. Example: 43 gives lenRec 4, which is OnlyLong with 3
-                    ' entries left in the cluster and spans with 2.
-                    j = (clusterBuf(pos + i * 32)) And &HF
+                    ' The low five bits of the first long-name entry are its sequence number; one
+                    ' more counts the short entry. Example: 43 gives lenRec 4, which is OnlyLong
+                    ' with 3 entries left in the cluster and spans with 2.
+                    j = (clusterBuf(pos + i * 32)) And &H1F
                     cluHead.cluBottom.lenRec = j + 1
                     cluHead.cluBottom.lenHead = ((drvFul.DBR(pPartFul - 1).sectorsPerCluster * drvFul.bytesPerSector) \ 32) - i
                     If (cluHead.cluBottom.lenRec - cluHead.cluBottom.lenHead) = 1 Then
@@ -416,7 +424,7 @@ Partial Module modFAT32
                             j += 1
                         Loop While (clusterBuf(pos + (i + j) * 32 + 8 + 3) = &HF)
                     Else
-                        j = clusterBuf(pos + i * 32) And &HF
+                        j = clusterBuf(pos + i * 32) And &H1F
                     End If
                     cluHead.cluBottom.lenRec = j + 1
                     cluHead.cluBottom.lenHead = cluHead.cluBottom.lenRec

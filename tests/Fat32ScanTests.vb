@@ -127,4 +127,87 @@ Public Class Fat32ScanTests
         End With
     End Sub
 
+    ' A long name is matched to a short name holding bytes above 127 by the checksum of those
+    ' bytes: Été.txt (ÉTÉ, OEM bytes) on a single-byte code page, 日本.txt (Shift-JIS) on Japanese.
+    <TestCase("", "Été.txt", New Byte() {&H90, 84, &H90, 32, 32, 32, 32, 32, 84, 88, 84})>
+    <TestCase("ja-JP", "日本.txt", New Byte() {&H93, &HFA, &H96, &H7B, 32, 32, 32, 32, 84, 88, 84})>
+    Public Sub LongNameMatchesAShortNameWithBytesAbove127(culture As String, name As String, shortName As Byte())
+        Fat32Partition()
+        Dim page As Byte() = Cluster(RootFolder("DOCS       "))
+        Array.Clear(page, 64, page.Length - 64)
+        Dim chars As String = name & ChrW(0) & New String(ChrW(&HFFFF), 12 - name.Length)
+        Dim at As Integer() = {1, 3, 5, 7, 9, 14, 16, 18, 20, 22, 24, 28, 30}
+        page(64) = &H41 : page(64 + 11) = &HF
+        page(64 + 13) = CByte(shortName.Aggregate(0, Function(sum, b) ((sum And 1) * 128 + sum \ 2 + b) And 255))
+        For k = 0 To 12 : BitConverter.GetBytes(chars(k)).CopyTo(page, 64 + at(k)) : Next
+        shortName.CopyTo(page, 96) : page(96 + 11) = &H20 : page(96 + 28) = 10
+        For Each dateAt In {16, 18, 24} : page(96 + dateAt) = &HA6 : page(96 + dateAt + 1) = &H58 : Next ' 2024-05-06
+        Dim was As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(culture)
+        Try
+            ParseOneClusterFAT32(page, 1, 0, CluPageTypeFAT32.HeadPage, True)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = was
+        End Try
+        With drvFul.PartDirFileFAT32(0)
+            Assert.AreEqual({name}, Names(.lostDir(0).nLostRecFile, .lostDir(0).lostRecFile, Function(r) r.fNameLong))
+        End With
+    End Sub
+
+    <Test> Public Sub BootSectorLabelAndFileSystemTypeDecode()
+        Dim form As frmMain = Program.Main
+        Assert.AreEqual({"FATDISK", "FAT32"}, {drvFast(0).DBR(0).volumeNameFAT32, drvFast(0).DBR(0).fileSystemFAT32})
+    End Sub
+
+    ' The bytes of image stand in for \\.\PhysicalDrive0, opened, while action runs.
+    Private Shared Sub OnDisk(image As Byte(), action As Action)
+        Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
+        Dim file As String = Path.GetTempFileName()
+        Try
+            IO.File.WriteAllBytes(file, image)
+            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", file)
+            Assert.IsTrue(OpenDisk("\\.\PhysicalDrive0"))
+            action()
+        Finally
+            CloseDisk()
+            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", disks)
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
+    ' A FAT of 8 sectors, shorter than one 2 MB chunk, so its first sector is the last chunk's.
+    <Test> Public Sub TableCheckFailsWhenTheBackupTableDiffers()
+        Dim form As frmMain = Program.Main
+        Dim saved As DBR_INFO = DBR
+        DBR.BytesPerSector = 512 : DBR.sectorsPerFAT32Table = 8
+        Dim image(16 * 512 - 1) As Byte
+        For Each start In {0, 8 * 512}
+            Array.Copy(New Byte() {&HF8, &HFF, &HFF, &HF, &HFF, &HFF, &HFF, &HF, &HFF, &HFF, &HFF, &HF}, 0, image, start, 12)
+        Next
+        Try
+            OnDisk(image, Sub() Assert.AreEqual(0, CheckTableFAT32AndBackup(0), "the same"))
+            image(8 * 512 + 8) = 3
+            OnDisk(image, Sub() Assert.AreEqual(-1, CheckTableFAT32AndBackup(0), "entry 2 differs"))
+        Finally
+            DBR = saved
+        End Try
+    End Sub
+
+    ' A partition known by no boot sector: two head pages 11 sectors apart whose "." clusters are 1
+    ' apart give no multiple of 8, so its cluster size is the default of 8.
+    <Test> Public Sub ClusterSizeIsEightWhenNoPairOfFoldersGivesAMultipleOfEight()
+        Dim form As frmMain = Program.Main
+        pDrvFast = 1 : pPartFast = 1
+        InitScan()
+        Dim image(13 * 512 - 1) As Byte
+        For Each head In {1, 12}
+            Text.Encoding.ASCII.GetBytes(".          ").CopyTo(image, head * 512)
+            Text.Encoding.ASCII.GetBytes("..         ").CopyTo(image, head * 512 + 32)
+            image(head * 512 + 26) = CByte(4 + head \ 11)
+        Next
+        Dim page As Byte() = image.Skip(512).ToArray()
+        OnDisk(image, Sub() Assert.AreEqual(CluPageTypeFAT32.HeadPage, CheckFolderFileRecordFAT32(page, 1, 0)))
+        Assert.AreEqual(8, drvFul.DBR(0).sectorsPerCluster)
+    End Sub
+
 End Class

@@ -296,7 +296,7 @@ Partial Module modFAT32
                     ' Only the low 16 bits are compared, so one record can match several
                     ' candidates; each is appended to matchedStartCluNum.
                     If recordFile.startCluNum = (FileHeadLocationsFAT32(tempFileHeadID).startClusterNumber(i) And &HFFFFL) Then
-                        pTempFileHeadMatchFirst = i
+                        If recordFile.matchedNum = 0 Then pTempFileHeadMatchFirst = i
                         recordFile.matchedNum = recordFile.matchedNum + 1
                         'use directory record write in matchedStartCluNum
                         ReDim Preserve recordFile.matchedStartCluNum(recordFile.matchedNum - 1)
@@ -330,6 +330,7 @@ Partial Module modFAT32
                                 refClusterNumber = recordFile.startCluNum
                                 FileHeadLocationsFAT32(tempFileHeadID).bUsed(i) = True
                                 bNextClusterFind = True
+                                bFileHeadMatched = True
                             End If
                         End If
                     End If
@@ -345,6 +346,7 @@ Partial Module modFAT32
                     recordFile.cluFixStatus = CluFixStatusFAT32.Fixed
                     refClusterNumber = recordFile.startCluNum
                     FileHeadLocationsFAT32(tempFileHeadID).bUsed(pTempFileHeadMatchFirst) = True
+                    bFileHeadMatched = True
                 Else
                     FileSizeMatchWithoutHeadFAT32(recordFile, refClusterNumber)
                 End If
@@ -561,6 +563,11 @@ Partial Module modFAT32
                             startCluNum = nextCluNum
                         Else
                             'the end of cluLink
+                            ' Set the cluster to 0
+                            a(startCluNum * 4) = 0
+                            a(startCluNum * 4 + 1) = 0
+                            a(startCluNum * 4 + 2) = 0
+                            a(startCluNum * 4 + 3) = 0
                             startCluNum = nextCluNum
                             ' The contiguity breaks here, so the next cluster is visited with
                             ' bNewCluLink set and opens a new run.

@@ -274,8 +274,11 @@ NextTenMillionlCopy:
                         Else
                             tmpHandle = System.Runtime.InteropServices.GCHandle.Alloc(bytFileBuff, Runtime.InteropServices.GCHandleType.Pinned)
                             prtStart = tmpHandle.AddrOfPinnedObject
-                            System.Runtime.InteropServices.Marshal.Copy(prtStart, bytReturn, tmpPtr, 2097152)
-                            tmpPtr += 2097152
+                            cpyLen = 2097152
+                            If cpyLen > cNd.fileSize - tmpPtr Then cpyLen = cNd.fileSize - tmpPtr
+                            System.Runtime.InteropServices.Marshal.Copy(prtStart, bytReturn, tmpPtr, CInt(cpyLen))
+                            tmpHandle.Free()
+                            tmpPtr += CInt(cpyLen)
                             tmpTableCluLink.headCluLink(i) += TenMillionBytesToCluster
                             tmpTableCluLink.lenCluLink(i) -= TenMillionBytesToCluster
                             GoTo NextTenMillionlCopy
@@ -298,6 +301,7 @@ NextTenMillionlCopy:
                             If cpyLen > bytFileBuff.Length Then cpyLen = bytFileBuff.Length
                             If cpyLen > cNd.fileSize - tmpPtr Then cpyLen = cNd.fileSize - tmpPtr
                             System.Runtime.InteropServices.Marshal.Copy(prtStart, bytReturn, tmpPtr, CInt(cpyLen))
+                            tmpHandle.Free()
                             tmpPtr += CInt(cpyLen)
                             tmpTableCluLink.headCluLink(i) += tmpTableCluLink.lenCluLink(i)
                             tmpTableCluLink.lenCluLink(i) -= tmpTableCluLink.lenCluLink(i)
@@ -317,7 +321,7 @@ NextBigClusID:
         tmpHandle = Nothing
         Return bytReturn
 ReturnWithNothing:
-        Return bytReturn
+        Return Nothing
     End Function
     Public Function ExtractDeletedFileFAT32(ByVal cNd As dynNode) As Byte()
         Dim prtStart As IntPtr
@@ -354,6 +358,7 @@ ReturnWithNothing:
                         tmpHandle = System.Runtime.InteropServices.GCHandle.Alloc(bytFileBuff, Runtime.InteropServices.GCHandleType.Pinned)
                         prtStart = tmpHandle.AddrOfPinnedObject
                         System.Runtime.InteropServices.Marshal.Copy(prtStart, bytReturn, tmpPtr, 2097152)
+                        tmpHandle.Free()
                         tmpPtr += 2097152
                     End If
                 End If
@@ -371,6 +376,7 @@ ReturnWithNothing:
                         tmpHandle = System.Runtime.InteropServices.GCHandle.Alloc(bytFileBuff, Runtime.InteropServices.GCHandleType.Pinned)
                         prtStart = tmpHandle.AddrOfPinnedObject
                         System.Runtime.InteropServices.Marshal.Copy(prtStart, bytReturn, tmpPtr, cNd.fileSize - tmpPtr)
+                        tmpHandle.Free()
                         tmpPtr = cNd.fileSize - tmpPtr
                     End If
                 End If
@@ -386,7 +392,7 @@ ReturnWithNothing:
         tmpHandle = Nothing
         Return bytReturn
 ReturnWithNothing:
-        Return bytReturn
+        Return Nothing
     End Function
 
 End Module

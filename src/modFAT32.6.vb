@@ -58,7 +58,7 @@ Partial Module modFAT32
                 Application.DoEvents()
                 sectorNum = sectorNum + TenMillionBytesToCluster * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
                 '如果读的超出了总扇区则跳出
-                If sectorNum + 2097152 \ drvFul.bytesPerSector > drvFul.MBR(cNd.pPart - 1).logicalSectorsVolume Then
+                If sectorNum + 2097152 \ drvFul.bytesPerSector > drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + drvFul.MBR(cNd.pPart - 1).logicalSectorsVolume Then
                     bIsInvalid = True
                     Exit For
                 End If
@@ -111,10 +111,11 @@ Partial Module modFAT32
             If Not bIsInvalid Then '读剩下的R个簇
                 If R > 0 Then
                     sectorNum = sectorNum + TenMillionBytesToCluster * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
-                    ' The tail is read only if a full 2 MB span from its first sector fits in the
-                    ' volume. Otherwise the remaining clusters are skipped without an error entry,
-                    ' and the output keeps only the full chunks.
-                    If sectorNum + 2097152 \ drvFul.bytesPerSector <= drvFul.MBR(cNd.pPart - 1).logicalSectorsVolume Then '如果读的不超出总分区扇区...
+                    ' The tail is read only if its R clusters fit in the volume, which ends at its
+                    ' boot sector plus its size (sector numbers here count from the disk's start).
+                    ' Otherwise the remaining clusters are skipped without an error entry, and the
+                    ' output keeps only the full chunks.
+                    If sectorNum + R * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster <= drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + drvFul.MBR(cNd.pPart - 1).logicalSectorsVolume Then '如果读的不超出总分区扇区...
                         If Not FxSetFilePointer(hDisk, CLng(sectorNum * drvFul.bytesPerSector), 0) Then
                             ErrInfo &= "modFAT32<CopyDeletedFileFAT32>: Some errors have been occured while setting file pointer" + vbCrLf
                             If outStream IsNot Nothing Then

@@ -43,4 +43,20 @@ Public Class RecoverTests
         AssertSameBytes("fat/Docs/fragmented report.txt", Path.Combine(target, "Local Disk", "Docs", "fragmented report.txt"))
     End Sub
 
+    ' A disk image of its own: a deleted file in the last six clusters of its FAT32 volume, less than
+    ' a 2 MB read from its end, comes back whole.
+    <Test> Public Sub RecoverCopiesADeletedFileAtTheEndOfTheVolume()
+        Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
+        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), "fat-ends.img"))
+        Try
+            Program.Main.RefreshDriveInfo()
+            Program.Scan(1, 1, False)
+            Recover(True)
+            AssertSameBytes("ends/at the end.txt", Path.Combine(target, "FATENDS", "Deleted", "at the end.txt"))
+        Finally
+            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", disks)
+            Program.Main.RefreshDriveInfo()
+        End Try
+    End Sub
+
 End Class

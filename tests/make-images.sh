@@ -138,3 +138,35 @@ umount mnt; rmdir mnt
 dd if=ntfs.img of=small-clusters.img bs=512 seek=2048 conv=notrunc status=none
 rm ntfs.img
 echo "$out/disk0.img:$out/disk1.img"
+
+# ---- fat-ends.img (given only to the tests that scan it) ----
+# An MBR disk whose one FAT32 partition (1 sector a cluster) holds a live file of 2,097,000 bytes,
+# one 2 MB read's 4096 clusters with its last one not full, and a deleted file in the last six
+# clusters of the volume (the next-free hint of FSInfo points there before it is written).
+python3 - files/ends <<'PY'
+import os, sys
+d = sys.argv[1]; os.makedirs(d, exist_ok=True)
+def text(tag, size):
+    line = ('%s line ' % tag)
+    return ''.join('%s%06d\n' % (line, i) for i in range(size // (len(line) + 7) + 1))[:size].encode()
+open(os.path.join(d, 'two megabytes.txt'), 'wb').write(text('ends chunk', 2097000))
+open(os.path.join(d, 'at the end.txt'), 'wb').write(text('ends last', 3000))
+PY
+touch -d "$stamp" files/ends/*
+truncate -s $((40 * 2048 * 512)) fat.img
+mkfs.vfat -F 32 -s 1 -h 2048 -n FATENDS -i 454E4453 fat.img >/dev/null
+mcopy -m -i fat.img "files/ends/two megabytes.txt" "::/two megabytes.txt"
+python3 - <<'PY'
+import struct
+with open('fat.img', 'r+b') as img:
+    boot = img.read(512)
+    reserved, fats, total, fatsize, fsinfo = struct.unpack_from('<H', boot, 14)[0], boot[16], struct.unpack_from('<I', boot, 32)[0], struct.unpack_from('<I', boot, 36)[0], struct.unpack_from('<H', boot, 48)[0]
+    last = (total - reserved - fats * fatsize) // boot[13] + 1
+    img.seek(fsinfo * 512 + 492); img.write(struct.pack('<I', last - 6))
+PY
+mcopy -m -i fat.img "files/ends/at the end.txt" "::/at the end.txt"
+mdel -i fat.img "::/at the end.txt"
+truncate -s $(((2048 + 40 * 2048) * 512)) fat-ends.img
+printf 'label: dos\n2048,%s,c\n' $((40 * 2048)) | sfdisk -q fat-ends.img
+dd if=fat.img of=fat-ends.img bs=512 seek=2048 conv=notrunc status=none
+rm fat.img

@@ -107,8 +107,8 @@ Module modMFT
             End If
             Dim byteTempFixHead() As Byte
             '  (word#1-1)    (word#2-1)
-            ReDim byteTempFixHead((countFix0XAA - 1) * 2 - 1)
-            For i = 0 To (countFix0XAA - 1) * 2 - 1 Step 1
+            ReDim byteTempFixHead(countFix0XAA * 2 - 1)
+            For i = 0 To countFix0XAA * 2 - 1 Step 1
                 ' Copies the sequence number (bytes 0-1) and the saved words that follow it into
                 ' byteTempFixHead.
                 byteTempFixHead(i) = byteBufMFT(byteBufMFT(4) + i)
@@ -123,8 +123,8 @@ Module modMFT
                 End If
             Next
             ' Writes saved words back over the sequence number at stride ends before attributes
-            ' are parsed. For a 1024-byte record this loop runs only for i = 1.
-            For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 - 1 Step 1
+            ' are parsed. For a 1024-byte record this loop runs for i = 1 and 2.
+            For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 Step 1
                 byteBufMFT(512 * i - 2) = byteTempFixHead(2 * i)
                 byteBufMFT(512 * i - 1) = byteTempFixHead(2 * i + 1)
             Next
@@ -262,8 +262,8 @@ Module modMFT
                 End If
                 Dim byteTempFixHead() As Byte
                 '  (word#1-1)    (word#2-1)
-                ReDim byteTempFixHead((countFix0XAA - 1) * 2 - 1)
-                For i = 0 To (countFix0XAA - 1) * 2 - 1 Step 1
+                ReDim byteTempFixHead(countFix0XAA * 2 - 1)
+                For i = 0 To countFix0XAA * 2 - 1 Step 1
                     byteTempFixHead(i) = byteBufVolume(byteBufVolume(4) + i)
                 Next
                 For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 Step 1
@@ -273,7 +273,7 @@ Module modMFT
                         Return GetVolume
                     End If
                 Next
-                For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 - 1 Step 1
+                For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 Step 1
                     byteBufVolume(512 * i - 2) = byteTempFixHead(2 * i)
                     byteBufVolume(512 * i - 1) = byteTempFixHead(2 * i + 1)
                 Next
@@ -353,7 +353,7 @@ Module modMFT
                     ErrInfo = ErrInfo & "modMFT<GetVolume>: Some errors have been occured while setting file pointer" & vbCrLf
                     Return GetVolume
                 End If
-                If ReadFile(hDisk, byteBufVolume, DBR.sectorsPerFileRecord * DBR.BytesPerSector, 0, 0) = 0 Then
+                If ReadFile(hDisk, byteBufVolume, DBR.sectorsPerCluster * DBR.BytesPerSector, 0, 0) = 0 Then
                     ErrInfo = ErrInfo & "modMFT<GetVolume>: Some errors have been occured while reading sector data" & vbCrLf
                     Return GetVolume
                 End If
@@ -398,11 +398,14 @@ Module modMFT
                                         VolumeName = VolumeName & Chr(byteBufVolume(offsetRoot + i))
                                         i = i + 1
                                     Else
-                                        ' A space ends the label. Setting i to 11, the name field
-                                        ' length, stops the Do loop.
-                                        i = 11
+                                        ' A space is kept, as in a two-word label. The Do loop
+                                        ' stops at 11, the name field length, and the padding
+                                        ' spaces after the label are trimmed.
+                                        VolumeName = VolumeName & " "
+                                        i = i + 1
                                     End If
                                 Loop While i <> 11
+                                VolumeName = RTrim(VolumeName)
                                 ' The first live label entry wins.
                                 Exit While
                             Else
@@ -478,6 +481,7 @@ Module modMFT
                     End If
                 Next
                 For i = 1 To drvFast(pDrive).DBR(pPartFast - 1).sectorsPerFileRecord
+                    fixBitValue(0) = sectorsBuffer(sectorsBuffer(4) + 2 * i) : fixBitValue(1) = sectorsBuffer(sectorsBuffer(4) + 2 * i + 1)
                     sectorsBuffer(drvFast(pDrive).bytesPerSector * i - 2) = fixBitValue(0)
                     sectorsBuffer(drvFast(pDrive).bytesPerSector * i - 1) = fixBitValue(1)
                 Next
@@ -568,7 +572,7 @@ Module modMFT
                     ErrInfo += "modMFT<ReadVolume>: Some errors have been occured while setting file pointer" & vbCrLf
                     Return infoScan
                 End If
-                If ReadFile(hDisk, sectorsBuffer, drvFast(pDrive).DBR(pPartFast - 1).sectorsPerFileRecord * drvFast(pDrive).bytesPerSector, 0, 0) = 0 Then
+                If ReadFile(hDisk, sectorsBuffer, drvFast(pDrive).DBR(pPartFast - 1).sectorsPerCluster * drvFast(pDrive).bytesPerSector, 0, 0) = 0 Then
                     ErrInfo += "modMFT<ReadVolume>: Some errors have been occured while reading sector data" & vbCrLf
                     SaveToLogWithData(sectorsBuffer, pDrive)
                     Return infoScan
@@ -597,9 +601,11 @@ Module modMFT
                                         VolumeName += Chr(sectorsBuffer(offsetRoot + i))
                                         i = i + 1
                                     Else
-                                        i = 11
+                                        VolumeName += " "
+                                        i = i + 1
                                     End If
                                 Loop While i <> 11
+                                VolumeName = RTrim(VolumeName)
                                 Exit While
                             Else
                                 offsetRoot = offsetRoot + 32

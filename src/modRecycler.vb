@@ -493,7 +493,7 @@ Module modRecycler
             If P2 = -1 Then
                 Return retValue
             End If
-            Dim P3Attr0X20 As Integer = Check0X20NTFS(B, P2, curBlkFileRec.curFound0X20, curBlkFileRec.curFileRealSize, myRecycler.recyclerBinDelete(pointerSubRecyclerBin).cNdSR(pointerDeleteSI).pMFT, myRecycler.recyclerBinDelete(pointerSubRecyclerBin).cNdSR(pointerDeleteSI).pPart)
+            Dim P3Attr0X20 As Integer = Check0X20NTFS(B, P2, curBlkFileRec.curFound0X20, curBlkFileRec.curFileRealSize, myRecycler.recyclerBinDelete(pointerSubRecyclerBin).cNdSI(pointerDeleteSI).pMFT, myRecycler.recyclerBinDelete(pointerSubRecyclerBin).cNdSI(pointerDeleteSI).pPart)
             If P3Attr0X20 = -1 Then
                 Return retValue
             End If
@@ -510,7 +510,7 @@ Module modRecycler
                 Return retValue
             End If
 
-            Dim p6 As Integer = Check0X80NTFS(B, curBlkFileRec.curFileRealSize, curBlkFileRec.curPointerRecord, P5, pointerSubRecyclerBin, pointerDeleteSI, myRecycler.recyclerBinDelete(pointerSubRecyclerBin).cNdSR(pointerDeleteSI).pMFT, myRecycler.recyclerBinDelete(pointerSubRecyclerBin).cNdSR(pointerDeleteSI).pPart)
+            Dim p6 As Integer = Check0X80NTFS(B, curBlkFileRec.curFileRealSize, curBlkFileRec.curPointerRecord, P5, pointerSubRecyclerBin, pointerDeleteSI, myRecycler.recyclerBinDelete(pointerSubRecyclerBin).cNdSI(pointerDeleteSI).pMFT, myRecycler.recyclerBinDelete(pointerSubRecyclerBin).cNdSI(pointerDeleteSI).pPart)
             If p6 = -1 Then
                 Return retValue
             End If

@@ -43,6 +43,26 @@ Public Class NtfsScanTests
         Assert.That(Listing(myFileType.RtNd).Where(Function(e) e.Contains("recycled notes") OrElse e.Contains("ABC123")), [Is].EqualTo({lanFAT32(3) & "/TXT/" & entry}))
     End Sub
 
+    ' label-and-bin.img's recycle bin: a $I entry whose $R is gone comes before a whole pair, and
+    ' the pair's $R still takes the name its own $I holds.
+    <Test> Public Sub RecycledFileKeepsItsNameBesideAnEntryWithoutData()
+        Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
+        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), "label-and-bin.img"))
+        Try
+            Program.Main.RefreshDriveInfo()
+            Dim errBefore As Integer = Len(ErrInfo)
+            Program.Scan(1, 2, False)
+            Dim notes As String = Original("ntfs/Docs/notes.txt")
+            Dim bin As String = "BINDISK/$RECYCLE.BIN/", sid As String = bin & "S-1-5-21-1004336348-1177238915-682003330-1000/"
+            Assert.That(Listing(myPathType.RtNd).Where(Function(e) e.StartsWith(bin)), [Is].EqualTo(
+                {bin, sid, sid & "recycled notes.txt|" & New FileInfo(notes).Length & "|" & Format(File.GetLastWriteTime(notes), "yyyy/MM/dd HH:mm:ss")}))
+            Assert.That(Mid(ErrInfo, errBefore + 1), Does.Not.Contain("modRecycler"))
+        Finally
+            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", disks)
+            Program.Main.RefreshDriveInfo()
+        End Try
+    End Sub
+
     ' A disk image of its own, listed for this test alone: its NTFS partition has 512-byte clusters,
     ' smaller than its 1 KiB file records, and the quick scan still reads every $MFT run.
     <Test> Public Sub QuickScanListsFilesWhenClustersAreSmallerThanFileRecords()

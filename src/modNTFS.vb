@@ -98,9 +98,9 @@ Partial Module modNTFS
             End If
 
             'Read Modified Values and Check Modified Values in File Record
-            Dim extractModifiedValue(modifiedNumber * 2S - 3) As Byte
+            Dim extractModifiedValue(modifiedNumber * 2S - 1) As Byte
             Dim i As Integer
-            For i = 0 To modifiedNumber * 2S - 3
+            For i = 0 To modifiedNumber * 2S - 1
                 extractModifiedValue(i) = dataBytes(pointerInBlock + dataBytes(pointerInBlock + CInt(FILE_REC_NTFS.OFFSET_FILERECORD_GET_MODIFIED_VALUE)) + i)
             Next
             For i = 1 To drvFul.bytesPerSector * drvFul.DBR(pPartition - 1).sectorsPerFileRecord \ MFTSectorsPerFileRecord
@@ -111,7 +111,7 @@ Partial Module modNTFS
             Next
 
             'Modify current modified values for each fixed file record
-            For i = 1 To drvFul.bytesPerSector * drvFul.DBR(pPartition - 1).sectorsPerFileRecord \ MFTSectorsPerFileRecord - 1
+            For i = 1 To drvFul.bytesPerSector * drvFul.DBR(pPartition - 1).sectorsPerFileRecord \ MFTSectorsPerFileRecord
                 dataBytes(pointerInBlock + MFTSectorsPerFileRecord * i - 2S) = extractModifiedValue(2S * i)
                 dataBytes(pointerInBlock + MFTSectorsPerFileRecord * i - 1S) = extractModifiedValue(2S * i + 1S)
             Next
@@ -450,6 +450,9 @@ Partial Module modNTFS
                 'Skips to the next attribute
                 lenFileName = dataBytes(header0X30 + CInt(FILE_REC_NTFS.OFFSET_0X30_GET_0X30_LENGTH)) + _
                 dataBytes(header0X30 + CInt(FILE_REC_NTFS.OFFSET_0X30_GET_0X30_LENGTH) + 1S) * 256
+                If lenFileName = 0S Then
+                    Exit Function
+                End If
                 header0X30 = header0X30 + lenFileName
             End While
             'Skips to the next attribute
@@ -1033,12 +1036,12 @@ Partial Module modNTFS
                 k = InStrRev(CopyDestination, "\")
                 fileName = Mid(CopyDestination, k + 1)
                 'Write to file directly
-                Dim fStream As New System.IO.FileStream(CopyDestination, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.None)
-                While fStream.CanWrite = False
-                    Application.DoEvents()
-                End While
-                fStream.Write(dataBytes, beginPosOfResidentHeaderInfo, CInt(cNd.fileSize))
-                fStream.Close()
+                Using fStream As New System.IO.FileStream(CopyDestination, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.None)
+                    While fStream.CanWrite = False
+                        Application.DoEvents()
+                    End While
+                    fStream.Write(dataBytes, beginPosOfResidentHeaderInfo, CInt(cNd.fileSize))
+                End Using
                 If bPathType = True Then
                     myPathType.accCopyFileSize = myPathType.accCopyFileSize + cNd.fileSize
                     myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
@@ -1288,9 +1291,9 @@ Partial Module modNTFS
         Dim writedSizes As Long
         Dim extractByte() As Byte
         Dim ReadOutputFile As System.IO.FileStream
-        Dim k As Integer = InStr(CopyDestination, "~")
-        If k <> 0 And System.IO.File.Exists(CopyDestination) = True Then
-            CopyDestination = CopyDestination.Replace("~", "_")
+        Dim k As Integer = InStrRev(CopyDestination, "\")
+        If InStr(Mid(CopyDestination, k + 1), "~") <> 0 And System.IO.File.Exists(CopyDestination) = True Then
+            CopyDestination = Left(CopyDestination, k) & Mid(CopyDestination, k + 1).Replace("~", "_")
         End If
         ReadOutputFile = New System.IO.FileStream(CopyDestination, _
                         IO.FileMode.Create, _
@@ -1632,6 +1635,10 @@ errHandler:
                 End If
             Next
             For i As Integer = 0S To dataRunFile.nDataRun - 1S
+                'A sparse run is not read: its bytes are zeros
+                If dataRunFile.Invalid(i) = True Then
+                    ReDim extractByte(2 * 1024 * 1024 - 1)
+                End If
                 'Length allocated exceeds 2MB
                 Dim length10MBytesWriteLoop As Integer = (dataRunFile.dataRunLen(i) - 1S) \ TenMillionBytesToCluster
                 Dim IntegerModLen10MBytes As Integer = dataRunFile.dataRunLen(i) - length10MBytesWriteLoop * TenMillionBytesToCluster
@@ -1806,11 +1813,15 @@ errHandler:
                     End If
                 End If
             Next
+            extractByte = Nothing
+            Exit Function
         Catch ex As Exception
             ErrInfo = ErrInfo & "modNTFS<ExtractLargeFileRecordNTFS>: " & ex.ToString & vbCrLf
         End Try
 
 errHandler:
+        'A part read is no file content
+        ExtractLargeFileRecordNTFS = Nothing
         extractByte = Nothing
         extractByte = Nothing
         If handleExtractByte.IsAllocated Then
@@ -2306,6 +2317,8 @@ errHandler:
         Dim i As Integer
         Dim j As Integer
         Try
+            'Marked before its parent is looked for, so that a parent group waiting on this one is not read again
+            foldersNTFS.bcNdCreated = True
             'Find parent if the folder under lost node
             bFound = False
             For i = 0S To drvFul.PartDirFileNTFS(pPartition - 1S).nLostDir - 1S
@@ -2324,6 +2337,10 @@ errHandler:
                     End If
                 End If
             Next
+            'Parents that point at each other: the group waiting on this one goes under a placeholder
+            If bFound = True AndAlso drvFul.PartDirFileNTFS(pPartition - 1S).lostDir(i).bcNdCreated = True AndAlso drvFul.PartDirFileNTFS(pPartition - 1S).lostDir(i).lostRecDir(j).cNdMy Is Nothing Then
+                bFound = False
+            End If
             If bFound = True Then
                 If drvFul.PartDirFileNTFS(pPartition - 1S).lostDir(i).lostRecDir(j).cNdMy Is Nothing Then
                     ReadLostFileRecordDirectoryNTFS(drvFul.PartDirFileNTFS(pPartition - 1S).lostDir(i), i, pPartition)
@@ -2361,7 +2378,6 @@ errHandler:
                     GetLostFolderFileUnderScatterNodeNTFS(foldersNTFS, SCATTER_NUM.FullScatter, pPartition)
                 End If
             End If
-            foldersNTFS.bcNdCreated = True
         Catch ex As Exception
             ErrInfo = ErrInfo & "modNTFS<CreateLostFolderFileUnderLostParentNTFS>: " & ex.ToString & vbCrLf
         End Try
@@ -2372,6 +2388,8 @@ errHandler:
         Dim i As Integer
         Dim j As Integer
         Try
+            'Marked before its parent is looked for, so that a parent group waiting on this one is not read again
+            foldersNTFS.bcNdCreated = True
             'Find parent if the folder under deleted node
             bFound = False
             For i = 0S To drvFul.PartDirFileNTFS(pPartition - 1S).nDelDir - 1S
@@ -2390,6 +2408,10 @@ errHandler:
                     End If
                 End If
             Next
+            'Parents that point at each other: the group waiting on this one goes under a placeholder
+            If bFound = True AndAlso drvFul.PartDirFileNTFS(pPartition - 1S).delDir(i).bcNdCreated = True AndAlso drvFul.PartDirFileNTFS(pPartition - 1S).delDir(i).delRecDir(j).cNdMy Is Nothing Then
+                bFound = False
+            End If
             If bFound = True Then
                 If drvFul.PartDirFileNTFS(pPartition - 1S).delDir(i).delRecDir(j).cNdMy Is Nothing Then
                     ReadDelFileRecordDirectoryNTFS(drvFul.PartDirFileNTFS(pPartition - 1S).delDir(i), i, pPartition)
@@ -2398,7 +2420,6 @@ errHandler:
             Else
                 GetDelFolderFileUnderScatterNodeNTFS(foldersNTFS, SCATTER_NUM.FullScatter, pPartition)
             End If
-            foldersNTFS.bcNdCreated = True
         Catch ex As Exception
             ErrInfo = ErrInfo & "modNTFS<CreateDelFolderFileUnderDelParentNTFS>: " & ex.ToString & vbCrLf
         End Try
@@ -2540,6 +2561,7 @@ errHandler:
         Dim trDRecNum() As Long = New Long() {}
         Dim nDRecNum As Integer
         Dim sIndex As Boolean
+        Dim nDataRunBefore As Integer = returnData.nDataRun
         Try
             If headerDataRunSmallIndex > 0 Then
                 position = headerDataRunSmallIndex
@@ -2618,8 +2640,8 @@ errHandler:
                         If returnData.dataRun(returnData.nDataRun - 1S) >= 256 ^ i / 2 Then
                             returnData.dataRun(returnData.nDataRun - 1S) = returnData.dataRun(returnData.nDataRun - 1S) - CLng(256 ^ i)
                         End If
-                        'If not first content of data run
-                        If returnData.nDataRun >= 2S Then
+                        'If not first content of data run of this attribute: the first run of each extent counts from cluster 0
+                        If returnData.nDataRun >= nDataRunBefore + 2S Then
                             returnData.dataRun(returnData.nDataRun - 1S) = returnData.dataRun(returnData.nDataRun - 1S) + returnData.dataRun(returnData.nDataRun - 2S)
                         End If
                         'Get length of cluster

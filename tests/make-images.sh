@@ -138,3 +138,90 @@ umount mnt; rmdir mnt
 dd if=ntfs.img of=small-clusters.img bs=512 seek=2048 conv=notrunc status=none
 rm ntfs.img
 echo "$out/disk0.img:$out/disk1.img"
+
+# ---- fragmented.img (given only to the tests that scan it): an MBR disk whose one NTFS partition
+# (512-byte clusters) holds "sparse.bin" (data, a hole, data) and "many runs.bin", one cluster of
+# data then one of hole 1200 times, whose runs fill several extension records. ntfs-3g keeps part
+# of them in the base record and puts the list of records outside it; here the base record is
+# rewritten the way Windows keeps such a file: base record with $STANDARD_INFORMATION, a resident
+# $ATTRIBUTE_LIST and $FILE_NAME, and every $DATA extent in an extension record.
+python3 - files/fragmented <<'PY'
+import os, sys
+d = sys.argv[1]; os.makedirs(d, exist_ok=True)
+open(os.path.join(d, 'sparse.bin'), 'wb').write(b'S' * 4096 + bytes(61440) + b'T' * 4096)
+many = b''.join(('cluster %05d ' % c).encode().ljust(512, b'.') if c % 2 == 0 else bytes(512) for c in range(2400))
+open(os.path.join(d, 'many runs.bin'), 'wb').write(many)
+PY
+touch -d "$stamp" files/fragmented/*
+truncate -s $(((2048 + 32 * 1024) * 512)) fragmented.img
+printf 'label: dos\n2048,%s,7\n' $((32 * 1024)) | sfdisk -q fragmented.img
+truncate -s $((32 * 1024 * 512)) ntfs.img
+mkntfs -F -Q -q -c 512 -H 255 -S 63 -L FRAGMENTS --partition-start 2048 ntfs.img 2>/dev/null
+mkdir -p mnt; ntfs-3g ntfs.img mnt
+python3 - files/fragmented mnt <<'PY'
+import sys
+src, mnt = sys.argv[1], sys.argv[2]
+for name in ('sparse.bin', 'many runs.bin'):
+    data = open(src + '/' + name, 'rb').read()
+    with open(mnt + '/' + name, 'wb', buffering=0) as f:
+        for c in range(0, len(data), 512):
+            if any(data[c:c + 512]): f.seek(c); f.write(data[c:c + 512])
+        f.truncate(len(data))
+PY
+touch -d "$stamp" mnt/*.bin
+umount mnt; rmdir mnt
+python3 - ntfs.img <<'PY'
+import struct, sys
+img = open(sys.argv[1], 'r+b')
+boot = img.read(512)
+cluster = struct.unpack_from('<H', boot, 11)[0] * boot[13]
+mft = struct.unpack_from('<q', boot, 0x30)[0] * cluster
+def read(n):
+    img.seek(mft + n * 1024); r = bytearray(img.read(1024))
+    usa = struct.unpack_from('<H', r, 4)[0]
+    for i in (1, 2): r[i * 512 - 2:i * 512] = r[usa + 2 * i:usa + 2 * i + 2]
+    return r
+def write(n, r):
+    usa = struct.unpack_from('<H', r, 4)[0]
+    for i in (1, 2): r[usa + 2 * i:usa + 2 * i + 2] = r[i * 512 - 2:i * 512]; r[i * 512 - 2:i * 512] = r[usa:usa + 2]
+    img.seek(mft + n * 1024); img.write(r)
+def attrs(r):
+    p = struct.unpack_from('<H', r, 20)[0]
+    while struct.unpack_from('<I', r, p)[0] != 0xFFFFFFFF:
+        n = struct.unpack_from('<I', r, p + 4)[0]; yield r[p:p + n]; p += n
+def put(n, r, items):
+    p = struct.unpack_from('<H', r, 20)[0]
+    for i, a in enumerate(items):
+        a = bytearray(a); struct.pack_into('<H', a, 14, i); r[p:p + len(a)] = a; p += len(a)
+    r[p:p + 8] = b'\xff\xff\xff\xff\0\0\0\0'
+    struct.pack_into('<IH', r, 24, p + 8, len(items)); struct.pack_into('<H', r, 40, len(items))
+    write(n, r)
+    return [(n, struct.unpack_from('<H', r, 16)[0], i) for i in range(len(items))]
+# The base record of "many runs.bin": the one its $FILE_NAME's record points to.
+for n in range(16, 200):
+    r = read(n)
+    fn = [a for a in attrs(r) if a[:4] == b'\x30\0\0\0'] if r[:4] == b'FILE' else []
+    if fn and fn[0][24 + 66:24 + 66 + 26].decode('utf-16-le') == 'many runs.bin':
+        name_rec, name_attr, base = n, fn[0], struct.unpack_from('<I', r, 32)[0]
+        break
+b = read(base)
+si, alist, data = [a for a in attrs(b) if a[:4] in (b'\x10\0\0\0', b'\x20\0\0\0', b'\x80\0\0\0')]
+assert alist[8] == 1 and data[8] == 1 and struct.unpack_from('<q', data, 16)[0] == 0
+# The old list (non-resident, one run): its $DATA extents after the first stay where they are.
+head = alist[struct.unpack_from('<H', alist, 32)[0]]
+lcn = int.from_bytes(alist[struct.unpack_from('<H', alist, 32)[0] + 1 + (head & 15):][:head >> 4], 'little', signed=True)
+img.seek(lcn * cluster); old = img.read(struct.unpack_from('<q', alist, 48)[0])
+extents, p = [], 0
+while p < len(old):
+    if old[p:p + 4] == b'\x80\0\0\0' and struct.unpack_from('<q', old, p + 8)[0] > 0: extents.append(bytearray(old[p:p + 32]))
+    p += struct.unpack_from('<H', old, p + 4)[0]
+# The first extent goes to the record that held the name, the name to the base record.
+first = put(name_rec, read(name_rec), [data])[0]
+def entry(kind, vcn, ref):
+    return struct.pack('<IHBBqIHHH', kind, 32, 0, 26, vcn, ref[0], 0, ref[1], ref[2]) + bytes(6)
+value = entry(0x10, 0, (base, struct.unpack_from('<H', b, 16)[0], 0)) + entry(0x30, 0, (base, struct.unpack_from('<H', b, 16)[0], 2)) + entry(0x80, 0, first) + b''.join(extents)
+resident = struct.pack('<IIBBHHHIHBB', 0x20, 24 + len(value), 0, 0, 24, 0, 0, len(value), 24, 0, 0) + value
+put(base, b, [si, resident, name_attr])
+PY
+dd if=ntfs.img of=fragmented.img bs=512 seek=2048 conv=notrunc status=none
+rm ntfs.img

@@ -716,7 +716,7 @@ Partial Module modNTFS
                     End If
                     Dim pinnedDataBuffer As GCHandle = GCHandle.Alloc(extractByte0X20INFO2, GCHandleType.Pinned)
                     Dim bufferPtr As IntPtr = pinnedDataBuffer.AddrOfPinnedObject()
-                    Dim bufferPtrNow As New IntPtr(bufferPtr.ToInt32 + Runtime.InteropServices.Marshal.SizeOf(extractByte0X20INFO2(0)) * lengthBefore)
+                    Dim bufferPtrNow As New IntPtr(bufferPtr.ToInt64 + Runtime.InteropServices.Marshal.SizeOf(extractByte0X20INFO2(0)) * lengthBefore)
                     Runtime.InteropServices.Marshal.Copy(buffer, 0, bufferPtrNow, dataRun.dataRunLen(i) * drvFul.DBR(pPartition - 1S).sectorsPerCluster * drvFul.bytesPerSector)
                     If pinnedDataBuffer.IsAllocated Then
                         pinnedDataBuffer.Free()

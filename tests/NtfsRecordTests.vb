@@ -1,5 +1,5 @@
 ' NTFS file records as the scan and the copy read them: runs over several extension records,
-' sparse runs, and folder groups whose parents point at each other.
+' sparse runs, an older Windows' INFO2, and folder groups whose parents point at each other.
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class NtfsRecordTests
 
@@ -14,10 +14,10 @@ Public Class NtfsRecordTests
         Return all
     End Function
 
-    ' A disk image of its own (make-images.sh's fragmented.img), listed and quick-scanned for body alone.
-    Private Shared Sub OnFragmentedDisk(body As Action)
+    ' A disk image of its own (make-images.sh's records.img), listed and quick-scanned for body alone.
+    Private Shared Sub OnRecordsDisk(body As Action)
         Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
-        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), "fragmented.img"))
+        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), "records.img"))
         Try
             Program.Main.RefreshDriveInfo()
             Program.Scan(1, 1, False)
@@ -34,13 +34,13 @@ Public Class NtfsRecordTests
         Dim target As String = Path.Combine(Path.GetTempPath(), "recovered-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(target)
         Try
-            OnFragmentedDisk(Sub()
+            OnRecordsDisk(Sub()
                                  Program.Main.tabRecover.SelectedTab = Program.Main.tPath
                                  copyFileFolder = target
                                  progType = PROGRESS_TYPE.RECOVER_FILE_PROGRESS
                                  Progress.ShowDialog()
                              End Sub)
-            Assert.AreEqual(File.ReadAllBytes(Original("fragmented/many runs.bin")), File.ReadAllBytes(Path.Combine(target, "FRAGMENTS", "many runs.bin")))
+            Assert.AreEqual(File.ReadAllBytes(Original("records/many runs.bin")), File.ReadAllBytes(Path.Combine(target, "RECORDS", "many runs.bin")))
         Finally
             Directory.Delete(target, True)
         End Try
@@ -48,10 +48,20 @@ Public Class NtfsRecordTests
 
     ' What the preview reads of a file (modGDI): a hole is zeros, not the bytes read before it.
     <Test> Public Sub PreviewReadsHoleOfSparseFileAsZeros()
-        OnFragmentedDisk(Sub()
+        OnRecordsDisk(Sub()
                              OpenDisk(drvFast(pDrvFast - 1).drvHandle)
-                             Assert.AreEqual(File.ReadAllBytes(Original("fragmented/sparse.bin")), ExtractFileRecordNTFS(Find(myPathType.RtNd, "FRAGMENTS", "sparse.bin")))
+                             Assert.AreEqual(File.ReadAllBytes(Original("records/sparse.bin")), ExtractFileRecordNTFS(Find(myPathType.RtNd, "RECORDS", "sparse.bin")))
                          End Sub)
+    End Sub
+
+    ' RECYCLER\<SID>\INFO2 names the recycled Dc1.txt after the file it was (ReadINFO20NTFS).
+    <Test> Public Sub RecycledFileOfOlderWindowsShowsUnderItsOriginalName()
+        Dim errBefore As Integer = Len(ErrInfo)
+        OnRecordsDisk(Sub()
+                          Dim sid As String = "RECORDS/RECYCLER/S-1-5-21-1004336348-1177238915-682003330-1000/"
+                          Assert.That(Listing(myPathType.RtNd).Where(Function(e) e.StartsWith(sid)), [Is].EquivalentTo({sid, sid & "INFO2", sid & "old report.txt"}))
+                      End Sub)
+        Assert.That(Mid(ErrInfo, errBefore + 1), Does.Not.Contain("modNTFS"))
     End Sub
 
     Private Shared Sub Save(flag As FILE_DIR_FLAG_NTFS, recNum As Long, name As String, parent As Long)

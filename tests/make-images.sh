@@ -139,27 +139,28 @@ dd if=ntfs.img of=small-clusters.img bs=512 seek=2048 conv=notrunc status=none
 rm ntfs.img
 echo "$out/disk0.img:$out/disk1.img"
 
-# ---- fragmented.img (given only to the tests that scan it): an MBR disk whose one NTFS partition
-# (512-byte clusters) holds "sparse.bin" (data, a hole, data) and "many runs.bin", one cluster of
-# data then one of hole 1200 times, whose runs fill several extension records. ntfs-3g keeps part
-# of them in the base record and puts the list of records outside it; here the base record is
-# rewritten the way Windows keeps such a file: base record with $STANDARD_INFORMATION, a resident
-# $ATTRIBUTE_LIST and $FILE_NAME, and every $DATA extent in an extension record.
-python3 - files/fragmented <<'PY'
+# ---- records.img (given only to the tests that scan it): an MBR disk whose one NTFS partition
+# (512-byte clusters) holds a recycled file of an older Windows (RECYCLER\<SID>\Dc1.txt, named in
+# INFO2), "sparse.bin" (data, a hole, data) and "many runs.bin", one cluster of data then one of
+# hole 1200 times, whose runs fill several extension records. ntfs-3g keeps part of them in the
+# base record and puts the list of records outside it; here the base record is rewritten the way
+# Windows keeps such a file: $STANDARD_INFORMATION, a resident $ATTRIBUTE_LIST and $FILE_NAME, and
+# every $DATA extent in an extension record.
+python3 - files/records <<'PY'
 import os, sys
 d = sys.argv[1]; os.makedirs(d, exist_ok=True)
 open(os.path.join(d, 'sparse.bin'), 'wb').write(b'S' * 4096 + bytes(61440) + b'T' * 4096)
 many = b''.join(('cluster %05d ' % c).encode().ljust(512, b'.') if c % 2 == 0 else bytes(512) for c in range(2400))
 open(os.path.join(d, 'many runs.bin'), 'wb').write(many)
 PY
-touch -d "$stamp" files/fragmented/*
-truncate -s $(((2048 + 32 * 1024) * 512)) fragmented.img
-printf 'label: dos\n2048,%s,7\n' $((32 * 1024)) | sfdisk -q fragmented.img
+touch -d "$stamp" files/records/*
+truncate -s $(((2048 + 32 * 1024) * 512)) records.img
+printf 'label: dos\n2048,%s,7\n' $((32 * 1024)) | sfdisk -q records.img
 truncate -s $((32 * 1024 * 512)) ntfs.img
-mkntfs -F -Q -q -c 512 -H 255 -S 63 -L FRAGMENTS --partition-start 2048 ntfs.img 2>/dev/null
+mkntfs -F -Q -q -c 512 -H 255 -S 63 -L RECORDS --partition-start 2048 ntfs.img 2>/dev/null
 mkdir -p mnt; ntfs-3g ntfs.img mnt
-python3 - files/fragmented mnt <<'PY'
-import sys
+python3 - files/records mnt <<'PY'
+import os, struct, sys
 src, mnt = sys.argv[1], sys.argv[2]
 for name in ('sparse.bin', 'many runs.bin'):
     data = open(src + '/' + name, 'rb').read()
@@ -167,6 +168,12 @@ for name in ('sparse.bin', 'many runs.bin'):
         for c in range(0, len(data), 512):
             if any(data[c:c + 512]): f.seek(c); f.write(data[c:c + 512])
         f.truncate(len(data))
+bin_ = mnt + '/RECYCLER/S-1-5-21-1004336348-1177238915-682003330-1000'
+os.makedirs(bin_)
+open(bin_ + '/Dc1.txt', 'w').write('recycled in an older Windows\n' * 40)
+path = 'C:\\Docs\\old report.txt'
+record = path.encode('ascii').ljust(260, b'\0') + struct.pack('<IIqI', 1, 2, 133597000000000000, 1160) + path.encode('utf-16-le').ljust(520, b'\0')
+open(bin_ + '/INFO2', 'wb').write(struct.pack('<5I', 5, 0, 0, 800, 0) + record)
 PY
 touch -d "$stamp" mnt/*.bin
 umount mnt; rmdir mnt
@@ -223,5 +230,5 @@ value = entry(0x10, 0, (base, struct.unpack_from('<H', b, 16)[0], 0)) + entry(0x
 resident = struct.pack('<IIBBHHHIHBB', 0x20, 24 + len(value), 0, 0, 24, 0, 0, len(value), 24, 0, 0) + value
 put(base, b, [si, resident, name_attr])
 PY
-dd if=ntfs.img of=fragmented.img bs=512 seek=2048 conv=notrunc status=none
+dd if=ntfs.img of=records.img bs=512 seek=2048 conv=notrunc status=none
 rm ntfs.img

@@ -1820,7 +1820,7 @@ errHandler:
         End Try
 
 errHandler:
-        'A part read is no file content
+        'A file read only in part gives no content
         ExtractLargeFileRecordNTFS = Nothing
         extractByte = Nothing
         extractByte = Nothing
@@ -2337,7 +2337,7 @@ errHandler:
                     End If
                 End If
             Next
-            'Parents that point at each other: the group waiting on this one goes under a placeholder
+            'The parent's group is still being read and waits on this one (parents that point at each other): this group goes under a placeholder
             If bFound = True AndAlso drvFul.PartDirFileNTFS(pPartition - 1S).lostDir(i).bcNdCreated = True AndAlso drvFul.PartDirFileNTFS(pPartition - 1S).lostDir(i).lostRecDir(j).cNdMy Is Nothing Then
                 bFound = False
             End If
@@ -2408,7 +2408,7 @@ errHandler:
                     End If
                 End If
             Next
-            'Parents that point at each other: the group waiting on this one goes under a placeholder
+            'The parent's group is still being read and waits on this one (parents that point at each other): this group goes under a placeholder
             If bFound = True AndAlso drvFul.PartDirFileNTFS(pPartition - 1S).delDir(i).bcNdCreated = True AndAlso drvFul.PartDirFileNTFS(pPartition - 1S).delDir(i).delRecDir(j).cNdMy Is Nothing Then
                 bFound = False
             End If

@@ -448,14 +448,10 @@ Module modMBR
                 'obtem um MBR e carrega o MBR, o'MBR' assinado de acordo com a estrutura de dados extraídos da informação para cada um MBR
                 partitionStatus = FormatMBR(getBuffer, getNum, MBR)
 
-                ' An unused entry ends the scan of this table at once with -1. The caller sees
-                ' failure even when earlier entries of the same table were already added to
-                ' drvFast.
+                ' An unused entry adds no partition; the entries after it are still read.
                 If partitionStatus = MBR_FILE_SYSTEM_FLAGS.PARTITION_NOT_USED Then
-                    'Se este disco não está bem formatado 
-                    'Pule o Disco
-                    GetMBR_FLAG = GetMBR_FLAG
-                    Return GetMBR_FLAG
+                    'Pule a entrada
+                    Continue For
 
                 ElseIf partitionStatus = MBR_FILE_SYSTEM_FLAGS.PARTITION_EXPAND Then
                     'Disk Partitioning contém várias partições estendidas têm de ser recursivas para obter os dados contidos em todas as partições
@@ -564,7 +560,8 @@ Module modMBR
 
                     ' On an exit here, i is the index of the logical disk whose serial matches
                     ' this boot sector. The name, file system and label below are read at that
-                    ' index.
+                    ' index. With no match (a partition without a drive letter) i ends at
+                    ' pointLogicalDisk and the fallback texts below are used.
                     For i = 0 To myComputer.myDisk(pDrive).pointLogicalDisk - 1
 
                         If DBR.partitionType = DBR_FILE_SYSTEM_FLAGS.PARTITION_NTFS Then
@@ -588,7 +585,7 @@ Module modMBR
                     'Armazenar o nome do disco, ponto de montagem
                     ReDim Preserve drvFast(pDrive).dskName(pPartFast - 1)
                     'Disco rígido VHD Physical No hay Nombre，Por lo que aquí el Nombre se convierte Vacia
-                    If myComputer.myDisk(pDrive).diskName IsNot Nothing Then
+                    If i < myComputer.myDisk(pDrive).pointLogicalDisk Then
                         drvFast(pDrive).dskName(pPartFast - 1) = myComputer.myDisk(pDrive).diskName(i)
                     Else
                         drvFast(pDrive).dskName(pPartFast - 1) = ""
@@ -597,7 +594,7 @@ Module modMBR
                     'Guardar o nome do tipo de sistema de arquivos
                     ReDim Preserve drvFast(pDrive).dskPartFormat(pPartFast - 1)
 
-                    If myComputer.myDisk(pDrive).FileSystem IsNot Nothing Then
+                    If i < myComputer.myDisk(pDrive).pointLogicalDisk Then
                         drvFast(pDrive).dskPartFormat(pPartFast - 1) = myComputer.myDisk(pDrive).FileSystem(i)
                     Else
                         ' Without per-volume data, fixed fallback texts from lanWMI are used for
@@ -608,7 +605,7 @@ Module modMBR
                     'Guardar o nome sistema de arquivos
                     ReDim Preserve drvFast(pDrive).dskVolume(pPartFast - 1)
 
-                    If myComputer.myDisk(pDrive).diskVolumeLabel IsNot Nothing Then
+                    If i < myComputer.myDisk(pDrive).pointLogicalDisk Then
                         drvFast(pDrive).dskVolume(pPartFast - 1) = myComputer.myDisk(pDrive).diskVolumeLabel(i)
                     Else
                         drvFast(pDrive).dskVolume(pPartFast - 1) = lanWMI(0)
@@ -617,11 +614,11 @@ Module modMBR
                     'Guardar o tamanho da tabela de arquivos
                     ReDim Preserve drvFast(pDrive).dskTotalSize(pPartFast - 1)
 
-                    ' A checked entry is sized from its own fields: (start + length) × bytes per
-                    ' sector. For example, (2048 + 1,000,000) × 512 = 513,048,576 bytes, logged as
-                    ' 0.5G. Otherwise the whole disk's sector count is used.
+                    ' A checked entry is sized from its own length × bytes per sector. For
+                    ' example, 1,000,000 × 512 = 512,000,000 bytes, logged as 0.5G. Otherwise the
+                    ' whole disk's sector count is used.
                     If MBR.bIntegrity Then
-                        drvFast(pDrive).dskTotalSize(pPartFast - 1) = (drvFast(pDrive).MBR(pPartFast - 1).logicalStartSectors + drvFast(pDrive).MBR(pPartFast - 1).logicalSectorsVolume) * drvFast(pDrive).bytesPerSector
+                        drvFast(pDrive).dskTotalSize(pPartFast - 1) = drvFast(pDrive).MBR(pPartFast - 1).logicalSectorsVolume * drvFast(pDrive).bytesPerSector
                         ErrInfo &= "Disk " & pDrive.ToString & " " & drvFast(pDrive).dskVolume(pPartFast - 1) & " (" & drvFast(pDrive).dskName(pPartFast - 1) & ") " & Format(drvFast(pDrive).dskTotalSize(pPartFast - 1) / (1024 * 1024 * 1024), "##,#0.0") & "G " & drvFast(pDrive).dskPartFormat(pPartFast - 1) & " OK" & vbCrLf
                     Else
                         drvFast(pDrive).dskTotalSize(pPartFast - 1) = drvFast(pDrive).tSectors * drvFast(pDrive).bytesPerSector

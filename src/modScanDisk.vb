@@ -365,6 +365,7 @@ Err:
                             'Because root folder has less priority than the front partitions,
                             'I think we don't need drvFul.DBR(pPartFul - 1).volumeNumberNTFS = bufDBR.volumeNumberNTFS And volumeNumber64NTFS = bufDBR.volumeNumber64NTFS
                             'different to the right value, just treat it as a DBR backup and the next sub routine will deal with it.
+                            bufDBR.absoluteSectorsNum = drvFul.DBR(i).absoluteSectorsNum
                             drvFul.DBR(i) = bufDBR
                             drvFul.DBR(i).bIntegrity = True
                             drvFul.DBR(i).absoluteBackupSectorsNum = absoluateSectorsNum
@@ -496,7 +497,7 @@ Static_Section:
                     'FAT32 partition process
                     drvFul.MBR(pPartFul - 1).partitionType = MBR_FILE_SYSTEM_FLAGS.PARTITION_FAT32
                     drvFul.MBR(pPartFul - 1).logicalSectorsVolume = drvFul.DBR(pPartFul - 1).totalSectorsFAT32Partition
-                    drvFul.TABLE(pPartFul - 1).lastSectorFAT32 = drvFul.DBR(pPartFul - 1).totalSectorsFAT32Partition
+                    drvFul.TABLE(pPartFul - 1).lastSectorFAT32 = drvFul.DBR(pPartFul - 1).absoluteSectorsNum + drvFul.DBR(pPartFul - 1).totalSectorsFAT32Partition - 1
                     Dim secNum As Long
                     ' The first sector after the reserved area is read directly from the disk to
                     ' confirm that a FAT is there.
@@ -563,10 +564,11 @@ Static_Section:
             ' The first non-record sector after a run closes it. The run length in records is the
             ' number of sectors since the run start divided by the record size. Example: a run at
             ' 1,000,000 with this sector at 1,000,200 and 2 sectors per record gives 100 records.
+            ' While the record size is still 0 ($MFT record 0 not yet seen) the length stays 0.
             If CheckFileRecordNTFS(a, bufRecFileNTFS.curFileRecordNumber, bufRecFileNTFS.curPointerRecord) = -1 Then
                 If bScanMFT = True Then
                     bScanMFT = False
-                    drvFul.MFT(pPartFul - 1).lenRecNumMFT(drvFul.MFT(pPartFul - 1).pMFT - 1) = _
+                    If drvFul.DBR(pPartFul - 1).sectorsPerFileRecord <> 0 Then drvFul.MFT(pPartFul - 1).lenRecNumMFT(drvFul.MFT(pPartFul - 1).pMFT - 1) = _
                         (fileSectorsNum - drvFul.MFT(pPartFul - 1).sectorsMFT(drvFul.MFT(pPartFul - 1).pMFT - 1)) \ drvFul.DBR(pPartFul - 1).sectorsPerFileRecord
                 End If
                 'The pointer data is not file record data

@@ -1,7 +1,7 @@
 Module modWMI
     Public myComputer as Computer
     ''' <summary>
-    ''' Flat list of all volumes, filled and cleared within each call.
+    ''' Flat list of all volumes, cleared at the start of each call and filled within it.
     ''' </summary>
     Dim myLogicalDisk as LogicalDisk
     ''' <summary>
@@ -57,6 +57,7 @@ Module modWMI
     ''' </summary>
     Public Sub GetComputerInfoWMI()
         myComputer.Initialize()
+        myLogicalDisk = Nothing
 
         Try
             Dim hd As Management.ManagementObject, objQuery As Management.ManagementObjectSearcher
@@ -116,9 +117,9 @@ Module modWMI
                     ' Seven parallel arrays grow together for each volume. Any new field must join
                     ' this ReDim and the one that undoes it.
                     myLogicalDisk.pointLogicalDisk += 1 : ReDim Preserve myLogicalDisk.diskName(myLogicalDisk.pointLogicalDisk - 1), myLogicalDisk.FileSystem(myLogicalDisk.pointLogicalDisk - 1), myLogicalDisk.diskVolumeLabel(myLogicalDisk.pointLogicalDisk - 1), myLogicalDisk.Capacity(myLogicalDisk.pointLogicalDisk - 1), myLogicalDisk.PhysicalHandler(myLogicalDisk.pointLogicalDisk - 1), myLogicalDisk.Index(myLogicalDisk.pointLogicalDisk - 1), myLogicalDisk.volumeSerialNumber(myLogicalDisk.pointLogicalDisk - 1)
-                    ' Full details are read when the volume has a file system or a non-zero size.
-                    ' CType of a missing Size gives 0.
-                    If Not (CType(ld.Item("FileSystem"), String) Is Nothing And CType(ld.Item("Size"), Long) = Nothing) Then
+                    ' Full details are read when the volume has a file system; one with only a
+                    ' non-zero size is kept as unknown. CType of a missing Size gives 0.
+                    If Not CType(ld.Item("FileSystem"), String) Is Nothing Then
                         myLogicalDisk.diskName(myLogicalDisk.pointLogicalDisk - 1) = ld.Item("Caption").ToString
                         myLogicalDisk.FileSystem(myLogicalDisk.pointLogicalDisk - 1) = CType(ld.Item("FileSystem"), String)
                         myLogicalDisk.diskVolumeLabel(myLogicalDisk.pointLogicalDisk - 1) = CType(ld.Item("VolumeName"), String)
@@ -142,12 +143,15 @@ Module modWMI
             Next
 
             Dim objAssoc() As Management.ManagementObjectSearcher, objRsltClass() As Management.ManagementObject, myQuery As String, whereClause As String, j As Integer
+            Dim n As Integer, m As Integer
             myQuery = "Associators of {win32_LogicalDisk='" : whereClause = "'} where resultClass = Win32_DiskPartition"
             ' One searcher is made per volume. Example query: Associators of
             ' {win32_LogicalDisk='C:'} where resultClass = Win32_DiskPartition.
             ReDim objAssoc(myLogicalDisk.pointLogicalDisk - 1), objRsltClass(myLogicalDisk.pointLogicalDisk - 1)
             For i = 0 To myLogicalDisk.pointLogicalDisk - 1
                 objAssoc(i) = New Management.ManagementObjectSearcher(myQuery & myLogicalDisk.diskName(i) & whereClause)
+                ' A volume with no partition (a mapped network drive) keeps disk number -1.
+                myLogicalDisk.PhysicalHandler(i) = -1
                 For Each objRsltClass(i) In objAssoc(i).Get()
                     ' DiskIndex is the physical disk number and Index is the partition number on
                     ' that disk. If several partitions come back, the last one wins.
@@ -164,35 +168,44 @@ Module modWMI
 
             ' Volumes are taken as runs of consecutive entries with the same DiskIndex. j marks
             ' where the current run starts and temp1(0) holds its first volume. A run is handed to
-            ' its disk when the DiskIndex changes, so all volumes of one disk must arrive next to
-            ' each other. Example: DiskIndex 0,0,1,1,1 gives runs [0,2) and [2,5).
+            ' its disk when the DiskIndex changes. Example: DiskIndex 0,0,1,1,1 gives runs [0,2)
+            ' and [2,5). A disk's arrays are sized for all its volumes in the flat list, and each
+            ' volume is put at its rank by partition index, so a disk whose volumes come in several
+            ' runs (drive letters interleaved with another disk's) keeps them all, in partition order.
             j = 0 : For i = 1 To myLogicalDisk.pointLogicalDisk - 1
                 If Not myLogicalDisk.PhysicalHandler(i) = temp1.PhysicalHandler(0) Then
                     Dim j2 As Integer
                     ' This finds the disk slot whose path carries the run's disk number. If no
-                    ' slot matches, j2 ends at nMyDisk and the next access falls out of range into
-                    ' the Catch block.
+                    ' slot matches (disk -1, volumes with no partition), j2 ends at nMyDisk and the
+                    ' run is given to no disk.
                     For j2 = 0 To myComputer.nMyDisk - 1
                         If myComputer.myPhysicalHandler(j2) = ("\\.\PhysicalDrive" & temp1.PhysicalHandler(0)) Then Exit For
                     Next
-                    ' A run whose first volume sits on partition 0 is taken as already in
-                    ' partition order and is copied unchanged.
+                    ' A run whose first volume sits on partition 0 is copied as it is; the copy
+                    ' puts each volume at its rank by partition index.
                     If temp1.Index(0) = 0 Then
                         ' i - j is the run length. A run starting at 2 that ends before index 5
-                        ' holds 3 volumes.
-                        myComputer.myDisk(j2).pointLogicalDisk = i - j
-                        ReDim myComputer.myDisk(j2).diskName(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).FileSystem(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).diskVolumeLabel(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).Capacity(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).PhysicalHandler(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).Index(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).volumeSerialNumber(myComputer.myDisk(j2).pointLogicalDisk - 1)
-                        For k = 0 To myComputer.myDisk(j2).pointLogicalDisk - 1
-                            myComputer.myDisk(j2).diskName(k) = myLogicalDisk.diskName(j + k) : myComputer.myDisk(j2).FileSystem(k) = myLogicalDisk.FileSystem(j + k) : myComputer.myDisk(j2).diskVolumeLabel(k) = myLogicalDisk.diskVolumeLabel(j + k)
-                            myComputer.myDisk(j2).Capacity(k) = myLogicalDisk.Capacity(j + k) : myComputer.myDisk(j2).PhysicalHandler(k) = myLogicalDisk.PhysicalHandler(j + k) : myComputer.myDisk(j2).Index(k) = myLogicalDisk.Index(j + k) : myComputer.myDisk(j2).volumeSerialNumber(k) = myLogicalDisk.volumeSerialNumber(j + k)
-                        Next : j = i
+                        ' holds 3 volumes. n counts the disk's volumes, then each one's rank.
+                        If j2 < myComputer.nMyDisk Then
+                            n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j) Then n += 1
+                            Next
+                            myComputer.myDisk(j2).pointLogicalDisk = n
+                            ReDim Preserve myComputer.myDisk(j2).diskName(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).FileSystem(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).diskVolumeLabel(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).Capacity(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).PhysicalHandler(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).Index(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).volumeSerialNumber(myComputer.myDisk(j2).pointLogicalDisk - 1)
+                            For k = 0 To i - j - 1
+                                n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j + k) AndAlso myLogicalDisk.Index(m) < myLogicalDisk.Index(j + k) Then n += 1
+                                Next
+                                myComputer.myDisk(j2).diskName(n) = myLogicalDisk.diskName(j + k) : myComputer.myDisk(j2).FileSystem(n) = myLogicalDisk.FileSystem(j + k) : myComputer.myDisk(j2).diskVolumeLabel(n) = myLogicalDisk.diskVolumeLabel(j + k)
+                                myComputer.myDisk(j2).Capacity(n) = myLogicalDisk.Capacity(j + k) : myComputer.myDisk(j2).PhysicalHandler(n) = myLogicalDisk.PhysicalHandler(j + k) : myComputer.myDisk(j2).Index(n) = myLogicalDisk.Index(j + k) : myComputer.myDisk(j2).volumeSerialNumber(n) = myLogicalDisk.volumeSerialNumber(j + k)
+                            Next
+                        End If : j = i
                         ' temp1(0) is seeded with the first volume of the next run.
                         temp1.diskName(0) = myLogicalDisk.diskName(j) : temp1.FileSystem(0) = myLogicalDisk.FileSystem(j) : temp1.diskVolumeLabel(0) = myLogicalDisk.diskVolumeLabel(j)
                         temp1.Capacity(0) = myLogicalDisk.Capacity(j) : temp1.PhysicalHandler(0) = myLogicalDisk.PhysicalHandler(j) : temp1.Index(0) = myLogicalDisk.Index(j) : temp1.volumeSerialNumber(0) = myLogicalDisk.volumeSerialNumber(j)
                     Else
-                        ' The run is reversed, not sorted. temp1 receives it backwards, and it is
-                        ' then copied back over positions j to i-1. Partition indexes 2,1,0 become
-                        ' 0,1,2, so only a run that arrived in descending order ends up ascending.
+                        ' The run is reversed first. temp1 receives it backwards, and it is then
+                        ' copied back over positions j to i-1. Partition indexes 2,1,0 become
+                        ' 0,1,2; the copy to the disk then puts each volume at its rank by
+                        ' partition index, whatever order the run had.
                         temp1.pointLogicalDisk = i - j : ReDim temp1.diskName(temp1.pointLogicalDisk - 1), temp1.FileSystem(temp1.pointLogicalDisk - 1), temp1.diskVolumeLabel(temp1.pointLogicalDisk - 1), temp1.Capacity(temp1.pointLogicalDisk - 1), temp1.PhysicalHandler(temp1.pointLogicalDisk - 1), temp1.Index(temp1.pointLogicalDisk - 1), temp1.volumeSerialNumber(temp1.pointLogicalDisk - 1)
                         For k = j To i - 1
                             temp1.diskName(i - 1 - k) = myLogicalDisk.diskName(k) : temp1.FileSystem(i - 1 - k) = myLogicalDisk.FileSystem(k) : temp1.diskVolumeLabel(i - 1 - k) = myLogicalDisk.diskVolumeLabel(k)
@@ -202,12 +215,18 @@ Module modWMI
                             myLogicalDisk.diskName(k) = temp1.diskName(k - j) : myLogicalDisk.FileSystem(k) = temp1.FileSystem(k - j) : myLogicalDisk.diskVolumeLabel(k) = temp1.diskVolumeLabel(k - j)
                             myLogicalDisk.Capacity(k) = temp1.Capacity(k - j) : myLogicalDisk.PhysicalHandler(k) = temp1.PhysicalHandler(k - j) : myLogicalDisk.Index(k) = temp1.Index(k - j) : myLogicalDisk.volumeSerialNumber(k) = temp1.volumeSerialNumber(k - j)
                         Next
-                        myComputer.myDisk(j2).pointLogicalDisk = i - j
-                        ReDim myComputer.myDisk(j2).diskName(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).FileSystem(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).diskVolumeLabel(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).Capacity(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).PhysicalHandler(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).Index(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).volumeSerialNumber(myComputer.myDisk(j2).pointLogicalDisk - 1)
-                        For k = 0 To myComputer.myDisk(j2).pointLogicalDisk - 1
-                            myComputer.myDisk(j2).diskName(k) = myLogicalDisk.diskName(j + k) : myComputer.myDisk(j2).FileSystem(k) = myLogicalDisk.FileSystem(j + k) : myComputer.myDisk(j2).diskVolumeLabel(k) = myLogicalDisk.diskVolumeLabel(j + k)
-                            myComputer.myDisk(j2).Capacity(k) = myLogicalDisk.Capacity(j + k) : myComputer.myDisk(j2).PhysicalHandler(k) = myLogicalDisk.PhysicalHandler(j + k) : myComputer.myDisk(j2).Index(k) = myLogicalDisk.Index(j + k) : myComputer.myDisk(j2).volumeSerialNumber(k) = myLogicalDisk.volumeSerialNumber(j + k)
-                        Next : j = i
+                        If j2 < myComputer.nMyDisk Then
+                            n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j) Then n += 1
+                            Next
+                            myComputer.myDisk(j2).pointLogicalDisk = n
+                            ReDim Preserve myComputer.myDisk(j2).diskName(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).FileSystem(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).diskVolumeLabel(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).Capacity(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).PhysicalHandler(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).Index(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).volumeSerialNumber(myComputer.myDisk(j2).pointLogicalDisk - 1)
+                            For k = 0 To i - j - 1
+                                n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j + k) AndAlso myLogicalDisk.Index(m) < myLogicalDisk.Index(j + k) Then n += 1
+                                Next
+                                myComputer.myDisk(j2).diskName(n) = myLogicalDisk.diskName(j + k) : myComputer.myDisk(j2).FileSystem(n) = myLogicalDisk.FileSystem(j + k) : myComputer.myDisk(j2).diskVolumeLabel(n) = myLogicalDisk.diskVolumeLabel(j + k)
+                                myComputer.myDisk(j2).Capacity(n) = myLogicalDisk.Capacity(j + k) : myComputer.myDisk(j2).PhysicalHandler(n) = myLogicalDisk.PhysicalHandler(j + k) : myComputer.myDisk(j2).Index(n) = myLogicalDisk.Index(j + k) : myComputer.myDisk(j2).volumeSerialNumber(n) = myLogicalDisk.volumeSerialNumber(j + k)
+                            Next
+                        End If : j = i
                         temp1.diskName(0) = myLogicalDisk.diskName(j) : temp1.FileSystem(0) = myLogicalDisk.FileSystem(j) : temp1.diskVolumeLabel(0) = myLogicalDisk.diskVolumeLabel(j)
                         temp1.Capacity(0) = myLogicalDisk.Capacity(j) : temp1.PhysicalHandler(0) = myLogicalDisk.PhysicalHandler(j) : temp1.Index(0) = myLogicalDisk.Index(j) : temp1.volumeSerialNumber(0) = myLogicalDisk.volumeSerialNumber(j)
                     End If
@@ -222,12 +241,18 @@ Module modWMI
                 If myComputer.myPhysicalHandler(i2) = ("\\.\PhysicalDrive" & temp1.PhysicalHandler(0)) Then Exit For
             Next
             If temp1.Index(0) = 0 Then
-                myComputer.myDisk(i2).pointLogicalDisk = i - j
-                ReDim myComputer.myDisk(i2).diskName(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).FileSystem(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).diskVolumeLabel(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).Capacity(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).PhysicalHandler(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).Index(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).volumeSerialNumber(myComputer.myDisk(i2).pointLogicalDisk - 1)
-                For k = 0 To myComputer.myDisk(i2).pointLogicalDisk - 1
-                    myComputer.myDisk(i2).diskName(k) = myLogicalDisk.diskName(j + k) : myComputer.myDisk(i2).FileSystem(k) = myLogicalDisk.FileSystem(j + k) : myComputer.myDisk(i2).diskVolumeLabel(k) = myLogicalDisk.diskVolumeLabel(j + k)
-                    myComputer.myDisk(i2).Capacity(k) = myLogicalDisk.Capacity(j + k) : myComputer.myDisk(i2).PhysicalHandler(k) = myLogicalDisk.PhysicalHandler(j + k) : myComputer.myDisk(i2).Index(k) = myLogicalDisk.Index(j + k) : myComputer.myDisk(i2).volumeSerialNumber(k) = myLogicalDisk.volumeSerialNumber(j + k)
-                Next
+                If i2 < myComputer.nMyDisk Then
+                    n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j) Then n += 1
+                    Next
+                    myComputer.myDisk(i2).pointLogicalDisk = n
+                    ReDim Preserve myComputer.myDisk(i2).diskName(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).FileSystem(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).diskVolumeLabel(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).Capacity(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).PhysicalHandler(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).Index(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).volumeSerialNumber(myComputer.myDisk(i2).pointLogicalDisk - 1)
+                    For k = 0 To i - j - 1
+                        n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j + k) AndAlso myLogicalDisk.Index(m) < myLogicalDisk.Index(j + k) Then n += 1
+                        Next
+                        myComputer.myDisk(i2).diskName(n) = myLogicalDisk.diskName(j + k) : myComputer.myDisk(i2).FileSystem(n) = myLogicalDisk.FileSystem(j + k) : myComputer.myDisk(i2).diskVolumeLabel(n) = myLogicalDisk.diskVolumeLabel(j + k)
+                        myComputer.myDisk(i2).Capacity(n) = myLogicalDisk.Capacity(j + k) : myComputer.myDisk(i2).PhysicalHandler(n) = myLogicalDisk.PhysicalHandler(j + k) : myComputer.myDisk(i2).Index(n) = myLogicalDisk.Index(j + k) : myComputer.myDisk(i2).volumeSerialNumber(n) = myLogicalDisk.volumeSerialNumber(j + k)
+                    Next
+                End If
             Else
                 temp1.pointLogicalDisk = i - j : ReDim temp1.diskName(temp1.pointLogicalDisk - 1), temp1.FileSystem(temp1.pointLogicalDisk - 1), temp1.diskVolumeLabel(temp1.pointLogicalDisk - 1), temp1.Capacity(temp1.pointLogicalDisk - 1), temp1.PhysicalHandler(temp1.pointLogicalDisk - 1), temp1.Index(temp1.pointLogicalDisk - 1), temp1.volumeSerialNumber(temp1.pointLogicalDisk - 1)
                 For k = j To i - 1
@@ -238,12 +263,18 @@ Module modWMI
                     myLogicalDisk.diskName(k) = temp1.diskName(k - j) : myLogicalDisk.FileSystem(k) = temp1.FileSystem(k - j) : myLogicalDisk.diskVolumeLabel(k) = temp1.diskVolumeLabel(k - j)
                     myLogicalDisk.Capacity(k) = temp1.Capacity(k - j) : myLogicalDisk.PhysicalHandler(k) = temp1.PhysicalHandler(k - j) : myLogicalDisk.Index(k) = temp1.Index(k - j) : myLogicalDisk.volumeSerialNumber(k) = temp1.volumeSerialNumber(k - j)
                 Next
-                myComputer.myDisk(i2).pointLogicalDisk = i - j
-                ReDim myComputer.myDisk(i2).diskName(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).FileSystem(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).diskVolumeLabel(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).Capacity(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).PhysicalHandler(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).Index(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).volumeSerialNumber(myComputer.myDisk(i2).pointLogicalDisk - 1)
-                For k = 0 To myComputer.myDisk(i2).pointLogicalDisk - 1
-                    myComputer.myDisk(i2).diskName(k) = myLogicalDisk.diskName(j + k) : myComputer.myDisk(i2).FileSystem(k) = myLogicalDisk.FileSystem(j + k) : myComputer.myDisk(i2).diskVolumeLabel(k) = myLogicalDisk.diskVolumeLabel(j + k)
-                    myComputer.myDisk(i2).Capacity(k) = myLogicalDisk.Capacity(j + k) : myComputer.myDisk(i2).PhysicalHandler(k) = myLogicalDisk.PhysicalHandler(j + k) : myComputer.myDisk(i2).Index(k) = myLogicalDisk.Index(j + k) : myComputer.myDisk(i2).volumeSerialNumber(k) = myLogicalDisk.volumeSerialNumber(j + k)
-                Next
+                If i2 < myComputer.nMyDisk Then
+                    n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j) Then n += 1
+                    Next
+                    myComputer.myDisk(i2).pointLogicalDisk = n
+                    ReDim Preserve myComputer.myDisk(i2).diskName(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).FileSystem(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).diskVolumeLabel(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).Capacity(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).PhysicalHandler(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).Index(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).volumeSerialNumber(myComputer.myDisk(i2).pointLogicalDisk - 1)
+                    For k = 0 To i - j - 1
+                        n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j + k) AndAlso myLogicalDisk.Index(m) < myLogicalDisk.Index(j + k) Then n += 1
+                        Next
+                        myComputer.myDisk(i2).diskName(n) = myLogicalDisk.diskName(j + k) : myComputer.myDisk(i2).FileSystem(n) = myLogicalDisk.FileSystem(j + k) : myComputer.myDisk(i2).diskVolumeLabel(n) = myLogicalDisk.diskVolumeLabel(j + k)
+                        myComputer.myDisk(i2).Capacity(n) = myLogicalDisk.Capacity(j + k) : myComputer.myDisk(i2).PhysicalHandler(n) = myLogicalDisk.PhysicalHandler(j + k) : myComputer.myDisk(i2).Index(n) = myLogicalDisk.Index(j + k) : myComputer.myDisk(i2).volumeSerialNumber(n) = myLogicalDisk.volumeSerialNumber(j + k)
+                    Next
+                End If
             End If
             ' Clearing myLogicalDisk resets pointLogicalDisk to 0, so the next call starts an
             ' empty flat list.

@@ -11,4 +11,21 @@ Public Class DriveListTests
         Assert.AreEqual(lanMain(13), form.lblHardDiskDrives.Text)
     End Sub
 
+    ' A disk image of its own (gaps.img): a hidden FAT32 partition with no drive letter, an empty
+    ' table entry, then a lettered FAT32 partition. Both partitions are listed, the first with the
+    ' texts for a partition without a volume.
+    <Test> Public Sub PartitionWithoutLetterAndAfterEmptyEntryAreListed()
+        Dim form As frmMain = Program.Main
+        Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
+        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), "gaps.img"))
+        Try
+            form.RefreshDriveInfo()
+            Dim listed = form.tvDisk.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray()
+            Assert.AreEqual({" (" & lanWMI(0) & ") 0.0G " & lanWMI(1), "C: (AFTERGAP) 0.0G FAT32"}, listed)
+        Finally
+            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", disks)
+            form.RefreshDriveInfo()
+        End Try
+    End Sub
+
 End Class

@@ -28,9 +28,27 @@ Public Class ScanTests
     <Test> Public Sub WholeLostDiskScanFindsBothPartitions()
         Program.Scan(2, -1, False)
         Assert.AreEqual(2, tPartFul)
+        Assert.AreEqual(2048 + 40 * 2048 - 1, drvFul.TABLE(0).lastSectorFAT32, "the FAT32 partition found by its boot sector ends at its own last sector")
         Assert.AreEqual(9000, Find(myPathType.RtNd, "Local Disk", "Deleted", "Docs", "big deleted file.txt")?.fileSize)
         Assert.AreEqual(2600, Find(myPathType.RtNd, "NTFSDISK", "Deleted", "Old Folder", "second old file.txt")?.fileSize)
         Assert.IsNotNull(Find(myFileType.RtNd, lanFAT32(7), "PNG", "deleted blue.png"), "by file type")
+    End Sub
+
+    ' A lost disk of its own (lost-boot.img): only an extended boot record names its NTFS
+    ' partition, whose boot sector is zeroed. The scan keeps the partition start from that record
+    ' when it meets the backup boot sector at the partition's end.
+    <Test> Public Sub WholeLostDiskScanOfPartitionWithLostBootSector()
+        Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
+        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), "lost-boot.img"))
+        Try
+            Program.Main.RefreshDriveInfo()
+            Program.Scan(1, -1, False)
+            Assert.AreEqual(1, tPartFul)
+            Assert.AreEqual(2048 + 40 * 2048, drvFul.DBR(0).absoluteSectorsNum)
+        Finally
+            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", disks)
+            Program.Main.RefreshDriveInfo()
+        End Try
     End Sub
 
     ' The progress window's Exit button ends a whole-disk scan early; what was found is shown.

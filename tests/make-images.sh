@@ -138,3 +138,30 @@ umount mnt; rmdir mnt
 dd if=ntfs.img of=small-clusters.img bs=512 seek=2048 conv=notrunc status=none
 rm ntfs.img
 echo "$out/disk0.img:$out/disk1.img"
+
+# ---- Images for the drive list and lost-disk tests (DriveListTests, ScanTests) ----
+# gaps.img  an MBR disk: entry 1 a hidden FAT32 partition (type 1C, no drive letter), entry 2
+#           empty, entry 3 a FAT32 partition (label AFTERGAP)
+truncate -s $(((2048 + 2 * 16384 + 2048) * 512)) gaps.img
+printf 'label: dos\nlabel-id: 0x47415053\ngaps.img1 : start=2048, size=16384, type=1c\ngaps.img3 : start=18432, size=16384, type=c\n' | sfdisk -q gaps.img
+for p in "2048 HIDDEN 5EC12E7D" "18432 AFTERGAP 0AF7E6A9"; do
+  set -- $p
+  truncate -s $((16384 * 512)) part.img
+  mkfs.vfat -F 32 -s 1 -h $1 -n $2 -i $3 part.img >/dev/null 2>&1
+  dd if=part.img of=gaps.img bs=512 seek=$1 conv=notrunc status=none
+done
+rm part.img
+# lost-boot.img  disk0.img with its partition table zeroed and its FAT32 partition gone; an
+#           extended boot record at sector 2048 still names the NTFS partition (at 83968), whose
+#           boot sector is zeroed (its backup copy in the partition's last sector remains)
+cp disk0.img lost-boot.img
+dd if=/dev/zero of=lost-boot.img bs=512 seek=$fatstart count=$fatsize conv=notrunc status=none
+python3 - lost-boot.img $fatstart $ntfsstart $ntfssize <<'PY'
+import sys, struct
+name, ebr, start, size = sys.argv[1], *map(int, sys.argv[2:])
+with open(name, 'r+b') as img:
+    img.seek(446); img.write(bytes(64))
+    img.seek(start * 512); img.write(bytes(512))
+    entry = bytes([0, 0, 0, 0, 7, 0, 0, 0]) + struct.pack('<II', start - ebr, size)
+    img.seek(ebr * 512 + 446); img.write(entry + bytes(48) + b'\x55\xaa')
+PY

@@ -564,7 +564,8 @@ Static_Section:
             ' The first non-record sector after a run closes it. The run length in records is the
             ' number of sectors since the run start divided by the record size. Example: a run at
             ' 1,000,000 with this sector at 1,000,200 and 2 sectors per record gives 100 records.
-            ' While the record size is still 0 ($MFT record 0 not yet seen) the length stays 0.
+            ' While the current partition's record size is still 0 (one taken from a partition
+            ' table met inside the run, before its $MFT record 0) the length stays 0.
             If CheckFileRecordNTFS(a, bufRecFileNTFS.curFileRecordNumber, bufRecFileNTFS.curPointerRecord) = -1 Then
                 If bScanMFT = True Then
                     bScanMFT = False

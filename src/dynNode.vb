@@ -8,6 +8,8 @@ Public Class dynNode
     ''' </summary>
     Private m_node As New dynNodes(Me)
     Private m_ID As Integer
+    ' The highest ID given in the tree, kept on its root.
+    Private m_lastID As Integer
     Private m_key As String
     Private m_keyLC As String
     Private m_text As String
@@ -35,8 +37,11 @@ Public Class dynNode
             ' keyChecks use to recognise the root.
             buildGlobals()
         Else
-            ' A child's ID is its parent's ID plus one, so a grandchild of the root gets 3.
-            m_ID = m_parent.m_ID + 1
+            ' A child takes the next ID of its tree, so no two nodes of a tree share one.
+            With m_parent.root
+                .m_lastID += 1
+                m_ID = .m_lastID
+            End With
         End If
         Me.key = key
     End Sub
@@ -44,6 +49,7 @@ Public Class dynNode
     Private Sub buildGlobals()
         m_root = Me
         m_ID = 1
+        m_lastID = 1
     End Sub
 
     Public ReadOnly Property ID() As Integer
@@ -58,7 +64,7 @@ Public Class dynNode
         End Get
         Set(ByVal Value As String)
             Dim tK As String, tKLC As String
-            tK = Value.Trim
+            tK = If(Value, "").Trim
             If tK.Length = 0 Then
                 IDKey()
             Else
@@ -143,8 +149,8 @@ Public Class dynNode
     End Function
 
     Public Function findID(ByVal ID As Integer) As dynNode
-        ' IDs below 1 or above this node's own ID end the program.
-        If ID < 1 Or ID > m_ID Then
+        ' IDs below 1 or above the highest ID given in the tree end the program.
+        If ID < 1 Or ID > root.m_lastID Then
             MessageBox.Show("Id is out of range", "GetLostData 3.6", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End
         Else
@@ -156,7 +162,7 @@ Public Class dynNode
     End Function
 
     Public Function findIDLocal(ByVal ID As Integer) As dynNode
-        If ID < 1 Or ID > m_ID Then
+        If ID < 1 Or ID > root.m_lastID Then
             MessageBox.Show("Id is out of range", "GetLostData 3.6", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End
         Else

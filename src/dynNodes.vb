@@ -51,7 +51,7 @@ Public Class dynNodes
         Else
             relIndex = CInt(Relative)
             If relIndex <> 0 Then
-                If relIndex < 0 Or relIndex >= m_count Then
+                If relIndex < 0 Or relIndex > m_count Then
                     MessageBox.Show("Index is out of range",
                     "GetLostData 3.6",
                     MessageBoxButtons.OK,
@@ -78,10 +78,12 @@ Public Class dynNodes
             End If
         End If
 
+        ' A node that goes under another owner is added through that owner's own collection.
+        If relClass IsNot m_parent Then Return relClass.nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, key, Text)
         ' The insert position is the relative node's child count.
         relIndex = relClass.children
-        ' key must not be Nothing here. Blank keys skip the duplicate check.
-        If key.Trim.Length <> 0 Then
+        ' A blank or missing key skips the duplicate check.
+        If If(key, "").Trim.Length <> 0 Then
             If m_parent.root.keyChecks Then
                 If m_parent.keyExists(key) Then
                     MessageBox.Show("Same key has been found",
@@ -105,17 +107,19 @@ Public Class dynNodes
                 m_nodes(x + 1) = m_nodes(x)
             Next
         End If
-        m_nodes(relIndex) = New dynNode
-        m_nodes(relIndex).fInit(m_parent, key, Text)
+        Dim newNode As New dynNode
+        m_nodes(relIndex) = newNode
+        newNode.fInit(m_parent, key, Text)
         m_count += 1
-        ' A sorted collection re-sorts after each insert, and that also renumbers the indices.
+        ' A sorted collection re-sorts after each insert, and that also renumbers the indices, so
+        ' the new node may have moved from its slot.
         If m_sorted Then
             sortChildren(False, m_sortDescend)
         Else
             resetRelationships()
         End If
 
-        Return m_nodes(relIndex)
+        Return newNode
     End Function
 
     Public ReadOnly Property count() As Integer

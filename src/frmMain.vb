@@ -544,7 +544,7 @@ Public Class frmMain
                         lvItem.SubItems.Add(dNode.mTime)
                         lvItem.Checked = dNode.chkBoxChecked
                     ElseIf myPathType.ClickColumn = ListViewColumnClick.ClickSize Then
-                        lvItem = lvwObject.Items.Add(dNode.key, Format(CType(dNode.fileSize, Long), "00000000"), dNode.imgIndex)
+                        lvItem = lvwObject.Items.Add(dNode.key, Format(CType(dNode.fileSize, Long), "0000000000000000000"), dNode.imgIndex)
                         lvItem.SubItems.Add(dNode.text)
                         lvItem.SubItems.Add(dNode.mTime)
                         lvItem.Checked = dNode.chkBoxChecked
@@ -593,7 +593,7 @@ Public Class frmMain
                         lvItem.SubItems.Add(dNode.mTime)
                         lvItem.Checked = dNode.chkBoxChecked
                     ElseIf myFileType.ClickColumn = ListViewColumnClick.ClickSize Then
-                        lvItem = lvwObject.Items.Add(dNode.key, Format(CType(dNode.fileSize, Long), "00000000"), dNode.imgIndex)
+                        lvItem = lvwObject.Items.Add(dNode.key, Format(CType(dNode.fileSize, Long), "0000000000000000000"), dNode.imgIndex)
                         lvItem.SubItems.Add(dNode.text)
                         lvItem.SubItems.Add(dNode.mTime)
                         lvItem.Checked = dNode.chkBoxChecked
@@ -696,13 +696,13 @@ Public Class frmMain
         Try
             lvwObject.Items.Clear()
             If Parent.children = 0 Then
-                If lvwObject Is lvPathRecover Then
-                    chkPathSelect.Enabled = False
-                    chkPathSelect.Checked = False
+                If lvwObject Is lvFileRecover Then
+                    chkFileSelect.Enabled = False
+                    chkFileSelect.Checked = False
                 End If
             Else
-                If lvwObject Is lvPathRecover Then
-                    chkPathSelect.Enabled = True
+                If lvwObject Is lvFileRecover Then
+                    chkFileSelect.Enabled = True
                 End If
             End If
             lvwObject.BeginUpdate()
@@ -1113,6 +1113,7 @@ Public Class frmMain
     End Sub
 
     Private Sub lvPathRecover_KeyDown(sender As Object, e As KeyEventArgs) Handles lvPathRecover.KeyDown
+        If lvPathRecover.FocusedItem Is Nothing Then Exit Sub
         If e.KeyCode = Keys.Up Then
             If lvPathRecover.FocusedItem.Index > 0 Then
                 myPathType.cNdClicked = myPathType.RtNd.findKey(lvPathRecover.Items(lvPathRecover.FocusedItem.Index - 1).Name)
@@ -1127,6 +1128,7 @@ Public Class frmMain
     End Sub
 
     Private Sub lvFileRecover_KeyDown(sender As Object, e As KeyEventArgs) Handles lvFileRecover.KeyDown
+        If lvFileRecover.FocusedItem Is Nothing Then Exit Sub
         If e.KeyCode = Keys.Up Then
             If lvFileRecover.FocusedItem.Index > 0 Then
                 myFileType.cNdClicked = myFileType.RtNd.findKey(lvFileRecover.Items(lvFileRecover.FocusedItem.Index - 1).Name)
@@ -1880,13 +1882,17 @@ Public Class frmMain
         If TabControl1.SelectedIndex = e.Index Then
             tBrush = New SolidBrush(tp.BackColor)
             g.FillRectangle(tBrush, tabRect)
+            tBrush.Dispose()
             tBrush = New SolidBrush(tp.ForeColor)
             g.DrawString(headerText, TabControl1.Font, tBrush, rect, stf)
         Else
             tBrush = New SolidBrush(Color.WhiteSmoke)
             g.FillRectangle(tBrush, tabRect)
+            tBrush.Dispose()
             tBrush = New SolidBrush(Color.Black)
             g.DrawString(headerText, TabControl1.Font, tBrush, rect, stf)
         End If
+        tBrush.Dispose()
+        stf.Dispose()
     End Sub
 End Class

@@ -227,6 +227,8 @@ Module modGDI
             If (DispWidth <= CntrWidth And DispHeight <= CntrHeight) Then
                 picDisp.SizeMode = System.Windows.Forms.PictureBoxSizeMode.AutoSize
             Else
+                ' The box leaves auto-size mode first, or it would snap back to the image size.
+                picDisp.SizeMode = System.Windows.Forms.PictureBoxSizeMode.StretchImage
                 ' The image fills whichever panel side its aspect ratio reaches first. For a
                 ' 800x600 panel and a 1600x900 image, 1.78 >= 1.33, so the box becomes 800x450.
                 If DispWidth / DispHeight >= CntrWidth / CntrHeight Then
@@ -236,7 +238,6 @@ Module modGDI
                     picDisp.Width = CInt((CntrHeight * DispWidth) / DispHeight)
                     picDisp.Height = CntrHeight
                 End If
-                picDisp.SizeMode = System.Windows.Forms.PictureBoxSizeMode.StretchImage
             End If
 
             CntrWidthPcNt = picDisp.Width

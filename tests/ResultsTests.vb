@@ -225,4 +225,41 @@ Public Class ResultsTests
         Assert.IsFalse(main.btnUndo.Enabled OrElse main.btnRedo.Enabled, "by-type tab has no steps yet")
     End Sub
 
+    ' Nodes added with no key, by a relative index up to the count, or under the node a key or index
+    ' names: each gets its own ID and key, goes under that node, and is found by its ID from anywhere.
+    <Test> Public Sub NodesTakeTheirOwnIdKeyAndPlace()
+        Dim root As dynNode = CreateNewRoot("ROOT", "root")
+        Dim a As dynNode = root.nodes.add(, , , "a"), b As dynNode = root.nodes.add(, , , "b")
+        Assert.AreNotEqual(a.ID, b.ID)
+        Assert.AreNotEqual(a.key, b.key)
+        Dim c As dynNode = root.nodes.add(b.key, , "Kc", "c"), d As dynNode = root.nodes.add(2L, , "Kd", "d")
+        Assert.AreEqual({2, 0, 2}, {root.children, a.children, b.children})
+        Assert.IsTrue(c.parent Is b AndAlso b.nodes(2) Is d AndAlso d.parent Is b)
+        Assert.AreSame(b, root.findID(b.ID))
+        Assert.AreSame(d, a.findID(d.ID))
+        Assert.AreSame(c, b.findIDLocal(c.ID))
+    End Sub
+
+    ' Sizes of 100 MB and more sort as numbers; an empty list takes arrow keys and disables its
+    ' select-all box, which a filled list enables again.
+    <Test> Public Sub ListsSortLargeSizesAndHandleEmptyFolders()
+        Dim main As frmMain = Scanned(1, True), folder As dynNode = CreateNewRoot("ROOT", "sizes")
+        folder.dirMark = True
+        For Each size As Long In {100000000, 5, 99999999}
+            folder.nodes.add(, , "K" & size, "f" & size).fileSize = size
+        Next
+        myPathType.ClickColumn = ListViewColumnClick.ClickSize
+        main.EnumPathLV(folder, main.lvPathRecover)
+        Assert.AreEqual({"f5", "f99999999", "f100000000"}, Texts(main.lvPathRecover.Items))
+        Dim empty As dynNode = CreateNewRoot("ROOT", "empty")
+        main.EnumFileLV(empty, main.lvFileRecover)
+        Assert.IsFalse(main.chkFileSelect.Enabled)
+        main.EnumFileLV(folder, main.lvFileRecover)
+        Assert.IsTrue(main.chkFileSelect.Enabled)
+        For Each lv In {main.lvPathRecover, main.lvFileRecover}
+            lv.Items.Clear()
+            Assert.DoesNotThrow(Sub() Raise(main, lv.Name & "_KeyDown", New KeyEventArgs(Keys.Down)))
+        Next
+    End Sub
+
 End Class

@@ -21,6 +21,7 @@ Public Class frmAbout
                     Exit For
                 End If
             Next
+            objInstalledFonts.Dispose()
         End If
 
         cmdOK.Font = New Font(myFontName, myFontSize)

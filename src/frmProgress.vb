@@ -26,6 +26,7 @@ Public Class frmProgress
                     Exit For
                 End If
             Next
+            installedFontCollection.Dispose()
         End If
         Me.btnExit.Font = New Font(myFontName, myFontSize) 'exit
         Me.lblElapsed.Font = New Font(myFontName, myFontSize)
@@ -760,13 +761,15 @@ Public Class frmProgress
                             newDestination = strDestination
                             ' File renaming keeps the extension: "a.txt" becomes "a_1.txt", then
                             ' "a_2.txt"; "a_.txt" becomes "a_1.txt"; "my_file.txt" becomes
-                            ' "my_file_1.txt"; "README" becomes "README_1".
+                            ' "my_file_1.txt"; "README" becomes "README_1". Only a dot in the file
+                            ' name starts the extension, and only a "_" before it counts: "my.dir\to_do"
+                            ' becomes "my.dir\to_do_1", "a.b_c" becomes "a_1.b_c".
                             Do
                                 iLast = InStrRev(newDestination, ".")
                                 iSecondDash = InStrRev(newDestination, "_")
-                                If iLast > 0 Then 'extension needed to be considered
+                                If iLast > InStrRev(newDestination, "\") Then 'extension needed to be considered
                                     strLeft = Mid(newDestination, iLast)
-                                    If iSecondDash > 0 Then
+                                    If iSecondDash > 0 And iSecondDash < iLast Then
                                         strRest = Mid(newDestination, iSecondDash + 1, iLast - iSecondDash - 1)
                                         If IsNumeric(strRest) Then
                                             iCnt = CInt(strRest)

@@ -206,10 +206,9 @@ Module modLanguage
             For Each x As Control In control.Controls
                 res.ApplyResources(x, x.Name)
                 ApplyResouce(x, res)
-                ' ToolStrip items are not in Controls, so they need the ToolStrip overload.
-                ' IsSubclassOf is false for the exact ToolStrip type, so only derived strips such
-                ' as MenuStrip and StatusStrip take this branch.
-                If x.GetType.IsSubclassOf(GetType(ToolStrip)) Then
+                ' ToolStrip items are not in Controls, so they need the ToolStrip overload. Plain
+                ' ToolStrips and derived strips such as MenuStrip and StatusStrip take this branch.
+                If TypeOf x Is ToolStrip Then
                     ' CType selects the ToolStrip overload at compile time; without it the Control
                     ' overload would run again.
                     ApplyResouce(CType(x, ToolStrip), res)

@@ -18,10 +18,12 @@ Module modLog
     Public Sub SaveToLog(ByRef warning As String)
         ' Append creates the file if missing and writes at its end. FileShare.None makes other
         ' opens fail until Close.
-        Dim myStream As New System.IO.FileStream(logFileName, IO.FileMode.Append, IO.FileAccess.Write, IO.FileShare.None)
-        Dim myWriter As New System.IO.StreamWriter(myStream)
+        Dim myStream As System.IO.FileStream = Nothing
+        Dim myWriter As System.IO.StreamWriter = Nothing
 
         Try
+            myStream = New System.IO.FileStream(logFileName, IO.FileMode.Append, IO.FileAccess.Write, IO.FileShare.None)
+            myWriter = New System.IO.StreamWriter(myStream)
             myWriter.WriteLine(warning)
         Catch ex As ArgumentNullException
             ErrInfo &= "modLog<SaveToLog>: Path is null" & vbNewLine
@@ -38,8 +40,8 @@ Module modLog
         Catch ex As Exception
             ErrInfo &= "modLog<SaveToLog>: An error has occured" & vbNewLine
         End Try
-        myWriter.Close()
-        myStream.Close()
+        If myWriter IsNot Nothing Then myWriter.Close()
+        If myStream IsNot Nothing Then myStream.Close()
     End Sub
 
     ''' <summary>

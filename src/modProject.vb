@@ -543,7 +543,7 @@ Module modProject
                     Case 0
                         name = "Windows95"
                     Case 10
-                        If myos.Version.Revision.ToString() = "2222A" Then
+                        If myos.Version.Build = 2222 Then
                             name = "Windows982ndEdition"
                         Else
                             name = "Windows98"

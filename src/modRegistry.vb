@@ -55,17 +55,21 @@ Module modRegistry
     ''' returns Nothing on failure instead of throwing.
     ''' </summary>
     Private Function GetAddSubKey(ByVal regKey As RegistryKey, ByVal strKey As String) As RegistryKey
+        Dim subKey As RegistryKey
         Try
             If InStr(strKey, "\") > 0 Then
                 If SubKeyExist(regKey, Left(strKey, InStr(strKey, "\") - 1)) Then
-                    GetAddSubKey = regKey.OpenSubKey(Left(strKey, InStr(strKey, "\") - 1), True)
-                    GetAddSubKey = GetAddSubKey(GetAddSubKey, Mid(strKey, InStr(strKey, "\") + 1))
+                    subKey = regKey.OpenSubKey(Left(strKey, InStr(strKey, "\") - 1), True)
+                    GetAddSubKey = GetAddSubKey(subKey, Mid(strKey, InStr(strKey, "\") + 1))
                 Else
-                    GetAddSubKey = regKey.CreateSubKey(Left(strKey, InStr(strKey, "\") - 1))
-                    GetAddSubKey = GetAddSubKey(GetAddSubKey, Mid(strKey, InStr(strKey, "\") + 1))
+                    subKey = regKey.CreateSubKey(Left(strKey, InStr(strKey, "\") - 1))
+                    GetAddSubKey = GetAddSubKey(subKey, Mid(strKey, InStr(strKey, "\") + 1))
                 End If
+                ' The key of this segment is closed once the rest of the path is open below it.
+                subKey.Close()
             Else
                 GetAddSubKey = regKey.OpenSubKey(strKey)
+                If Not GetAddSubKey Is Nothing Then GetAddSubKey.Close()
                 If SubKeyExist(regKey, strKey) Then
                     GetAddSubKey = regKey.OpenSubKey(strKey, True)
                 Else
@@ -95,6 +99,8 @@ Module modRegistry
             regKey.SetValue(strItem, strVal)
         Catch ex As Exception
             ErrInfo = ErrInfo & "modRegistry<SaveRegKey>: " & ex.ToString & vbCrLf
+        Finally
+            If Not regKey Is Nothing Then regKey.Close()
         End Try
     End Sub
 
@@ -103,11 +109,13 @@ Module modRegistry
     ''' creates keys.
     ''' </summary>
     Private Function GetSubKey(ByVal regKey As RegistryKey, ByVal strKey As String) As RegistryKey
+        Dim subKey As RegistryKey
         Try
             If InStr(strKey, "\") > 0 Then
-                GetSubKey = regKey.OpenSubKey(Left(strKey, InStr(strKey, "\") - 1))
-                If Not GetSubKey Is Nothing Then
-                    GetSubKey = GetSubKey(GetSubKey, Mid(strKey, InStr(strKey, "\") + 1))
+                subKey = regKey.OpenSubKey(Left(strKey, InStr(strKey, "\") - 1))
+                If Not subKey Is Nothing Then
+                    GetSubKey = GetSubKey(subKey, Mid(strKey, InStr(strKey, "\") + 1))
+                    subKey.Close()
                 End If
             Else
                 GetSubKey = regKey.OpenSubKey(strKey)
@@ -137,6 +145,8 @@ Module modRegistry
             End If
         Catch ex As Exception
             ErrInfo = ErrInfo & "modRegistry<GetRegKey>: " & ex.ToString & vbCrLf
+        Finally
+            If Not regKey Is Nothing Then regKey.Close()
         End Try
     End Function
 

@@ -17,10 +17,13 @@ Module modZipArchives
         End If
 
         dllZip = New SevenZip.SevenZipExtractor(strFileDisp)
-        ' An empty archive gives a zero-length array.
-        ReDim zarrData(0 To dllZip.ArchiveFileNames.Count - 1)
-        dllZip.ArchiveFileData.CopyTo(zarrData, 0)
-        dllZip.Dispose()
+        Try
+            ' An empty archive gives a zero-length array.
+            ReDim zarrData(0 To dllZip.ArchiveFileNames.Count - 1)
+            dllZip.ArchiveFileData.CopyTo(zarrData, 0)
+        Finally
+            dllZip.Dispose()
+        End Try
         dllZip = Nothing
 
         Return zarrData

@@ -138,3 +138,22 @@ umount mnt; rmdir mnt
 dd if=ntfs.img of=small-clusters.img bs=512 seek=2048 conv=notrunc status=none
 rm ntfs.img
 echo "$out/disk0.img:$out/disk1.img"
+
+# ---- same-names.img (a disk of its own, given only to the test that recovers from it) ----
+# An MBR disk whose FAT32 partition holds the same names in two folders: "to_do" (no extension)
+# and "list.b_c" (a "_" after the dot), so that recovering by file type puts each pair in one folder.
+mkdir -p files/same
+for d in One Two; do
+  mkdir -p files/same/$d
+  printf '%s to do\n' $d > files/same/$d/to_do
+  printf '%s list\n' $d > files/same/$d/list.b_c
+done
+find files/same -exec touch -d "$stamp" {} +
+truncate -s $((fatsize * 512)) fat.img
+mkfs.vfat -F 32 -s 1 -h $fatstart -n SAMENAMES -i 5A4D4E53 fat.img >/dev/null
+mmd -i fat.img ::/One ::/Two
+for p in One/to_do One/list.b_c Two/to_do Two/list.b_c; do mcopy -m -i fat.img "files/same/$p" "::/$p"; done
+truncate -s $(((fatstart + fatsize) * 512)) same-names.img
+printf 'label: dos\n%s,%s,c\n' $fatstart $fatsize | sfdisk -q same-names.img
+dd if=fat.img of=same-names.img bs=512 seek=$fatstart conv=notrunc status=none
+rm fat.img

@@ -1,0 +1,32 @@
+' The progress window's recover, the log and the language switch, on plain input.
+<TestFixture, Apartment(Threading.ApartmentState.STA)>
+Public Class SharedTests
+
+    ' A disk image of its own (same-names.img), listed for this test alone: two folders hold files
+    ' of the same names, one with no extension and one with a "_" after its dot. By file type each
+    ' pair goes to one folder, here under a target folder whose name has a dot, and the second of
+    ' each pair is numbered.
+    <Test> Public Sub RecoverByTypeNumbersSameNamedFiles()
+        Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
+        Dim target As String = Path.Combine(Path.GetTempPath(), "recovered." & Guid.NewGuid().ToString("N"))
+        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), "same-names.img"))
+        Directory.CreateDirectory(target)
+        Try
+            Program.Main.RefreshDriveInfo()
+            Program.Scan(1, 1, False)
+            Program.Main.tabRecover.SelectedTab = Program.Main.tFileType
+            copyFileFolder = target
+            progType = PROGRESS_TYPE.RECOVER_FILE_PROGRESS
+            Progress.ShowDialog()
+            Dim recovered As String() = Directory.GetFiles(target, "*", SearchOption.AllDirectories)
+            Assert.That(recovered.Select(Function(f) Path.GetFileName(f)), [Is].EquivalentTo({"to_do", "to_do_1", "list.b_c", "list_1.b_c"}))
+            Assert.That(recovered.Select(Function(f) File.ReadAllText(f)), [Is].EquivalentTo(
+                Directory.GetFiles(Original("same"), "*", SearchOption.AllDirectories).Select(Function(f) File.ReadAllText(f))))
+        Finally
+            Directory.Delete(target, True)
+            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", disks)
+            Program.Main.RefreshDriveInfo()
+        End Try
+    End Sub
+
+End Class

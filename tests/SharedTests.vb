@@ -29,4 +29,33 @@ Public Class SharedTests
         End Try
     End Sub
 
+    ' The log's file cannot be opened while its name is still empty: the error goes to ErrInfo.
+    <Test> Public Sub SaveToLogReportsAFileItCannotOpen()
+        Dim name As String = logFileName
+        Try
+            logFileName = ""
+            SaveToLog("line")
+            Assert.That(ErrInfo, Does.EndWith("modLog<SaveToLog>: Path is an empty string" & vbNewLine))
+        Finally
+            logFileName = name
+        End Try
+    End Sub
+
+    ' Setting the language gives the main window's toolbar, a plain ToolStrip, its items' texts.
+    <Test> Public Sub SetLanguageTranslatesToolbarItems()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Dim uiCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentUICulture
+        Try
+            Using form As New frmMain()
+                Dim text As String = form.btnClose.Text
+                form.btnClose.Text = ""
+                Assert.IsTrue(SetLanguage("en", form))
+                Assert.AreEqual(text, form.btnClose.Text)
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            Threading.Thread.CurrentThread.CurrentUICulture = uiCulture
+        End Try
+    End Sub
+
 End Class

@@ -174,13 +174,13 @@ rm fat.img
 # An MBR disk: partition 1 FAT32 with 4 KiB clusters, labelled TWO WORDS after 20 files, so that
 # the label entry lies past the root cluster's first sector; partition 2 NTFS whose recycle bin
 # holds a $I entry whose $R is gone, written before a whole $I/$R pair.
-fatsize=$((300 * 2048)); ntfsstart=$((2048 + fatsize)); ntfssize=$((8 * 2048))
-truncate -s $((fatsize * 512)) fat.img
+binfatsize=$((300 * 2048)); binntfsstart=$((2048 + binfatsize)); binntfssize=$((8 * 2048))
+truncate -s $((binfatsize * 512)) fat.img
 mkfs.vfat -F 32 -s 8 -h 2048 fat.img >/dev/null
 for i in $(seq -w 1 20); do mcopy -i fat.img "files/ntfs/Many/entry number $i in a long list.txt" "::/FILE$i.TXT"; done
 mlabel -i fat.img "::TWO WORDS"
-truncate -s $((ntfssize * 512)) ntfs.img
-mkntfs -F -Q -q -H 255 -S 63 -L BINDISK --partition-start $ntfsstart ntfs.img 2>/dev/null
+truncate -s $((binntfssize * 512)) ntfs.img
+mkntfs -F -Q -q -H 255 -S 63 -L BINDISK --partition-start $binntfsstart ntfs.img 2>/dev/null
 mkdir -p mnt; ntfs-3g ntfs.img mnt
 mkdir -p "mnt/\$RECYCLE.BIN/$sid"
 python3 - "files/ntfs/Docs/notes.txt" "mnt/\$RECYCLE.BIN/$sid" <<'PY'
@@ -195,10 +195,10 @@ shutil.copyfile(src, os.path.join(bin_, '$RABC123.txt'))
 PY
 touch -d "$stamp" "mnt/\$RECYCLE.BIN/$sid/"*
 umount mnt; rmdir mnt
-truncate -s $(((ntfsstart + ntfssize + 2048) * 512)) label-and-bin.img
-printf 'label: dos\n2048,%s,c\n%s,%s,7\n' $fatsize $ntfsstart $ntfssize | sfdisk -q label-and-bin.img
+truncate -s $(((binntfsstart + binntfssize + 2048) * 512)) label-and-bin.img
+printf 'label: dos\n2048,%s,c\n%s,%s,7\n' $binfatsize $binntfsstart $binntfssize | sfdisk -q label-and-bin.img
 dd if=fat.img of=label-and-bin.img bs=512 seek=2048 conv=notrunc,sparse status=none
-dd if=ntfs.img of=label-and-bin.img bs=512 seek=$ntfsstart conv=notrunc,sparse status=none
+dd if=ntfs.img of=label-and-bin.img bs=512 seek=$binntfsstart conv=notrunc,sparse status=none
 rm fat.img ntfs.img
 # ---- records.img (given only to the tests that scan it): an MBR disk whose one NTFS partition
 # (512-byte clusters) holds a recycled file of an older Windows (RECYCLER\<SID>\Dc1.txt, named in

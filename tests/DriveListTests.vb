@@ -16,16 +16,10 @@ Public Class DriveListTests
     ' texts for a partition without a volume.
     <Test> Public Sub PartitionWithoutLetterAndAfterEmptyEntryAreListed()
         Dim form As frmMain = Program.Main
-        Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
-        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), "gaps.img"))
-        Try
-            form.RefreshDriveInfo()
+        OnImage("gaps.img", Sub()
             Dim listed = form.tvDisk.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray()
             Assert.AreEqual({" (" & lanWMI(0) & ") 0.0G " & lanWMI(1), "C: (AFTERGAP) 0.0G FAT32"}, listed)
-        Finally
-            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", disks)
-            form.RefreshDriveInfo()
-        End Try
+        End Sub)
     End Sub
 
 End Class

@@ -5,10 +5,7 @@ Public Class Fat32ChainTests
     ' A disk image of its own: a live file whose one run is a whole 2 MB read of clusters, the
     ' last of them not full, is read to its last byte.
     <Test> Public Sub PreviewReadsALiveFileWhoseLastRunIsAWhole2MBRead()
-        Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
-        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), "fat-ends.img"))
-        Try
-            Program.Main.RefreshDriveInfo()
+        OnImage("fat-ends.img", Sub()
             Program.Scan(1, 1, False)
             Dim node As dynNode = Find(myPathType.RtNd.nodes(1), "two megabytes.txt")
             Assert.IsTrue(OpenDisk(drvFast(pDrvFast - 1).drvHandle))
@@ -17,10 +14,7 @@ Public Class Fat32ChainTests
             Finally
                 CloseDisk()
             End Try
-        Finally
-            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", disks)
-            Program.Main.RefreshDriveInfo()
-        End Try
+        End Sub)
     End Sub
 
 End Class

@@ -46,10 +46,7 @@ Public Class NtfsScanTests
     ' label-and-bin.img's recycle bin: a $I entry whose $R is gone comes before a whole pair, and
     ' the pair's $R still takes the name its own $I holds.
     <Test> Public Sub RecycledFileKeepsItsNameBesideAnEntryWithoutData()
-        Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
-        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), "label-and-bin.img"))
-        Try
-            Program.Main.RefreshDriveInfo()
+        OnImage("label-and-bin.img", Sub()
             Dim errBefore As Integer = Len(ErrInfo)
             Program.Scan(1, 2, False)
             Dim notes As String = Original("ntfs/Docs/notes.txt")
@@ -57,26 +54,39 @@ Public Class NtfsScanTests
             Assert.That(Listing(myPathType.RtNd).Where(Function(e) e.StartsWith(bin)), [Is].EqualTo(
                 {bin, sid, sid & "recycled notes.txt|" & New FileInfo(notes).Length & "|" & Format(File.GetLastWriteTime(notes), "yyyy/MM/dd HH:mm:ss")}))
             Assert.That(Mid(ErrInfo, errBefore + 1), Does.Not.Contain("modRecycler"))
-        Finally
-            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", disks)
-            Program.Main.RefreshDriveInfo()
-        End Try
+        End Sub)
+    End Sub
+
+    ' records.img: RECYCLER\<SID>\INFO2 of an older Windows names the recycled Dc1.txt after the
+    ' file it was (ReadINFO20NTFS).
+    <Test> Public Sub RecycledFileOfOlderWindowsShowsUnderItsOriginalName()
+        Dim errBefore As Integer = Len(ErrInfo)
+        OnImage("records.img", Sub()
+            Program.Scan(1, 1, False)
+            Dim sid As String = "RECORDS/RECYCLER/S-1-5-21-1004336348-1177238915-682003330-1000/"
+            Assert.That(Listing(myPathType.RtNd).Where(Function(e) e.StartsWith(sid)).Select(Function(e) e.Split("|"c)(0)), [Is].EquivalentTo({sid, sid & "INFO2", sid & "old report.txt"}))
+        End Sub)
+        Assert.That(Mid(ErrInfo, errBefore + 1), Does.Not.Contain("modNTFS"))
+    End Sub
+
+    ' records.img: what the preview reads of a sparse file (modGDI): a hole is zeros, not the bytes
+    ' read before it.
+    <Test> Public Sub PreviewReadsHoleOfSparseFileAsZeros()
+        OnImage("records.img", Sub()
+            Program.Scan(1, 1, False)
+            OpenDisk(drvFast(pDrvFast - 1).drvHandle)
+            Assert.AreEqual(File.ReadAllBytes(Original("records/sparse.bin")), ExtractFileRecordNTFS(Find(myPathType.RtNd, "RECORDS", "sparse.bin")))
+        End Sub)
     End Sub
 
     ' A disk image of its own, listed for this test alone: its NTFS partition has 512-byte clusters,
     ' smaller than its 1 KiB file records, and the quick scan still reads every $MFT run.
     <Test> Public Sub QuickScanListsFilesWhenClustersAreSmallerThanFileRecords()
-        Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
-        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), "small-clusters.img"))
-        Try
-            Program.Main.RefreshDriveInfo()
+        OnImage("small-clusters.img", Sub()
             Program.Scan(1, 1, False)
             Assert.That(Listing(myPathType.RtNd).Select(Function(e) e.Split("|"c)(0)), [Is].SupersetOf(
                 {"SMALLCLUSTERS/Letters/live letter.txt", "SMALLCLUSTERS/big live file.bin", "SMALLCLUSTERS/Deleted/Letters/deleted letter.txt"}))
-        Finally
-            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", disks)
-            Program.Main.RefreshDriveInfo()
-        End Try
+        End Sub)
     End Sub
 
     ' A partition with no records yet, trees empty, as InitScan and ScanFolderFile leave them.
@@ -91,6 +101,16 @@ Public Class NtfsScanTests
     Private Shared Sub Save(flag As FILE_DIR_FLAG_NTFS, recNum As Long, name As String, parent As Long)
         Dim rec As New BLK_FILE_REC_NTFS With {.curFileDirectoryFlag = flag, .curFileRecordNumber = recNum, .curFileName = name, .curParentRecordNumber = parent}
         If flag = FILE_DIR_FLAG_NTFS.LOST_DIR Or flag = FILE_DIR_FLAG_NTFS.DEL_DIR Then SaveFolderNTFS(rec, 1) Else SaveFileNTFS(rec, 1, 1)
+    End Sub
+
+    ' The saved records grouped and placed in the by-path tree under the partition's node and its
+    ' Deleted node, as the scan ends.
+    Private Shared Sub PlaceRecords()
+        finishScanNTFS() : FixFolderFileInfoNTFS()
+        drvFul.PartDirFileNTFS(0).cNdLost = myPathType.RtNd.nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, "LN_1", "NTFSDISK")
+        drvFul.PartDirFileNTFS(0).cNdDeleted = drvFul.PartDirFileNTFS(0).cNdLost.nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, "DN_1", "Deleted")
+        drvFul.PartDirFileNTFS(0).cNdLost.dirMark = True : drvFul.PartDirFileNTFS(0).cNdDeleted.dirMark = True
+        ProcessFolderFileNTFS()
     End Sub
 
     <Test> Public Sub RecordsAreGroupedByParentAcrossTemporaryBlocks()
@@ -112,15 +132,23 @@ Public Class NtfsScanTests
         NewPartition()
         Save(FILE_DIR_FLAG_NTFS.LOST_DIR, 65, "Docs", 5)
         Save(FILE_DIR_FLAG_NTFS.LOST_FILE, 70, "lost.txt", 99) : Save(FILE_DIR_FLAG_NTFS.DEL_FILE, 71, "gone.txt", 99) : Save(FILE_DIR_FLAG_NTFS.DEL_FILE, 72, "old.txt", 65)
-        finishScanNTFS() : FixFolderFileInfoNTFS()
-        drvFul.PartDirFileNTFS(0).cNdLost = myPathType.RtNd.nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, "LN_1", "NTFSDISK")
-        drvFul.PartDirFileNTFS(0).cNdDeleted = drvFul.PartDirFileNTFS(0).cNdLost.nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, "DN_1", "Deleted")
-        drvFul.PartDirFileNTFS(0).cNdLost.dirMark = True : drvFul.PartDirFileNTFS(0).cNdDeleted.dirMark = True
-        ProcessFolderFileNTFS()
+        PlaceRecords()
         Assert.That(Listing(myPathType.RtNd).Select(Function(e) e.Split("|"c)(0)), [Is].EquivalentTo(
             {"NTFSDISK/", "NTFSDISK/Deleted/", "NTFSDISK/Docs/", "NTFSDISK/MFT_99/", "NTFSDISK/MFT_99/lost.txt", "NTFSDISK/MFT_99/gone.txt",
              "NTFSDISK/Deleted/Docs/", "NTFSDISK/Deleted/Docs/old.txt"}))
         Assert.That(drvFul.PartDirFileNTFS(0).recDirFile.nScaDir, [Is].EqualTo(2))
+    End Sub
+
+    ' Reused records: two lost folders, and two deleted ones, each the parent of the other. The
+    ' group read second goes under a placeholder for its parent, the first group under it.
+    <Test> Public Sub FoldersWhoseParentsPointAtEachOtherGoUnderAPlaceholder()
+        NewPartition()
+        Save(FILE_DIR_FLAG_NTFS.LOST_DIR, 30, "A", 31) : Save(FILE_DIR_FLAG_NTFS.LOST_DIR, 31, "B", 30) : Save(FILE_DIR_FLAG_NTFS.LOST_FILE, 32, "a.txt", 30)
+        Save(FILE_DIR_FLAG_NTFS.DEL_DIR, 40, "C", 41) : Save(FILE_DIR_FLAG_NTFS.DEL_DIR, 41, "D", 40) : Save(FILE_DIR_FLAG_NTFS.DEL_FILE, 42, "c.txt", 40)
+        PlaceRecords()
+        Assert.That(Listing(myPathType.RtNd).Select(Function(e) e.Split("|"c)(0)), [Is].EquivalentTo(
+            {"NTFSDISK/", "NTFSDISK/B/", "NTFSDISK/B/A/", "NTFSDISK/B/A/B/", "NTFSDISK/B/A/a.txt",
+             "NTFSDISK/Deleted/", "NTFSDISK/Deleted/MFT_41/", "NTFSDISK/Deleted/MFT_41/C/", "NTFSDISK/Deleted/MFT_41/C/D/", "NTFSDISK/Deleted/MFT_41/C/c.txt"}))
     End Sub
 
 End Class

@@ -118,6 +118,22 @@ Module Program
         End Function
     End Class
 
+    ''' <summary>
+    ''' Runs body with the drive list made from one image of tests/images alone (GETLOSTDATA_DISKS
+    ''' names it), then lists the usual images again for the other tests.
+    ''' </summary>
+    Public Sub OnImage(image As String, body As Action)
+        Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
+        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), image))
+        Try
+            Main.RefreshDriveInfo()
+            body()
+        Finally
+            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", disks)
+            Main.RefreshDriveInfo()
+        End Try
+    End Sub
+
     ''' <summary>The originals that make-images.sh copied into the images.</summary>
     Public Function Original(path As String) As String
         Return IO.Path.Combine(Environment.GetEnvironmentVariable("GETLOSTDATA_FILES"), path)

@@ -46,17 +46,21 @@ Public Class RecoverTests
     ' A disk image of its own: a deleted file in the last six clusters of its FAT32 volume, less than
     ' a 2 MB read from its end, comes back whole.
     <Test> Public Sub RecoverCopiesADeletedFileAtTheEndOfTheVolume()
-        Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
-        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), "fat-ends.img"))
-        Try
-            Program.Main.RefreshDriveInfo()
+        OnImage("fat-ends.img", Sub()
             Program.Scan(1, 1, False)
             Recover(True)
             AssertSameBytes("ends/at the end.txt", Path.Combine(target, "FATENDS", "Deleted", "at the end.txt"))
-        Finally
-            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", disks)
-            Program.Main.RefreshDriveInfo()
-        End Try
+        End Sub)
+    End Sub
+
+    ' records.img: a file whose runs fill several extension records; the first run of each extent
+    ' counts from cluster 0, not from the last cluster of the extent before it.
+    <Test> Public Sub RecoverCopiesFileWhoseRunsFillSeveralExtensionRecords()
+        OnImage("records.img", Sub()
+            Program.Scan(1, 1, False)
+            Recover(True)
+        End Sub)
+        AssertSameBytes("records/many runs.bin", Path.Combine(target, "RECORDS", "many runs.bin"))
     End Sub
 
 End Class

@@ -38,17 +38,11 @@ Public Class ScanTests
     ' partition, whose boot sector is zeroed. The scan keeps the partition start from that record
     ' when it meets the backup boot sector at the partition's end.
     <Test> Public Sub WholeLostDiskScanOfPartitionWithLostBootSector()
-        Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
-        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), "lost-boot.img"))
-        Try
-            Program.Main.RefreshDriveInfo()
+        OnImage("lost-boot.img", Sub()
             Program.Scan(1, -1, False)
             Assert.AreEqual(1, tPartFul)
             Assert.AreEqual(2048 + 40 * 2048, drvFul.DBR(0).absoluteSectorsNum)
-        Finally
-            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", disks)
-            Program.Main.RefreshDriveInfo()
-        End Try
+        End Sub)
     End Sub
 
     ' The progress window's Exit button ends a whole-disk scan early; what was found is shown.

@@ -7,12 +7,9 @@ Public Class SharedTests
     ' pair goes to one folder, here under a target folder whose name has a dot, and the second of
     ' each pair is numbered.
     <Test> Public Sub RecoverByTypeNumbersSameNamedFiles()
-        Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
         Dim target As String = Path.Combine(Path.GetTempPath(), "recovered." & Guid.NewGuid().ToString("N"))
-        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), "same-names.img"))
         Directory.CreateDirectory(target)
-        Try
-            Program.Main.RefreshDriveInfo()
+        OnImage("same-names.img", Sub()
             Program.Scan(1, 1, False)
             Program.Main.tabRecover.SelectedTab = Program.Main.tFileType
             copyFileFolder = target
@@ -22,11 +19,8 @@ Public Class SharedTests
             Assert.That(recovered.Select(Function(f) Path.GetFileName(f)), [Is].EquivalentTo({"to_do", "to_do_1", "list.b_c", "list_1.b_c"}))
             Assert.That(recovered.Select(Function(f) File.ReadAllText(f)), [Is].EquivalentTo(
                 Directory.GetFiles(Original("same"), "*", SearchOption.AllDirectories).Select(Function(f) File.ReadAllText(f))))
-        Finally
-            Directory.Delete(target, True)
-            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", disks)
-            Program.Main.RefreshDriveInfo()
-        End Try
+        End Sub)
+        Directory.Delete(target, True)
     End Sub
 
     ' The log's file cannot be opened while its name is still empty: the error goes to ErrInfo.

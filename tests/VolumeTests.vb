@@ -5,10 +5,7 @@
 Public Class VolumeTests
 
     <Test> Public Sub Fat32LabelIsReadWholeFromTheRootCluster()
-        Dim disks As String = Environment.GetEnvironmentVariable("GETLOSTDATA_DISKS")
-        Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", Path.Combine(Path.GetDirectoryName(disks.Split(":"c)(0)), "label-and-bin.img"))
-        Try
-            Program.Main.RefreshDriveInfo()
+        OnImage("label-and-bin.img", Sub()
             Dim name As String = "", errBefore As Integer = Len(ErrInfo)
             Assert.That(OpenDisk(drvFast(0).drvHandle))
             DBR = drvFast(0).DBR(0)
@@ -18,10 +15,7 @@ Public Class VolumeTests
             Assert.That(result, [Is].EqualTo(0))
             Assert.That(name, [Is].EqualTo("TWO WORDS"))
             Assert.That(Mid(ErrInfo, errBefore + 1), Does.Contain("modMFT<ReadVolume>: OK TWO WORDS" & vbCrLf))
-        Finally
-            Environment.SetEnvironmentVariable("GETLOSTDATA_DISKS", disks)
-            Program.Main.RefreshDriveInfo()
-        End Try
+        End Sub)
     End Sub
 
 End Class

@@ -52,6 +52,29 @@ Module modWMI
     End Structure
 
     ''' <summary>
+    ''' Hands the run of volumes j to i - 1 of the flat list to disk slot d; a run whose disk has no
+    ''' slot (d is nMyDisk) goes to no disk. The disk's arrays are sized for all its volumes in the
+    ''' flat list, and each volume is put at its rank by partition index, so a disk whose volumes come
+    ''' in several runs (drive letters interleaved with another disk's) keeps them all, in partition
+    ''' order.
+    ''' </summary>
+    Private Sub PutRunOnDisk(ByVal d As Integer, ByVal j As Integer, ByVal i As Integer)
+        Dim n As Integer, m As Integer, k As Integer
+        If d < myComputer.nMyDisk Then
+            n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j) Then n += 1
+            Next
+            myComputer.myDisk(d).pointLogicalDisk = n
+            ReDim Preserve myComputer.myDisk(d).diskName(myComputer.myDisk(d).pointLogicalDisk - 1), myComputer.myDisk(d).FileSystem(myComputer.myDisk(d).pointLogicalDisk - 1), myComputer.myDisk(d).diskVolumeLabel(myComputer.myDisk(d).pointLogicalDisk - 1), myComputer.myDisk(d).Capacity(myComputer.myDisk(d).pointLogicalDisk - 1), myComputer.myDisk(d).PhysicalHandler(myComputer.myDisk(d).pointLogicalDisk - 1), myComputer.myDisk(d).Index(myComputer.myDisk(d).pointLogicalDisk - 1), myComputer.myDisk(d).volumeSerialNumber(myComputer.myDisk(d).pointLogicalDisk - 1)
+            For k = 0 To i - j - 1
+                n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j + k) AndAlso myLogicalDisk.Index(m) < myLogicalDisk.Index(j + k) Then n += 1
+                Next
+                myComputer.myDisk(d).diskName(n) = myLogicalDisk.diskName(j + k) : myComputer.myDisk(d).FileSystem(n) = myLogicalDisk.FileSystem(j + k) : myComputer.myDisk(d).diskVolumeLabel(n) = myLogicalDisk.diskVolumeLabel(j + k)
+                myComputer.myDisk(d).Capacity(n) = myLogicalDisk.Capacity(j + k) : myComputer.myDisk(d).PhysicalHandler(n) = myLogicalDisk.PhysicalHandler(j + k) : myComputer.myDisk(d).Index(n) = myLogicalDisk.Index(j + k) : myComputer.myDisk(d).volumeSerialNumber(n) = myLogicalDisk.volumeSerialNumber(j + k)
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Fills myComputer from WMI. Any exception ends the method, leaves myComputer as far as it
     ''' got, and is appended to modProject.ErrInfo.
     ''' </summary>
@@ -143,7 +166,6 @@ Module modWMI
             Next
 
             Dim objAssoc() As Management.ManagementObjectSearcher, objRsltClass() As Management.ManagementObject, myQuery As String, whereClause As String, j As Integer
-            Dim n As Integer, m As Integer
             myQuery = "Associators of {win32_LogicalDisk='" : whereClause = "'} where resultClass = Win32_DiskPartition"
             ' One searcher is made per volume. Example query: Associators of
             ' {win32_LogicalDisk='C:'} where resultClass = Win32_DiskPartition.
@@ -169,9 +191,8 @@ Module modWMI
             ' Volumes are taken as runs of consecutive entries with the same DiskIndex. j marks
             ' where the current run starts and temp1(0) holds its first volume. A run is handed to
             ' its disk when the DiskIndex changes. Example: DiskIndex 0,0,1,1,1 gives runs [0,2)
-            ' and [2,5). A disk's arrays are sized for all its volumes in the flat list, and each
-            ' volume is put at its rank by partition index, so a disk whose volumes come in several
-            ' runs (drive letters interleaved with another disk's) keeps them all, in partition order.
+            ' and [2,5). PutRunOnDisk keeps all the volumes of a disk whose volumes come in several
+            ' runs.
             j = 0 : For i = 1 To myLogicalDisk.pointLogicalDisk - 1
                 If Not myLogicalDisk.PhysicalHandler(i) = temp1.PhysicalHandler(0) Then
                     Dim j2 As Integer
@@ -185,19 +206,8 @@ Module modWMI
                     ' puts each volume at its rank by partition index.
                     If temp1.Index(0) = 0 Then
                         ' i - j is the run length. A run starting at 2 that ends before index 5
-                        ' holds 3 volumes. n counts the disk's volumes, then each one's rank.
-                        If j2 < myComputer.nMyDisk Then
-                            n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j) Then n += 1
-                            Next
-                            myComputer.myDisk(j2).pointLogicalDisk = n
-                            ReDim Preserve myComputer.myDisk(j2).diskName(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).FileSystem(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).diskVolumeLabel(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).Capacity(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).PhysicalHandler(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).Index(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).volumeSerialNumber(myComputer.myDisk(j2).pointLogicalDisk - 1)
-                            For k = 0 To i - j - 1
-                                n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j + k) AndAlso myLogicalDisk.Index(m) < myLogicalDisk.Index(j + k) Then n += 1
-                                Next
-                                myComputer.myDisk(j2).diskName(n) = myLogicalDisk.diskName(j + k) : myComputer.myDisk(j2).FileSystem(n) = myLogicalDisk.FileSystem(j + k) : myComputer.myDisk(j2).diskVolumeLabel(n) = myLogicalDisk.diskVolumeLabel(j + k)
-                                myComputer.myDisk(j2).Capacity(n) = myLogicalDisk.Capacity(j + k) : myComputer.myDisk(j2).PhysicalHandler(n) = myLogicalDisk.PhysicalHandler(j + k) : myComputer.myDisk(j2).Index(n) = myLogicalDisk.Index(j + k) : myComputer.myDisk(j2).volumeSerialNumber(n) = myLogicalDisk.volumeSerialNumber(j + k)
-                            Next
-                        End If : j = i
+                        ' holds 3 volumes.
+                        PutRunOnDisk(j2, j, i) : j = i
                         ' temp1(0) is seeded with the first volume of the next run.
                         temp1.diskName(0) = myLogicalDisk.diskName(j) : temp1.FileSystem(0) = myLogicalDisk.FileSystem(j) : temp1.diskVolumeLabel(0) = myLogicalDisk.diskVolumeLabel(j)
                         temp1.Capacity(0) = myLogicalDisk.Capacity(j) : temp1.PhysicalHandler(0) = myLogicalDisk.PhysicalHandler(j) : temp1.Index(0) = myLogicalDisk.Index(j) : temp1.volumeSerialNumber(0) = myLogicalDisk.volumeSerialNumber(j)
@@ -215,18 +225,7 @@ Module modWMI
                             myLogicalDisk.diskName(k) = temp1.diskName(k - j) : myLogicalDisk.FileSystem(k) = temp1.FileSystem(k - j) : myLogicalDisk.diskVolumeLabel(k) = temp1.diskVolumeLabel(k - j)
                             myLogicalDisk.Capacity(k) = temp1.Capacity(k - j) : myLogicalDisk.PhysicalHandler(k) = temp1.PhysicalHandler(k - j) : myLogicalDisk.Index(k) = temp1.Index(k - j) : myLogicalDisk.volumeSerialNumber(k) = temp1.volumeSerialNumber(k - j)
                         Next
-                        If j2 < myComputer.nMyDisk Then
-                            n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j) Then n += 1
-                            Next
-                            myComputer.myDisk(j2).pointLogicalDisk = n
-                            ReDim Preserve myComputer.myDisk(j2).diskName(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).FileSystem(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).diskVolumeLabel(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).Capacity(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).PhysicalHandler(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).Index(myComputer.myDisk(j2).pointLogicalDisk - 1), myComputer.myDisk(j2).volumeSerialNumber(myComputer.myDisk(j2).pointLogicalDisk - 1)
-                            For k = 0 To i - j - 1
-                                n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j + k) AndAlso myLogicalDisk.Index(m) < myLogicalDisk.Index(j + k) Then n += 1
-                                Next
-                                myComputer.myDisk(j2).diskName(n) = myLogicalDisk.diskName(j + k) : myComputer.myDisk(j2).FileSystem(n) = myLogicalDisk.FileSystem(j + k) : myComputer.myDisk(j2).diskVolumeLabel(n) = myLogicalDisk.diskVolumeLabel(j + k)
-                                myComputer.myDisk(j2).Capacity(n) = myLogicalDisk.Capacity(j + k) : myComputer.myDisk(j2).PhysicalHandler(n) = myLogicalDisk.PhysicalHandler(j + k) : myComputer.myDisk(j2).Index(n) = myLogicalDisk.Index(j + k) : myComputer.myDisk(j2).volumeSerialNumber(n) = myLogicalDisk.volumeSerialNumber(j + k)
-                            Next
-                        End If : j = i
+                        PutRunOnDisk(j2, j, i) : j = i
                         temp1.diskName(0) = myLogicalDisk.diskName(j) : temp1.FileSystem(0) = myLogicalDisk.FileSystem(j) : temp1.diskVolumeLabel(0) = myLogicalDisk.diskVolumeLabel(j)
                         temp1.Capacity(0) = myLogicalDisk.Capacity(j) : temp1.PhysicalHandler(0) = myLogicalDisk.PhysicalHandler(j) : temp1.Index(0) = myLogicalDisk.Index(j) : temp1.volumeSerialNumber(0) = myLogicalDisk.volumeSerialNumber(j)
                     End If
@@ -241,18 +240,7 @@ Module modWMI
                 If myComputer.myPhysicalHandler(i2) = ("\\.\PhysicalDrive" & temp1.PhysicalHandler(0)) Then Exit For
             Next
             If temp1.Index(0) = 0 Then
-                If i2 < myComputer.nMyDisk Then
-                    n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j) Then n += 1
-                    Next
-                    myComputer.myDisk(i2).pointLogicalDisk = n
-                    ReDim Preserve myComputer.myDisk(i2).diskName(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).FileSystem(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).diskVolumeLabel(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).Capacity(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).PhysicalHandler(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).Index(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).volumeSerialNumber(myComputer.myDisk(i2).pointLogicalDisk - 1)
-                    For k = 0 To i - j - 1
-                        n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j + k) AndAlso myLogicalDisk.Index(m) < myLogicalDisk.Index(j + k) Then n += 1
-                        Next
-                        myComputer.myDisk(i2).diskName(n) = myLogicalDisk.diskName(j + k) : myComputer.myDisk(i2).FileSystem(n) = myLogicalDisk.FileSystem(j + k) : myComputer.myDisk(i2).diskVolumeLabel(n) = myLogicalDisk.diskVolumeLabel(j + k)
-                        myComputer.myDisk(i2).Capacity(n) = myLogicalDisk.Capacity(j + k) : myComputer.myDisk(i2).PhysicalHandler(n) = myLogicalDisk.PhysicalHandler(j + k) : myComputer.myDisk(i2).Index(n) = myLogicalDisk.Index(j + k) : myComputer.myDisk(i2).volumeSerialNumber(n) = myLogicalDisk.volumeSerialNumber(j + k)
-                    Next
-                End If
+                PutRunOnDisk(i2, j, i)
             Else
                 temp1.pointLogicalDisk = i - j : ReDim temp1.diskName(temp1.pointLogicalDisk - 1), temp1.FileSystem(temp1.pointLogicalDisk - 1), temp1.diskVolumeLabel(temp1.pointLogicalDisk - 1), temp1.Capacity(temp1.pointLogicalDisk - 1), temp1.PhysicalHandler(temp1.pointLogicalDisk - 1), temp1.Index(temp1.pointLogicalDisk - 1), temp1.volumeSerialNumber(temp1.pointLogicalDisk - 1)
                 For k = j To i - 1
@@ -263,18 +251,7 @@ Module modWMI
                     myLogicalDisk.diskName(k) = temp1.diskName(k - j) : myLogicalDisk.FileSystem(k) = temp1.FileSystem(k - j) : myLogicalDisk.diskVolumeLabel(k) = temp1.diskVolumeLabel(k - j)
                     myLogicalDisk.Capacity(k) = temp1.Capacity(k - j) : myLogicalDisk.PhysicalHandler(k) = temp1.PhysicalHandler(k - j) : myLogicalDisk.Index(k) = temp1.Index(k - j) : myLogicalDisk.volumeSerialNumber(k) = temp1.volumeSerialNumber(k - j)
                 Next
-                If i2 < myComputer.nMyDisk Then
-                    n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j) Then n += 1
-                    Next
-                    myComputer.myDisk(i2).pointLogicalDisk = n
-                    ReDim Preserve myComputer.myDisk(i2).diskName(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).FileSystem(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).diskVolumeLabel(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).Capacity(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).PhysicalHandler(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).Index(myComputer.myDisk(i2).pointLogicalDisk - 1), myComputer.myDisk(i2).volumeSerialNumber(myComputer.myDisk(i2).pointLogicalDisk - 1)
-                    For k = 0 To i - j - 1
-                        n = 0 : For m = 0 To myLogicalDisk.pointLogicalDisk - 1 : If myLogicalDisk.PhysicalHandler(m) = myLogicalDisk.PhysicalHandler(j + k) AndAlso myLogicalDisk.Index(m) < myLogicalDisk.Index(j + k) Then n += 1
-                        Next
-                        myComputer.myDisk(i2).diskName(n) = myLogicalDisk.diskName(j + k) : myComputer.myDisk(i2).FileSystem(n) = myLogicalDisk.FileSystem(j + k) : myComputer.myDisk(i2).diskVolumeLabel(n) = myLogicalDisk.diskVolumeLabel(j + k)
-                        myComputer.myDisk(i2).Capacity(n) = myLogicalDisk.Capacity(j + k) : myComputer.myDisk(i2).PhysicalHandler(n) = myLogicalDisk.PhysicalHandler(j + k) : myComputer.myDisk(i2).Index(n) = myLogicalDisk.Index(j + k) : myComputer.myDisk(i2).volumeSerialNumber(n) = myLogicalDisk.volumeSerialNumber(j + k)
-                    Next
-                End If
+                PutRunOnDisk(i2, j, i)
             End If
             ' Clearing myLogicalDisk resets pointLogicalDisk to 0, so the next call starts an
             ' empty flat list.

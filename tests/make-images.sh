@@ -6,6 +6,8 @@
 #   disk1.img  the same disk with its partition table zeroed (a disk whose partitions are lost)
 #   small-clusters.img  an MBR disk whose one NTFS partition has 512-byte clusters, smaller than its
 #              1 KiB file records (given only to the tests that scan it)
+#   fat-ends.img, label-and-bin.img, records.img, gaps.img, lost-boot.img, same-names.img: disks
+#              that only the tests that scan them name, each described where it is made below
 # Needs: dosfstools, mtools, ntfs-3g (mount as root), fdisk, python3.
 set -euo pipefail
 out=$(realpath -m "${1:-$(dirname "$0")/images}")

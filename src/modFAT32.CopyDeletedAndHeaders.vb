@@ -16,7 +16,7 @@ Partial Module modFAT32
             ' Number of clusters in one 2,097,152-byte chunk. With 512-byte sectors and 8 sectors
             ' per cluster this is 4096 sectors, or 512 clusters. As a module field it keeps the
             ' value from the partition of the last call.
-            TenMillionBytesToCluster = 2097152 \ drvFul.bytesPerSector \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+            CopyChunkClusters = CopyChunkBytes \ drvFul.bytesPerSector \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
 
             Dim sectorNum As Long
             Dim sourcePath As Long
@@ -37,28 +37,28 @@ Partial Module modFAT32
                 Exit Sub
             End If
 
-            Dim buffer(2097151) As Byte
+            Dim buffer(CopyChunkBytes - 1) As Byte
             ' Clusters needed, rounded up. With 4096-byte clusters, 5,000,000 bytes need
             ' (4,999,999 \ 4096) + 1 = 1221 clusters.
             NeedClu = (fileSize - 1) \ (drvFul.bytesPerSector * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster) + 1
-            ' Using NeedClu - 1 keeps R between 1 and TenMillionBytesToCluster, so an exact
+            ' Using NeedClu - 1 keeps R between 1 and CopyChunkClusters, so an exact
             ' multiple puts its last chunk in the tail. With 512 clusters per chunk and NeedClu =
             ' 1221, Q = 2 and R = 197. With NeedClu = 1024, Q = 1 and R = 512.
-            Q = (NeedClu - 1) \ TenMillionBytesToCluster
-            R = NeedClu - Q * TenMillionBytesToCluster
+            Q = (NeedClu - 1) \ CopyChunkClusters
+            R = NeedClu - Q * CopyChunkClusters
             ' Starts one chunk before the file's first cluster, because each pass and the tail
             ' step add a whole chunk before reading. Clusters are mapped to sectors by their
             ' distance from the root folder's cluster, so the file must occupy contiguous clusters
             ' from startCluNumFAT32. The FAT chain is not followed.
-            sectorNum = drvFul.TABLE(cNd.pPart - 1).sectorNumRootFolderFAT32 + (sourcePath - TenMillionBytesToCluster - drvFul.DBR(cNd.pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+            sectorNum = drvFul.TABLE(cNd.pPart - 1).sectorNumRootFolderFAT32 + (sourcePath - CopyChunkClusters - drvFul.DBR(cNd.pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
 
             For i As Integer = 0 To Q - 1
                 ' Lets the form process events between chunks, so UI handlers can run while a copy
                 ' is in progress.
                 Application.DoEvents()
-                sectorNum = sectorNum + TenMillionBytesToCluster * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+                sectorNum = sectorNum + CopyChunkClusters * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
                 '如果读的超出了总扇区则跳出
-                If sectorNum + 2097152 \ drvFul.bytesPerSector > drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + drvFul.MBR(cNd.pPart - 1).logicalSectorsVolume Then
+                If sectorNum + CopyChunkBytes \ drvFul.bytesPerSector > drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + drvFul.MBR(cNd.pPart - 1).logicalSectorsVolume Then
                     bIsInvalid = True
                     Exit For
                 End If
@@ -74,7 +74,7 @@ Partial Module modFAT32
                     Exit Sub
                 End If
                 ' Only a zero return is treated as a failure.
-                If ReadFile(hDisk, buffer, 2097152, 0, 0) = 0 Then
+                If ReadFile(hDisk, buffer, CopyChunkBytes, 0, 0) = 0 Then
                     ErrInfo &= "modFAT32<CopyDeletedFileFAT32>: Some errors have been occured while reading sector data" + vbCrLf
                     If outStream IsNot Nothing Then
                         outStream.Close()
@@ -88,29 +88,29 @@ Partial Module modFAT32
                 ' A full chunk never passes the end of the file, since the Q chunks cover at most
                 ' NeedClu - 1 clusters. Writing 2,097,152 bytes assumes the cluster size divides 2
                 ' MB exactly, as power-of-two sizes do.
-                outStream.Write(buffer, 0, 2097152)
+                outStream.Write(buffer, 0, CopyChunkBytes)
                 ' bPathType picks which progress record is advanced and is passed on to
                 ' DisplayProgressBar.
                 If bPathType Then
-                    myPathType.accCopyFileSize += 2097152
+                    myPathType.accCopyFileSize += CopyChunkBytes
                     ' pProg equals (accCopyFileSize - 1) \ Ke, since the + 1 - 1 cancel. With Ke =
                     ' 1024 and 2,097,152 bytes copied, pProg is 2047. The bar shows pProg / tProg
                     ' as a percentage with two decimals.
                     myPathType.pProg = CInt((myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1 - 1)
                     ' totalBytes counts only full chunks. The tail write size below is fileSize
                     ' minus this.
-                    totalBytes += 2097152L
+                    totalBytes += CopyChunkBytes
                     frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(CDbl(myPathType.pProg) / CDbl(myPathType.tProg) * 100, "00.00") + "%", True)
                 Else
-                    myFileType.accCopyFileSize += 2097152
+                    myFileType.accCopyFileSize += CopyChunkBytes
                     myFileType.pProg = CInt((myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1 - 1)
-                    totalBytes += 2097152L
+                    totalBytes += CopyChunkBytes
                     frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(CDbl(myFileType.pProg) / CDbl(myFileType.tProg) * 100, "00.00") + "%", False)
                 End If
             Next
             If Not bIsInvalid Then '读剩下的R个簇
                 If R > 0 Then
-                    sectorNum = sectorNum + TenMillionBytesToCluster * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+                    sectorNum = sectorNum + CopyChunkClusters * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
                     ' The tail is read only if its R clusters fit in the volume, which ends at its
                     ' boot sector plus its size (sector numbers here count from the disk's start).
                     ' Otherwise the remaining clusters are skipped without an error entry, and the

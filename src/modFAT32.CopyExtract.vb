@@ -18,7 +18,7 @@ Partial Module modFAT32
         Try
 
             bNextCluExist = True
-            TenMillionBytesToCluster = (2097152 \ drvFul.bytesPerSector) \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+            CopyChunkClusters = (CopyChunkBytes \ drvFul.bytesPerSector) \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
             tmpSectOff = cNd.startCluNumFAT32
             fSize = cNd.fileSize
             CalculateSize = cNd.text
@@ -27,7 +27,7 @@ Partial Module modFAT32
                 Return
             End If
 
-            ReDim bytFileBuff(2097152 - 1)
+            ReDim bytFileBuff(CopyChunkBytes - 1)
             ReDim tmpBytes(drvFul.bytesPerSector - 1)
 
             Do
@@ -66,7 +66,7 @@ Partial Module modFAT32
                         GoTo NextAnySectCopy
                     End If
                     lenCluLink = lenCluLink + 1
-                    If lenCluLink = TenMillionBytesToCluster Then Exit Do
+                    If lenCluLink = CopyChunkClusters Then Exit Do
                     Application.DoEvents()
                 Loop
                 If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
@@ -77,7 +77,7 @@ Partial Module modFAT32
                     End If
                     Return
                 End If
-                If ReadFile(hDisk, bytFileBuff, 2097152, 0, 0) = 0 Then
+                If ReadFile(hDisk, bytFileBuff, CopyChunkBytes, 0, 0) = 0 Then
                     ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while reading sector data" & vbCrLf
                     If fs IsNot Nothing Then
                         fs.Close()
@@ -88,16 +88,16 @@ Partial Module modFAT32
                     Do While Not fs.CanWrite
                         Application.DoEvents()
                     Loop
-                    fs.Write(bytFileBuff, 0, 2097152)
+                    fs.Write(bytFileBuff, 0, CopyChunkBytes)
                     If bPathType Then
-                        myPathType.accCopyFileSize += 2097152
+                        myPathType.accCopyFileSize += CopyChunkBytes
                         myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke
-                        tmpFSize += 2097152
+                        tmpFSize += CopyChunkBytes
                         frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
                     Else
-                        myFileType.accCopyFileSize += 2097152
+                        myFileType.accCopyFileSize += CopyChunkBytes
                         myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke
-                        tmpFSize += 2097152
+                        tmpFSize += CopyChunkBytes
                         frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
                     End If
                 End If
@@ -234,7 +234,7 @@ NextSectCopy:
         Dim bytReturn() As Byte = Nothing
         If cNd.fileSize = 0 Then Return bytReturn
         ReDim bytReturn(cNd.fileSize - 1)
-        ReDim bytFileBuff(2097152 - 1)
+        ReDim bytFileBuff(CopyChunkBytes - 1)
         Try
 
             Dim nxtSectNum As Long
@@ -256,10 +256,10 @@ NextSectCopy:
             ' 6.get file;
             Dim i As Integer
             Dim cpyLen As Long
-            TenMillionBytesToCluster = (2097152 \ drvFul.bytesPerSector) \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+            CopyChunkClusters = (CopyChunkBytes \ drvFul.bytesPerSector) \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
             For i = 0 To tmpTableCluLink.numCluLink - 1
-NextTenMillionlCopy:
-                If tmpTableCluLink.lenCluLink(i) >= TenMillionBytesToCluster Then
+NextChunkCopy:
+                If tmpTableCluLink.lenCluLink(i) >= CopyChunkClusters Then
                     Application.DoEvents()
                     pgValue += CInt(40 * 1000 * 1024& * 1024& \ cNd.fileSize)
                     nxtSectNum = drvFul.TABLE(cNd.pPart - 1).sectorNumRootFolderFAT32 + _
@@ -268,20 +268,20 @@ NextTenMillionlCopy:
                         ErrInfo += "modFAT32<ExtractLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                         GoTo ReturnWithNothing
                     Else
-                        If ReadFile(hDisk, bytFileBuff, 2097152, 0, 0) = 0 Then
+                        If ReadFile(hDisk, bytFileBuff, CopyChunkBytes, 0, 0) = 0 Then
                             ErrInfo += "modFAT32<ExtractLostFileFAT32>: " & "Some errors have been occured while reading sector data" & vbCrLf
                             GoTo ReturnWithNothing
                         Else
                             tmpHandle = System.Runtime.InteropServices.GCHandle.Alloc(bytFileBuff, Runtime.InteropServices.GCHandleType.Pinned)
                             prtStart = tmpHandle.AddrOfPinnedObject
-                            cpyLen = 2097152
+                            cpyLen = CopyChunkBytes
                             If cpyLen > cNd.fileSize - tmpPtr Then cpyLen = cNd.fileSize - tmpPtr
                             System.Runtime.InteropServices.Marshal.Copy(prtStart, bytReturn, tmpPtr, CInt(cpyLen))
                             tmpHandle.Free()
                             tmpPtr += CInt(cpyLen)
-                            tmpTableCluLink.headCluLink(i) += TenMillionBytesToCluster
-                            tmpTableCluLink.lenCluLink(i) -= TenMillionBytesToCluster
-                            GoTo NextTenMillionlCopy
+                            tmpTableCluLink.headCluLink(i) += CopyChunkClusters
+                            tmpTableCluLink.lenCluLink(i) -= CopyChunkClusters
+                            GoTo NextChunkCopy
                         End If
                     End If
                 ElseIf tmpTableCluLink.lenCluLink(i) <> 0 Then
@@ -333,38 +333,38 @@ ReturnWithNothing:
         ReDim bytReturn(cNd.fileSize - 1)
         Try
 
-            Dim tmpSectOff As Long, tpfSize As Long, tpfTenMil As Integer, tpfOdd As Integer
+            Dim tmpSectOff As Long, tpfSize As Long, tpfChunks As Integer, tpfOdd As Integer
             Dim i As Integer, nxtSectNum As Long
-            TenMillionBytesToCluster = (2097152 \ drvFul.bytesPerSector) \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+            CopyChunkClusters = (CopyChunkBytes \ drvFul.bytesPerSector) \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
             tmpSectOff = cNd.startCluNumFAT32
             tpfSize = (cNd.fileSize - 1) \ (drvFul.bytesPerSector * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster) + 1
-            tpfTenMil = (tpfSize - 1) \ TenMillionBytesToCluster
-            tpfOdd = tpfSize - tpfTenMil * TenMillionBytesToCluster
+            tpfChunks = (tpfSize - 1) \ CopyChunkClusters
+            tpfOdd = tpfSize - tpfChunks * CopyChunkClusters
             nxtSectNum = drvFul.TABLE(cNd.pPart - 1).sectorNumRootFolderFAT32 + _
-                        (tmpSectOff - TenMillionBytesToCluster - drvFul.DBR(cNd.pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
-            ReDim bytFileBuff(2097152 - 1)
-            For i = 0 To tpfTenMil - 1
+                        (tmpSectOff - CopyChunkClusters - drvFul.DBR(cNd.pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+            ReDim bytFileBuff(CopyChunkBytes - 1)
+            For i = 0 To tpfChunks - 1
                 Application.DoEvents()
                 pgValue += CInt(40 * 1000 * 1024& * 1024& \ cNd.fileSize)
-                nxtSectNum += TenMillionBytesToCluster * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+                nxtSectNum += CopyChunkClusters * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
                 If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
                     ErrInfo += "modFAT32<ExtractDeletedFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                     GoTo ReturnWithNothing
                 Else
-                    If ReadFile(hDisk, bytFileBuff, 2097152, 0, 0) = 0 Then
+                    If ReadFile(hDisk, bytFileBuff, CopyChunkBytes, 0, 0) = 0 Then
                         ErrInfo += "modFAT32<ExtractDeletedFileFAT32>: " & "Some errors have been occured while reading sector data" & vbCrLf
                         GoTo ReturnWithNothing
                     Else
                         tmpHandle = System.Runtime.InteropServices.GCHandle.Alloc(bytFileBuff, Runtime.InteropServices.GCHandleType.Pinned)
                         prtStart = tmpHandle.AddrOfPinnedObject
-                        System.Runtime.InteropServices.Marshal.Copy(prtStart, bytReturn, tmpPtr, 2097152)
+                        System.Runtime.InteropServices.Marshal.Copy(prtStart, bytReturn, tmpPtr, CopyChunkBytes)
                         tmpHandle.Free()
-                        tmpPtr += 2097152
+                        tmpPtr += CopyChunkBytes
                     End If
                 End If
             Next
             If tpfOdd > 0 Then
-                nxtSectNum += TenMillionBytesToCluster * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+                nxtSectNum += CopyChunkClusters * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
                 If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
                     ErrInfo += "modFAT32<ExtractDeletedFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                     GoTo ReturnWithNothing

@@ -2,9 +2,9 @@ Partial Module modFAT32
     ''' <summary>
     ''' Chunk size for table checks and scans: 2097152 bytes, or 4096 sectors of 512 bytes.
     ''' </summary>
-    Public Const TenMillionBytes As Integer = 2 * 1024 * 1024
-    Public TenMillionBytesToSectors, TenMillionBytesToCluster As Integer
-    Public Const CopyMillionBytes As Integer = 2 * 1024 * 1024
+    Public Const ChunkBytes As Integer = 2 * 1024 * 1024
+    Public ChunkSectors, CopyChunkClusters As Integer
+    Public Const CopyChunkBytes As Integer = 2 * 1024 * 1024
     Public Const JustifiedTime As Integer = 5
     Public Const FileRecordGap As Integer = 6
 
@@ -39,23 +39,23 @@ Partial Module modFAT32
 
         Try
             MFT.Initialize()
-            TenMillionBytesToSectors = TenMillionBytes \ DBR.BytesPerSector
+            ChunkSectors = ChunkBytes \ DBR.BytesPerSector
             ReDim tableSubSecBuf(DBR.BytesPerSector - 1)
             ReDim tableSubSecBak(DBR.BytesPerSector - 1)
-            ' Splits the table into chunks of TenMillionBytesToSectors sectors. The remainder is 1
+            ' Splits the table into chunks of ChunkSectors sectors. The remainder is 1
             ' to a full chunk for any table of at least one sector, never 0. Example: 10000
             ' sectors at 512 bytes gives chunks of 4096, tableSecNumDeta 2 and tableSecNumRem
             ' 1808; a table of 8192 sectors gives 1 and 4096.
-            tableSecNumDeta = (((DBR.sectorsPerFAT32Table) - 1) \ TenMillionBytesToSectors)
-            tableSecNumRem = (DBR.sectorsPerFAT32Table) - tableSecNumDeta * TenMillionBytesToSectors
+            tableSecNumDeta = (((DBR.sectorsPerFAT32Table) - 1) \ ChunkSectors)
+            tableSecNumRem = (DBR.sectorsPerFAT32Table) - tableSecNumDeta * ChunkSectors
             ' Starts one chunk early because each step adds a chunk before reading, so the first
             ' read lands on fileSectorNum itself.
-            fileNextTableSectorNum = fileSectorNum - (TenMillionBytesToSectors)
+            fileNextTableSectorNum = fileSectorNum - (ChunkSectors)
             ' The backup copy is taken to follow the primary table directly, sectorsPerFAT32Table
             ' sectors later.
-            fileNextTableSectorBakNum = fileSectorNum + DBR.sectorsPerFAT32Table - (TenMillionBytesToSectors)
+            fileNextTableSectorBakNum = fileSectorNum + DBR.sectorsPerFAT32Table - (ChunkSectors)
             For i = 0 To tableSecNumDeta - 1
-                fileNextTableSectorNum += (TenMillionBytesToSectors)
+                fileNextTableSectorNum += (ChunkSectors)
                 If Not FxSetFilePointer(hDisk, fileNextTableSectorNum * DBR.BytesPerSector, 0) Then
                     ErrInfo = ErrInfo & "modFAT32<CheckTableFAT32AndBackup>: Some errors have been occured while setting file pointer" & vbNewLine
                     CheckTableFAT32AndBackup = -1
@@ -66,7 +66,7 @@ Partial Module modFAT32
                     CheckTableFAT32AndBackup = -1
                     Exit Try
                 End If
-                fileNextTableSectorBakNum += (TenMillionBytesToSectors)
+                fileNextTableSectorBakNum += (ChunkSectors)
                 If Not FxSetFilePointer(hDisk, fileNextTableSectorBakNum * DBR.BytesPerSector, 0) Then
                     ErrInfo = ErrInfo & "modFAT32<CheckTableFAT32AndBackup>: Some errors have been occured while setting file pointer" & vbNewLine
                     CheckTableFAT32AndBackup = -1
@@ -92,7 +92,7 @@ Partial Module modFAT32
                 ReDim tableSubSecBufExt(DBR.BytesPerSector - 1)
                 ReDim tableSubSecBakExt(DBR.BytesPerSector - 1)
 
-                fileNextTableSectorNum += (TenMillionBytesToSectors)
+                fileNextTableSectorNum += (ChunkSectors)
                 If Not FxSetFilePointer(hDisk, fileNextTableSectorNum * DBR.BytesPerSector, 0) Then
                     ErrInfo = ErrInfo & "modFAT32<CheckTableFAT32AndBackup>: Some errors have been occured while setting file pointer" & vbNewLine
                     CheckTableFAT32AndBackup = -1
@@ -103,7 +103,7 @@ Partial Module modFAT32
                     CheckTableFAT32AndBackup = -1
                     Exit Try
                 End If
-                fileNextTableSectorBakNum += (TenMillionBytesToSectors)
+                fileNextTableSectorBakNum += (ChunkSectors)
                 If Not FxSetFilePointer(hDisk, fileNextTableSectorBakNum * DBR.BytesPerSector, 0) Then
                     ErrInfo = ErrInfo & "modFAT32<CheckTableFAT32AndBackup>: Some errors have been occured while setting file pointer" & vbNewLine
                     CheckTableFAT32AndBackup = -1
@@ -192,9 +192,9 @@ Partial Module modFAT32
     Private Sub ExtractFAT32(ByVal fileSectorNum As Int64)
         Dim existPartFAT32 As Boolean
         Dim i As Integer
-        Dim TenMillionBytesSub() As Byte
+        Dim chunkBuf() As Byte
         Dim j As Integer
-        Dim clusterNumOffset, fileFolderClust As Int64
+        Dim clusterNumOffset, chunkStartSector As Int64
         Dim cluHigh, cluLow As Int64
 
         Try
@@ -227,37 +227,37 @@ Partial Module modFAT32
                 (drvFul.DBR(pPartFul - 1).clusterNumRootFolderFAT32 <> 0) And _
                 (drvFul.TABLE(pPartFul - 1).sectorNumRootFolderFAT32 <> 0)) Then Exit Sub
             End If
-            ReDim TenMillionBytesSub(TenMillionBytes - 1)
-            TenMillionBytesToSectors = TenMillionBytes \ drvFul.bytesPerSector
+            ReDim chunkBuf(ChunkBytes - 1)
+            ChunkSectors = ChunkBytes \ drvFul.bytesPerSector
             i = 0 : j = 0
-            ' Reads ten consecutive chunks of TenMillionBytes bytes. A failed seek or read returns
+            ' Reads ten consecutive chunks of ChunkBytes bytes. A failed seek or read returns
             ' before the fallback of 8 sectors per cluster at the end.
             Do While (i <= 9)
-                fileFolderClust = fileSectorNum + (i * TenMillionBytesToSectors)
-                If Not FxSetFilePointer(hDisk, fileFolderClust * drvFul.bytesPerSector, 0) Then
+                chunkStartSector = fileSectorNum + (i * ChunkSectors)
+                If Not FxSetFilePointer(hDisk, chunkStartSector * drvFul.bytesPerSector, 0) Then
                     ErrInfo = ErrInfo & "modFAT32<ExtractFAT32>: Some errors have been occured while setting file pointer" & vbNewLine
                     Exit Sub
                 End If
-                If ReadFile(hDisk, TenMillionBytesSub, TenMillionBytes, 0, 0) = 0 Then
+                If ReadFile(hDisk, chunkBuf, ChunkBytes, 0, 0) = 0 Then
                     ErrInfo = ErrInfo & "modFAT32<ExtractFAT32>: Some errors have been occured while reading sector data" & vbNewLine
                     Exit Sub
                 End If
                 ' Directory signatures are tested only at sector starts, and j is reset to 0 after
                 ' each chunk.
-                Do While (j <= TenMillionBytesToSectors - 1)
+                Do While (j <= ChunkSectors - 1)
                     ' A directory's first cluster begins with a "." entry and a ".." entry 32
                     ' bytes later, each padded with spaces.
-                    If (TenMillionBytesSub(j * drvFul.bytesPerSector + 0) = &H2E And TenMillionBytesSub(j * drvFul.bytesPerSector + 1) = &H20 And TenMillionBytesSub(j * drvFul.bytesPerSector + 2) = &H20 And TenMillionBytesSub(j * drvFul.bytesPerSector + 3) = &H20 And TenMillionBytesSub(j * drvFul.bytesPerSector + 4) = &H20 And TenMillionBytesSub(j * drvFul.bytesPerSector + 32) = &H2E And TenMillionBytesSub(j * drvFul.bytesPerSector + 33) = &H2E And TenMillionBytesSub(j * drvFul.bytesPerSector + 34) = &H20 And TenMillionBytesSub(j * drvFul.bytesPerSector + 35) = &H20 And TenMillionBytesSub(j * drvFul.bytesPerSector + 36) = &H20) Then
-                        cluHigh = TenMillionBytesSub(j * drvFul.bytesPerSector + 20) + 256 * TenMillionBytesSub(j * drvFul.bytesPerSector + 21)
-                        cluLow = TenMillionBytesSub(j * drvFul.bytesPerSector + 26) + 256 * TenMillionBytesSub(j * drvFul.bytesPerSector + 27)
+                    If (chunkBuf(j * drvFul.bytesPerSector + 0) = &H2E And chunkBuf(j * drvFul.bytesPerSector + 1) = &H20 And chunkBuf(j * drvFul.bytesPerSector + 2) = &H20 And chunkBuf(j * drvFul.bytesPerSector + 3) = &H20 And chunkBuf(j * drvFul.bytesPerSector + 4) = &H20 And chunkBuf(j * drvFul.bytesPerSector + 32) = &H2E And chunkBuf(j * drvFul.bytesPerSector + 33) = &H2E And chunkBuf(j * drvFul.bytesPerSector + 34) = &H20 And chunkBuf(j * drvFul.bytesPerSector + 35) = &H20 And chunkBuf(j * drvFul.bytesPerSector + 36) = &H20) Then
+                        cluHigh = chunkBuf(j * drvFul.bytesPerSector + 20) + 256 * chunkBuf(j * drvFul.bytesPerSector + 21)
+                        cluLow = chunkBuf(j * drvFul.bytesPerSector + 26) + 256 * chunkBuf(j * drvFul.bytesPerSector + 27)
                         ' Cluster of this directory from the high word at bytes 20-21 and the low
                         ' word at 26-27, little endian. Example: high 1 and low 2 give 65538.
                         clusterNumOffset = 65536 * cluHigh + cluLow
                         If (drvFul.TABLE(pPartFul - 1).sectorsFolder1 = 0) Then
-                            drvFul.TABLE(pPartFul - 1).sectorsFolder1 = fileFolderClust + j
+                            drvFul.TABLE(pPartFul - 1).sectorsFolder1 = chunkStartSector + j
                             drvFul.TABLE(pPartFul - 1).clusterFolder1 = clusterNumOffset
                         ElseIf ((drvFul.TABLE(pPartFul - 1).sectorsFolder2 = 0) And clusterNumOffset > drvFul.TABLE(pPartFul - 1).clusterFolder1) Then
-                            drvFul.TABLE(pPartFul - 1).sectorsFolder2 = fileFolderClust + j
+                            drvFul.TABLE(pPartFul - 1).sectorsFolder2 = chunkStartSector + j
                             drvFul.TABLE(pPartFul - 1).clusterFolder2 = clusterNumOffset
                             ' Sectors per cluster is the sector distance over the cluster
                             ' distance. Example: directories at sectors 20000 and 20080 with

@@ -1301,7 +1301,7 @@ Partial Module modNTFS
                         IO.FileShare.None)
         Try
             'Allocate 2MB memory space to read-write operation as a iterate item.
-            TenMillionBytesToCluster = 2 * 1024 * 1024 \ drvFul.bytesPerSector \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+            CopyChunkClusters = 2 * 1024 * 1024 \ drvFul.bytesPerSector \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
             Dim position As Integer = InStrRev(CopyDestination, "\")
             Dim fileName As String = Mid(CopyDestination, position + 1)
             Dim lenBlock As Integer = drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * drvFul.bytesPerSector
@@ -1323,8 +1323,8 @@ Partial Module modNTFS
             For i As Integer = 0 To dataRunFile.nDataRun - 1
                 Application.DoEvents()
                 'Length allocated exceeds 2MB
-                Dim length10MBytesWriteLoop As Integer = (dataRunFile.dataRunLen(i) - 1) \ TenMillionBytesToCluster
-                Dim IntegerModLen10MBytes As Integer = dataRunFile.dataRunLen(i) - length10MBytesWriteLoop * TenMillionBytesToCluster
+                Dim length10MBytesWriteLoop As Integer = (dataRunFile.dataRunLen(i) - 1) \ CopyChunkClusters
+                Dim IntegerModLen10MBytes As Integer = dataRunFile.dataRunLen(i) - length10MBytesWriteLoop * CopyChunkClusters
                 If i <> dataRunFile.nDataRun - 1 Then
                     'Length to write bytes less than 2MB in iterate loop.
                     Dim j1 As Integer = 0
@@ -1335,7 +1335,7 @@ Partial Module modNTFS
                                 'Read Sector Data of ending iterate item
                                 Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
                                                             drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * _
-                                                            (dataRunFile.dataRun(i) + j1 * TenMillionBytesToCluster)
+                                                            (dataRunFile.dataRun(i) + j1 * CopyChunkClusters)
                                 If FxSetFilePointer(hDisk, _
                                                     sectorToRead * drvFul.bytesPerSector, _
                                                     0) = False Then
@@ -1378,7 +1378,7 @@ Partial Module modNTFS
                             'Read Sector Data of ending iterate item
                             Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
                                                         drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * _
-                                                        (dataRunFile.dataRun(i) + j1 * TenMillionBytesToCluster)
+                                                        (dataRunFile.dataRun(i) + j1 * CopyChunkClusters)
                             If FxSetFilePointer(hDisk, _
                                                 sectorToRead * drvFul.bytesPerSector, _
                                                 0) = False Then
@@ -1424,7 +1424,7 @@ Partial Module modNTFS
                                     'Read Sector Data of ending iterate item
                                     Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
                                                                 drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * _
-                                                                (dataRunFile.dataRun(i) + j1 * TenMillionBytesToCluster)
+                                                                (dataRunFile.dataRun(i) + j1 * CopyChunkClusters)
                                     If FxSetFilePointer(hDisk, _
                                                         sectorToRead * drvFul.bytesPerSector, _
                                                         0) = False Then
@@ -1466,7 +1466,7 @@ Partial Module modNTFS
                             'Read Sector Data of ending iterate item
                             Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
                                                         drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * _
-                                                        (dataRunFile.dataRun(i) + j1 * TenMillionBytesToCluster)
+                                                        (dataRunFile.dataRun(i) + j1 * CopyChunkClusters)
                             If FxSetFilePointer(hDisk, _
                                                 sectorToRead * drvFul.bytesPerSector, _
                                                 0) = False Then
@@ -1505,7 +1505,7 @@ Partial Module modNTFS
                                     'Read Sector Data of ending iterate item
                                     Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
                                                                 drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * _
-                                                                (dataRunFile.dataRun(i) + j1 * TenMillionBytesToCluster)
+                                                                (dataRunFile.dataRun(i) + j1 * CopyChunkClusters)
                                     If FxSetFilePointer(hDisk, _
                                                         sectorToRead * drvFul.bytesPerSector, _
                                                         0) = False Then
@@ -1545,7 +1545,7 @@ Partial Module modNTFS
                                     'Read Sector Data of ending iterate item
                                     Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
                                                                 drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * _
-                                                                (dataRunFile.dataRun(i) + j1 * TenMillionBytesToCluster)
+                                                                (dataRunFile.dataRun(i) + j1 * CopyChunkClusters)
                                     If FxSetFilePointer(hDisk, _
                                                         sectorToRead * drvFul.bytesPerSector, _
                                                         0) = False Then
@@ -1617,7 +1617,7 @@ errHandler:
         Dim allocateBytesBeforeRead As Integer
         Try
             'Allocate 2MB memory space to read-write operation as a iterate item.
-            TenMillionBytesToCluster = 2 * 1024 * 1024 \ drvFul.bytesPerSector \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+            CopyChunkClusters = 2 * 1024 * 1024 \ drvFul.bytesPerSector \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
             Dim lenBlock As Integer = drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * drvFul.bytesPerSector
             Dim lengthClusters As Integer = (cNd.fileSize - 1) \ lenBlock + 1S
             For i As Integer = 0S To dataRunFile.nDataRun - 1S
@@ -1640,8 +1640,8 @@ errHandler:
                     ReDim extractByte(2 * 1024 * 1024 - 1)
                 End If
                 'Length allocated exceeds 2MB
-                Dim length10MBytesWriteLoop As Integer = (dataRunFile.dataRunLen(i) - 1S) \ TenMillionBytesToCluster
-                Dim IntegerModLen10MBytes As Integer = dataRunFile.dataRunLen(i) - length10MBytesWriteLoop * TenMillionBytesToCluster
+                Dim length10MBytesWriteLoop As Integer = (dataRunFile.dataRunLen(i) - 1S) \ CopyChunkClusters
+                Dim IntegerModLen10MBytes As Integer = dataRunFile.dataRunLen(i) - length10MBytesWriteLoop * CopyChunkClusters
                 If i <> dataRunFile.nDataRun - 1S Then
                     'Length to write bytes less than 2MB in iterate loop.
                     Dim j1 As Integer = 0S
@@ -1654,7 +1654,7 @@ errHandler:
                                 'Read Sector Data of ending iterate item
                                 Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
                                                             drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * _
-                                                            (dataRunFile.dataRun(i) + j1 * TenMillionBytesToCluster)
+                                                            (dataRunFile.dataRun(i) + j1 * CopyChunkClusters)
                                 If FxSetFilePointer(hDisk, _
                                                     sectorToRead * drvFul.bytesPerSector, _
                                                     0) = False Then
@@ -1680,7 +1680,7 @@ errHandler:
                             'Read Sector Data of ending iterate item
                             Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
                                                         drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * _
-                                                        (dataRunFile.dataRun(i) + j1 * TenMillionBytesToCluster)
+                                                        (dataRunFile.dataRun(i) + j1 * CopyChunkClusters)
                             If FxSetFilePointer(hDisk, _
                                                 sectorToRead * drvFul.bytesPerSector, _
                                                 0) = False Then
@@ -1714,7 +1714,7 @@ errHandler:
                                     'Read Sector Data of ending iterate item
                                     Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
                                                                 drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * _
-                                                                (dataRunFile.dataRun(i) + j1 * TenMillionBytesToCluster)
+                                                                (dataRunFile.dataRun(i) + j1 * CopyChunkClusters)
                                     If FxSetFilePointer(hDisk, _
                                                         sectorToRead * drvFul.bytesPerSector, _
                                                         0) = False Then
@@ -1739,7 +1739,7 @@ errHandler:
                             'Read Sector Data of ending iterate item
                             Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
                                                         drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * _
-                                                        (dataRunFile.dataRun(i) + j1 * TenMillionBytesToCluster)
+                                                        (dataRunFile.dataRun(i) + j1 * CopyChunkClusters)
                             If FxSetFilePointer(hDisk, _
                                                 sectorToRead * drvFul.bytesPerSector, _
                                                 0) = False Then
@@ -1765,7 +1765,7 @@ errHandler:
                                     'Read Sector Data of ending iterate item
                                     Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
                                                                 drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * _
-                                                                (dataRunFile.dataRun(i) + j1 * TenMillionBytesToCluster)
+                                                                (dataRunFile.dataRun(i) + j1 * CopyChunkClusters)
                                     If FxSetFilePointer(hDisk, _
                                                         sectorToRead * drvFul.bytesPerSector, _
                                                         0) = False Then
@@ -1789,7 +1789,7 @@ errHandler:
                                     'Read Sector Data of ending iterate item
                                     Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
                                                                 drvFul.DBR(cNd.pPart - 1).sectorsPerCluster * _
-                                                                (dataRunFile.dataRun(i) + j1 * TenMillionBytesToCluster)
+                                                                (dataRunFile.dataRun(i) + j1 * CopyChunkClusters)
                                     If FxSetFilePointer(hDisk, _
                                                         sectorToRead * drvFul.bytesPerSector, _
                                                         0) = False Then

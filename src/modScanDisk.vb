@@ -26,13 +26,13 @@ Partial Module modScanDisk
             tm = drvFul.bytesPerSector * 256
             ReDim data(2 * 1024 * 1024 + tm - 1)
             ' With 512-byte sectors, tm is 131,072, the buffer is 2,228,224 bytes and
-            ' TenMillionBytesToSectors is 4096.
-            TenMillionBytesToSectors = 2 * 1024 * 1024 \ drvFul.bytesPerSector
+            ' ChunkSectors is 4096.
+            ChunkSectors = 2 * 1024 * 1024 \ drvFul.bytesPerSector
 
             ' These are the whole blocks and the leftover sector count. Example: 10,000 sectors of
             ' 512 bytes give 2 blocks of 4096 sectors and 1,808 leftover sectors.
-            tenMByteRangeNum = diskSectorCapacity \ TenMillionBytesToSectors
-            tenMBytesSectorsNum = diskSectorCapacity - tenMByteRangeNum * TenMillionBytesToSectors
+            tenMByteRangeNum = diskSectorCapacity \ ChunkSectors
+            tenMBytesSectorsNum = diskSectorCapacity - tenMByteRangeNum * ChunkSectors
             bScanMFT = False
 
             Do While i <= tenMByteRangeNum - 1
@@ -43,9 +43,9 @@ Partial Module modScanDisk
                 If bExit = True Then Exit Sub
                 ' DoEvents keeps the window responsive; bExit is only checked once per block.
                 Application.DoEvents()
-                myPathType.pProg = lastSectors + i * TenMillionBytesToSectors + j              'put current scanning sectors
+                myPathType.pProg = lastSectors + i * ChunkSectors + j              'put current scanning sectors
                 frmProgress.DisplayProgressBar(lanScanDisk(0) & " " & myPathType.pProg & " / " & totalSectors, Format(CDbl(myPathType.pProg) / totalSectors * 100, "0.00") & "%", True)
-                secNum = absoluteSectorsNum + i * TenMillionBytesToSectors
+                secNum = absoluteSectorsNum + i * ChunkSectors
                 If FxSetFilePointer(hDisk, CLng(secNum * drvFul.bytesPerSector), 0) = False Then
                     ErrInfo &= "modScanDisk<ScanFullDisk>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                     Exit Sub
@@ -54,7 +54,7 @@ Partial Module modScanDisk
                     ErrInfo &= "modScanDisk<ScanFullDisk>: " & "Some errors have been occured while reading sector data" & vbCrLf
                     Exit Sub
                 End If
-                Do While j <= TenMillionBytesToSectors - 1
+                Do While j <= ChunkSectors - 1
                     ' Order matters here. The MBR test rejects sectors that carry an NTFS or FAT32
                     ' boot signature, so boot sectors fall through to the DBR test. Only sectors
                     ' that are neither are tried as MFT records and then as FAT32 directory
@@ -84,16 +84,16 @@ Partial Module modScanDisk
                 ' overshoot becomes the start offset in the next block. Example with 4096 sectors
                 ' per block: j = 4100 becomes 4, because sectors 4096 to 4099 were already parsed
                 ' from the overlap area of the previous read.
-                Do While j >= TenMillionBytesToSectors
-                    j -= TenMillionBytesToSectors
+                Do While j >= ChunkSectors
+                    j -= ChunkSectors
                 Loop
             Loop
 
             If bExit = True Then Exit Sub
             Application.DoEvents()
-            myPathType.pProg = lastSectors + i * TenMillionBytesToSectors + j              'put current scanning sectors
+            myPathType.pProg = lastSectors + i * ChunkSectors + j              'put current scanning sectors
             frmProgress.DisplayProgressBar(lanScanDisk(0) & " " & myPathType.pProg & " / " & totalSectors, Format(CDbl(myPathType.pProg) / totalSectors * 100, "0.00") & "%", True)
-            secNum = absoluteSectorsNum + i * TenMillionBytesToSectors
+            secNum = absoluteSectorsNum + i * ChunkSectors
             If FxSetFilePointer(hDisk, CLng(secNum * drvFul.bytesPerSector), 0) = False Then
                 ErrInfo &= "modScanDisk<ScanFullDisk>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                 Exit Sub
@@ -124,7 +124,7 @@ Partial Module modScanDisk
                 End If
             Loop
 Err:
-            myPathType.pProg = lastSectors + i * TenMillionBytesToSectors + j              'put current scanning sectors
+            myPathType.pProg = lastSectors + i * ChunkSectors + j              'put current scanning sectors
             frmProgress.DisplayProgressBar(lanScanDisk(0) & " " & myPathType.pProg & " / " & totalSectors, Format(CDbl(myPathType.pProg) / totalSectors * 100, "0.00") & "%", True)
 
         Catch ex As Exception

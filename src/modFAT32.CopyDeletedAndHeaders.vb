@@ -65,7 +65,7 @@ Partial Module modFAT32
                 ' Every early exit closes and deletes the partial output itself, because Exit Sub
                 ' never reaches the close at the end of the Try. Errors are appended to ErrInfo
                 ' rather than thrown.
-                If Not FxSetFilePointer(hDisk, CLng(sectorNum * drvFul.bytesPerSector), 0) Then
+                If Not FxSetFilePointer(hDisk, CLng(sectorNum * drvFul.bytesPerSector), FILE_BEGIN) Then
                     ErrInfo &= "modFAT32<CopyDeletedFileFAT32>: Some errors have been occured while setting file pointer" + vbCrLf
                     If outStream IsNot Nothing Then
                         outStream.Close()
@@ -116,7 +116,7 @@ Partial Module modFAT32
                     ' Otherwise the remaining clusters are skipped without an error entry, and the
                     ' output keeps only the full chunks.
                     If sectorNum + R * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster <= drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + drvFul.MBR(cNd.pPart - 1).logicalSectorsVolume Then '如果读的不超出总分区扇区...
-                        If Not FxSetFilePointer(hDisk, CLng(sectorNum * drvFul.bytesPerSector), 0) Then
+                        If Not FxSetFilePointer(hDisk, CLng(sectorNum * drvFul.bytesPerSector), FILE_BEGIN) Then
                             ErrInfo &= "modFAT32<CopyDeletedFileFAT32>: Some errors have been occured while setting file pointer" + vbCrLf
                             If outStream IsNot Nothing Then
                                 outStream.Close()

@@ -34,7 +34,7 @@ Partial Module modFAT32
                 tmpSectNum = (4 * tmpSectOff) \ drvFul.bytesPerSector
                 curEntryOffset = 4 * tmpSectOff - drvFul.bytesPerSector * tmpSectNum
                 nxtSectNum = drvFul.TABLE(cNd.pPart - 1).tableHeadSectorFAT32 + tmpSectNum
-                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, FILE_BEGIN) Then
                     ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                     If fs IsNot Nothing Then
                         fs.Close()
@@ -60,7 +60,7 @@ Partial Module modFAT32
                         CLng(tmpBytes(curEntryOffset + lenCluLink * 4 + 1)) * 256& + _
                         CLng(tmpBytes(curEntryOffset + lenCluLink * 4 + 2)) * 65536& + _
                         CLng(tmpBytes(curEntryOffset + lenCluLink * 4 + 3)) * 16777216&
-                    If ((nxtCluNum >= &HFFFFFF8& And nxtCluNum <= &HFFFFFFF&)) Then
+                    If ((nxtCluNum >= SIGN_FAT32.STOP_CLUSTER_HEAD And nxtCluNum <= SIGN_FAT32.STOP_CLUSTER_END)) Then
                         GoTo NextNoCluCopy
                     ElseIf nxtCluNum - tmpSectOff <> lenCluLink + 1 Then
                         GoTo NextAnySectCopy
@@ -69,7 +69,7 @@ Partial Module modFAT32
                     If lenCluLink = CopyChunkClusters Then Exit Do
                     Application.DoEvents()
                 Loop
-                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, FILE_BEGIN) Then
                     ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                     If fs IsNot Nothing Then
                         fs.Close()
@@ -105,7 +105,7 @@ Partial Module modFAT32
                 Application.DoEvents()
                 Continue Do
 NextAnySectCopy:
-                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, FILE_BEGIN) Then
                     ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                     If fs IsNot Nothing Then
                         fs.Close()
@@ -143,7 +143,7 @@ NextAnySectCopy:
                     End If
                 End If
 NextNoCluCopy:
-                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, FILE_BEGIN) Then
                     ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                     If fs IsNot Nothing Then
                         fs.Close()
@@ -177,7 +177,7 @@ NextNoCluCopy:
                     End If
                 End If
 NextSectCopy:
-                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, FILE_BEGIN) Then
                     ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                     If fs IsNot Nothing Then
                         fs.Close()
@@ -240,7 +240,7 @@ NextSectCopy:
             Dim nxtSectNum As Long
             nxtSectNum = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
                          drvFul.DBR(cNd.pPart - 1).reservedSectors
-            If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+            If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, FILE_BEGIN) Then
                 ErrInfo += "modFAT32<ExtractLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                 GoTo ReturnWithNothing
             End If
@@ -264,7 +264,7 @@ NextChunkCopy:
                     pgValue += CInt(40 * 1000 * 1024& * 1024& \ cNd.fileSize)
                     nxtSectNum = drvFul.TABLE(cNd.pPart - 1).sectorNumRootFolderFAT32 + _
                             (tmpTableCluLink.headCluLink(i) - drvFul.DBR(cNd.pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
-                    If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                    If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, FILE_BEGIN) Then
                         ErrInfo += "modFAT32<ExtractLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                         GoTo ReturnWithNothing
                     Else
@@ -287,7 +287,7 @@ NextChunkCopy:
                 ElseIf tmpTableCluLink.lenCluLink(i) <> 0 Then
                     nxtSectNum = drvFul.TABLE(cNd.pPart - 1).sectorNumRootFolderFAT32 + _
                             (tmpTableCluLink.headCluLink(i) - drvFul.DBR(cNd.pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
-                    If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                    If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, FILE_BEGIN) Then
                         ErrInfo += "modFAT32<ExtractLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                         GoTo ReturnWithNothing
                     Else
@@ -347,7 +347,7 @@ ReturnWithNothing:
                 Application.DoEvents()
                 pgValue += CInt(40 * 1000 * 1024& * 1024& \ cNd.fileSize)
                 nxtSectNum += CopyChunkClusters * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
-                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, FILE_BEGIN) Then
                     ErrInfo += "modFAT32<ExtractDeletedFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                     GoTo ReturnWithNothing
                 Else
@@ -365,7 +365,7 @@ ReturnWithNothing:
             Next
             If tpfOdd > 0 Then
                 nxtSectNum += CopyChunkClusters * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
-                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, 0) Then
+                If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, FILE_BEGIN) Then
                     ErrInfo += "modFAT32<ExtractDeletedFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                     GoTo ReturnWithNothing
                 Else

@@ -223,7 +223,7 @@ Partial Module modFAT32
                         (nCluNum - drvFul.DBR(pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(pPart - 1).sectorsPerCluster
 
                         ' Cluster numbers from 268435448 to 268435455 mark the end of the chain.
-                        If Not ((nCluNum >= 268435448) And (nCluNum <= 268435455)) Then
+                        If Not ((nCluNum >= SIGN_FAT32.STOP_CLUSTER_HEAD) And (nCluNum <= SIGN_FAT32.STOP_CLUSTER_END)) Then
                             ' Only clusters that follow the start are collected, so the start
                             ' cluster's own sector is never in the result. A start whose entry
                             ' already holds an end-of-chain mark returns Nothing.
@@ -424,7 +424,7 @@ Partial Module modFAT32
                                 ' A created-time gap of 0 to 5 seconds accepts this head at once,
                                 ' and the full 32-bit number replaces the record's start cluster.
                                 ' Any other gap keeps the head as a candidate.
-                                If (lNdChild <= 5) And (lNdChild >= 0) Then
+                                If (lNdChild <= JustifiedTime) And (lNdChild >= 0) Then
                                     ' Assign the varification of parent cluster to the leaving entry.
                                     ' If it is the valid one, then get out the loop. Or check other
                                     ' clusters within the created time period.

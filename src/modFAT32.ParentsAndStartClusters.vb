@@ -216,7 +216,7 @@ Partial Module modFAT32
                 cNode.mTime = foldersFAT32.lostRecDir(i).fModifiedTime
                 cNode.startCluNumFAT32 = foldersFAT32.lostRecDir(i).startCluNum
                 cNode.parCluNumFAT32 = foldersFAT32.parCluNum
-                cNode.imgIndex = 2
+                cNode.imgIndex = ImageIndex.DeletedFolder
                 ' Kept so that folders whose parCluNum equals this startCluNum can later be
                 ' attached under this node.
                 foldersFAT32.lostRecDir(i).cNdMy = cNode
@@ -239,7 +239,7 @@ Partial Module modFAT32
                 cNode.startCluNumFAT32 = foldersFAT32.lostRecFile(i).startCluNum
                 cNode.parCluNumFAT32 = foldersFAT32.parCluNum
                 cNode.pPart = pPart
-                cNode.imgIndex = 4
+                cNode.imgIndex = ImageIndex.DeletedFile
                 'display progress on the progressBar
                 myPathType.pProg = myPathType.pProg + 1
                 myPathType.nRecKey = myPathType.nRecKey + 1
@@ -314,7 +314,7 @@ Partial Module modFAT32
                         If tempSectorNum + lenFileInSectors <= drvFul.TABLE(pPartFul - 1).lastSectorFAT32 Then 'Read the last sector
                             ' A seek or read failure is logged and ends the search with the
                             ' record's start cluster unchanged.
-                            If Not FxSetFilePointer(hDisk, (tempSectorNum + lenFileInSectors - 1) * drvFul.bytesPerSector, 0) Then
+                            If Not FxSetFilePointer(hDisk, (tempSectorNum + lenFileInSectors - 1) * drvFul.bytesPerSector, FILE_BEGIN) Then
                                 ErrInfo = ErrInfo & "modFAT32<FileHeadStructureMatchFAT32>: Some errors have been occured while setting file pointer" & vbNewLine
                                 Exit Function
                             End If
@@ -438,7 +438,7 @@ Partial Module modFAT32
             'When higher16 equals to zero, the head cluster number is considered to be the start file offset
             tempSectorNum = tempSectorNumRaw
             Do
-                If Not FxSetFilePointer(hDisk, tempSectorNum * drvFul.bytesPerSector, 0) Then
+                If Not FxSetFilePointer(hDisk, tempSectorNum * drvFul.bytesPerSector, FILE_BEGIN) Then
                     ErrInfo = ErrInfo & "modFAT32<FileSizeMatchWithoutHeadFAT32>: Some errors have been occured while setting file pointer" & vbNewLine
                     Exit Sub
                 End If
@@ -509,7 +509,7 @@ Partial Module modFAT32
                 ' Values &HFFFFFF8 to &HFFFFFFF mark the end of a FAT32 chain, so the current
                 ' cluster closes the walk, either as a new run of 1 or as the tail of the run
                 ' already counted.
-                If nextCluNum >= &HFFFFFF8 And nextCluNum <= &HFFFFFFF Then
+                If nextCluNum >= SIGN_FAT32.STOP_CLUSTER_HEAD And nextCluNum <= SIGN_FAT32.STOP_CLUSTER_END Then
                     'Begin a new CluLink
                     If bNewCluLink Then
                         With GetTableCluLink

@@ -56,7 +56,7 @@ Partial Module modFAT32
             fileNextTableSectorBakNum = fileSectorNum + DBR.sectorsPerFAT32Table - (ChunkSectors)
             For i = 0 To tableSecNumDeta - 1
                 fileNextTableSectorNum += (ChunkSectors)
-                If Not FxSetFilePointer(hDisk, fileNextTableSectorNum * DBR.BytesPerSector, 0) Then
+                If Not FxSetFilePointer(hDisk, fileNextTableSectorNum * DBR.BytesPerSector, FILE_BEGIN) Then
                     ErrInfo = ErrInfo & "modFAT32<CheckTableFAT32AndBackup>: Some errors have been occured while setting file pointer" & vbNewLine
                     CheckTableFAT32AndBackup = -1
                     Exit Try
@@ -67,7 +67,7 @@ Partial Module modFAT32
                     Exit Try
                 End If
                 fileNextTableSectorBakNum += (ChunkSectors)
-                If Not FxSetFilePointer(hDisk, fileNextTableSectorBakNum * DBR.BytesPerSector, 0) Then
+                If Not FxSetFilePointer(hDisk, fileNextTableSectorBakNum * DBR.BytesPerSector, FILE_BEGIN) Then
                     ErrInfo = ErrInfo & "modFAT32<CheckTableFAT32AndBackup>: Some errors have been occured while setting file pointer" & vbNewLine
                     CheckTableFAT32AndBackup = -1
                     Exit Try
@@ -93,7 +93,7 @@ Partial Module modFAT32
                 ReDim tableSubSecBakExt(DBR.BytesPerSector - 1)
 
                 fileNextTableSectorNum += (ChunkSectors)
-                If Not FxSetFilePointer(hDisk, fileNextTableSectorNum * DBR.BytesPerSector, 0) Then
+                If Not FxSetFilePointer(hDisk, fileNextTableSectorNum * DBR.BytesPerSector, FILE_BEGIN) Then
                     ErrInfo = ErrInfo & "modFAT32<CheckTableFAT32AndBackup>: Some errors have been occured while setting file pointer" & vbNewLine
                     CheckTableFAT32AndBackup = -1
                     Exit Try
@@ -104,7 +104,7 @@ Partial Module modFAT32
                     Exit Try
                 End If
                 fileNextTableSectorBakNum += (ChunkSectors)
-                If Not FxSetFilePointer(hDisk, fileNextTableSectorBakNum * DBR.BytesPerSector, 0) Then
+                If Not FxSetFilePointer(hDisk, fileNextTableSectorBakNum * DBR.BytesPerSector, FILE_BEGIN) Then
                     ErrInfo = ErrInfo & "modFAT32<CheckTableFAT32AndBackup>: Some errors have been occured while setting file pointer" & vbNewLine
                     CheckTableFAT32AndBackup = -1
                     Exit Try
@@ -234,7 +234,7 @@ Partial Module modFAT32
             ' before the fallback of 8 sectors per cluster at the end.
             Do While (i <= 9)
                 chunkStartSector = fileSectorNum + (i * ChunkSectors)
-                If Not FxSetFilePointer(hDisk, chunkStartSector * drvFul.bytesPerSector, 0) Then
+                If Not FxSetFilePointer(hDisk, chunkStartSector * drvFul.bytesPerSector, FILE_BEGIN) Then
                     ErrInfo = ErrInfo & "modFAT32<ExtractFAT32>: Some errors have been occured while setting file pointer" & vbNewLine
                     Exit Sub
                 End If

@@ -19,12 +19,12 @@ Partial Module modFAT32
             CopyChunkClusters = CopyChunkBytes \ drvFul.bytesPerSector \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
 
             Dim sectorNum As Long
-            Dim sourcePath As Long
+            Dim startCluNum As Long
             Dim fileName As String
             Dim fileSize As Long, NeedClu As Long
             Dim Q As Integer
             Dim R As Integer 'R个簇数
-            sourcePath = cNd.startCluNumFAT32
+            startCluNum = cNd.startCluNumFAT32
             fileName = cNd.text
             fileSize = cNd.fileSize
 
@@ -50,7 +50,7 @@ Partial Module modFAT32
             ' step add a whole chunk before reading. Clusters are mapped to sectors by their
             ' distance from the root folder's cluster, so the file must occupy contiguous clusters
             ' from startCluNumFAT32. The FAT chain is not followed.
-            sectorNum = drvFul.TABLE(cNd.pPart - 1).sectorNumRootFolderFAT32 + (sourcePath - CopyChunkClusters - drvFul.DBR(cNd.pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+            sectorNum = drvFul.TABLE(cNd.pPart - 1).sectorNumRootFolderFAT32 + (startCluNum - CopyChunkClusters - drvFul.DBR(cNd.pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
 
             For i As Integer = 0 To Q - 1
                 ' Lets the form process events between chunks, so UI handlers can run while a copy

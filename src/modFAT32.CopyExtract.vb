@@ -4,13 +4,13 @@ Partial Module modFAT32
         Dim bytChkAllocBuff() As Byte
         Dim bNextCluExist As Boolean
         Dim curEntryOffset As Integer
-        Dim CalculateSize As String
+        Dim fileName As String
         Dim tmpFSize As Long
         Dim nxtCluNum As Long
         Dim fSize As Long
         Dim tmpBytes() As Byte
         Dim tmpSectNum As Long
-        Dim tmpSectOff As Long
+        Dim curCluNum As Long
         Dim lenCluLink As Integer
         Dim bytFileBuff() As Byte
         Dim nxtSectNum As Long
@@ -19,9 +19,9 @@ Partial Module modFAT32
 
             bNextCluExist = True
             CopyChunkClusters = (CopyChunkBytes \ drvFul.bytesPerSector) \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
-            tmpSectOff = cNd.startCluNumFAT32
+            curCluNum = cNd.startCluNumFAT32
             fSize = cNd.fileSize
-            CalculateSize = cNd.text
+            fileName = cNd.text
             If fSize = 0 Then
                 If fs IsNot Nothing Then fs.Close()
                 Return
@@ -31,8 +31,8 @@ Partial Module modFAT32
             ReDim tmpBytes(drvFul.bytesPerSector - 1)
 
             Do
-                tmpSectNum = (4 * tmpSectOff) \ drvFul.bytesPerSector
-                curEntryOffset = 4 * tmpSectOff - drvFul.bytesPerSector * tmpSectNum
+                tmpSectNum = (4 * curCluNum) \ drvFul.bytesPerSector
+                curEntryOffset = 4 * curCluNum - drvFul.bytesPerSector * tmpSectNum
                 nxtSectNum = drvFul.TABLE(cNd.pPart - 1).tableHeadSectorFAT32 + tmpSectNum
                 If Not FxSetFilePointer(hDisk, nxtSectNum * drvFul.bytesPerSector, FILE_BEGIN) Then
                     ErrInfo += "modFAT32<CopyLostFileFAT32>: " & "Some errors have been occured while setting file pointer" & vbCrLf
@@ -52,7 +52,7 @@ Partial Module modFAT32
                     End If
                 End If
                 nxtSectNum = drvFul.TABLE(cNd.pPart - 1).sectorNumRootFolderFAT32 + _
-                    (tmpSectOff - drvFul.DBR(cNd.pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+                    (curCluNum - drvFul.DBR(cNd.pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
                 lenCluLink = 0
                 Do
                     If curEntryOffset + lenCluLink * 4 >= drvFul.bytesPerSector Then GoTo NextSectCopy
@@ -62,7 +62,7 @@ Partial Module modFAT32
                         CLng(tmpBytes(curEntryOffset + lenCluLink * 4 + 3)) * 16777216&
                     If ((nxtCluNum >= SIGN_FAT32.STOP_CLUSTER_HEAD And nxtCluNum <= SIGN_FAT32.STOP_CLUSTER_END)) Then
                         GoTo NextNoCluCopy
-                    ElseIf nxtCluNum - tmpSectOff <> lenCluLink + 1 Then
+                    ElseIf nxtCluNum - curCluNum <> lenCluLink + 1 Then
                         GoTo NextAnySectCopy
                     End If
                     lenCluLink = lenCluLink + 1
@@ -93,15 +93,15 @@ Partial Module modFAT32
                         myPathType.accCopyFileSize += CopyChunkBytes
                         myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke
                         tmpFSize += CopyChunkBytes
-                        frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
+                        frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
                     Else
                         myFileType.accCopyFileSize += CopyChunkBytes
                         myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke
                         tmpFSize += CopyChunkBytes
-                        frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
+                        frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
                     End If
                 End If
-                tmpSectOff = nxtCluNum
+                curCluNum = nxtCluNum
                 Application.DoEvents()
                 Continue Do
 NextAnySectCopy:
@@ -131,14 +131,14 @@ NextAnySectCopy:
                             myPathType.accCopyFileSize += trSize
                             myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke
                             tmpFSize += trSize
-                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
+                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
                         Else
                             myFileType.accCopyFileSize += trSize
                             myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke
                             tmpFSize += trSize
-                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
+                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
                         End If
-                        tmpSectOff = nxtCluNum
+                        curCluNum = nxtCluNum
                         Continue Do
                     End If
                 End If
@@ -167,11 +167,11 @@ NextNoCluCopy:
                         If bPathType Then
                             myPathType.accCopyFileSize += (fSize - tmpFSize)
                             myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke
-                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
+                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
                         Else
                             myFileType.accCopyFileSize += (fSize - tmpFSize)
                             myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke
-                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
+                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
                         End If
                         Exit Do
                     End If
@@ -203,14 +203,14 @@ NextSectCopy:
                             myPathType.accCopyFileSize += trSize
                             myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke
                             tmpFSize += trSize
-                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
+                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
                         Else
                             myFileType.accCopyFileSize += trSize
                             myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke
                             tmpFSize += trSize
-                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
+                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
                         End If
-                        tmpSectOff = nxtCluNum
+                        curCluNum = nxtCluNum
                         Application.DoEvents()
                     End If
                 End If
@@ -333,15 +333,15 @@ ReturnWithNothing:
         ReDim bytReturn(cNd.fileSize - 1)
         Try
 
-            Dim tmpSectOff As Long, tpfSize As Long, tpfChunks As Integer, tpfOdd As Integer
+            Dim startCluNum As Long, tpfSize As Long, tpfChunks As Integer, tpfOdd As Integer
             Dim i As Integer, nxtSectNum As Long
             CopyChunkClusters = (CopyChunkBytes \ drvFul.bytesPerSector) \ drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
-            tmpSectOff = cNd.startCluNumFAT32
+            startCluNum = cNd.startCluNumFAT32
             tpfSize = (cNd.fileSize - 1) \ (drvFul.bytesPerSector * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster) + 1
             tpfChunks = (tpfSize - 1) \ CopyChunkClusters
             tpfOdd = tpfSize - tpfChunks * CopyChunkClusters
             nxtSectNum = drvFul.TABLE(cNd.pPart - 1).sectorNumRootFolderFAT32 + _
-                        (tmpSectOff - CopyChunkClusters - drvFul.DBR(cNd.pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
+                        (startCluNum - CopyChunkClusters - drvFul.DBR(cNd.pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster
             ReDim bytFileBuff(CopyChunkBytes - 1)
             For i = 0 To tpfChunks - 1
                 Application.DoEvents()

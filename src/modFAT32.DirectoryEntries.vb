@@ -112,9 +112,9 @@ Partial Module modFAT32
             myCluLink.cluTop.fNameExtension = GetFileNameExtensionFAT32(a, pos, m)
             'Lay ngay file duoc tao
             m = &HD
-            Dim temp As String = GetFileCreatedTimeFAT32(a, pos, m)
-            If temp <> "N/A" Then
-                myCluLink.cluTop.createdTime = temp
+            Dim recCreatedTime As String = GetFileCreatedTimeFAT32(a, pos, m)
+            If recCreatedTime <> "N/A" Then
+                myCluLink.cluTop.createdTime = recCreatedTime
             Else
                 ' A bad creation time marks the whole record invalid.
                 myCluLink.cluTop.firstRecordType = CluFirstRecTypeFAT32.CluFirstRecInvalid
@@ -317,22 +317,22 @@ Partial Module modFAT32
         Return k
     End Function
     Public Sub ScanFAT32PartialPartition()
-        Dim myClusterNum As Long = drvFul.TABLE(0).sectorNumRootFolderFAT32
+        Dim myRootSector As Long = drvFul.TABLE(0).sectorNumRootFolderFAT32
         Dim myRootCluster As Long = drvFul.DBR(0).clusterNumRootFolderFAT32
-        Dim myStartSectorOrClusterNum As Long
+        Dim myStartSector As Long
         Dim myClusterSectorNumber() As Long = Nothing
         Dim myArrClusterDone() As Long = {}, myDone As Boolean = False
         myPathType.pProg = 0
         myPathType.tProg = 1
         Try
             'Chi quet Cluster trong cua RDB
-            myStartSectorOrClusterNum = myClusterNum
+            myStartSector = myRootSector
             myClusterSectorNumber = GetNextClusterSectorNumber(1, myRootCluster)
-            ParseClusterFAT32(myStartSectorOrClusterNum, myClusterSectorNumber, True)
+            ParseClusterFAT32(myStartSector, myClusterSectorNumber, True)
             myPathType.tProg = myPathType.tProg + drvFul.PartDirFileFAT32(0).lostDir(0).nLostRecDir + drvFul.PartDirFileFAT32(0).delDir(0).nDelRecDir
             ReDim myArrClusterDone(9) 'Mang rong 10 ban ghi
             Dim myAddArrClusDoneLen As Integer = 1
-            myArrClusterDone(0) = myStartSectorOrClusterNum
+            myArrClusterDone(0) = myStartSector
             Dim A, I, J As Integer
             I = 0
             Do
@@ -340,12 +340,12 @@ Partial Module modFAT32
                     ' A start cluster becomes a sector by counting clusters from the root. For
                     ' root sector 16384, root cluster 2, 8 sectors per cluster and cluster 10:
                     ' 16384 + 8*8 = 16448.
-                    myStartSectorOrClusterNum = myClusterNum + (drvFul.PartDirFileFAT32(0).lostDir(I).lostRecDir(J).startCluNum - myRootCluster) * drvFul.DBR(0).sectorsPerCluster
+                    myStartSector = myRootSector + (drvFul.PartDirFileFAT32(0).lostDir(I).lostRecDir(J).startCluNum - myRootCluster) * drvFul.DBR(0).sectorsPerCluster
                     myDone = False
                     ' Linear search of the start sectors already parsed, so a cluster reached from
                     ' several entries is parsed once.
                     For A = 0 To myAddArrClusDoneLen - 1
-                        If myArrClusterDone(A) = myStartSectorOrClusterNum Then
+                        If myArrClusterDone(A) = myStartSector Then
                             myDone = True
                             Exit For
                         End If
@@ -357,9 +357,9 @@ Partial Module modFAT32
                         If (myAddArrClusDoneLen - 1) Mod 10 = 0 Then
                             ReDim Preserve myArrClusterDone(myAddArrClusDoneLen + 8)
                         End If
-                        myArrClusterDone(myAddArrClusDoneLen - 1) = myStartSectorOrClusterNum
+                        myArrClusterDone(myAddArrClusDoneLen - 1) = myStartSector
                         myClusterSectorNumber = GetNextClusterSectorNumber(1, drvFul.PartDirFileFAT32(0).lostDir(I).lostRecDir(J).startCluNum)
-                        ParseClusterFAT32(myStartSectorOrClusterNum, myClusterSectorNumber, True)
+                        ParseClusterFAT32(myStartSector, myClusterSectorNumber, True)
                         ' tProg grows with the record counts of the last lostDir and delDir groups
                         ' after each parse.
                         myPathType.tProg = myPathType.tProg + drvFul.PartDirFileFAT32(0).lostDir(drvFul.PartDirFileFAT32(0).nLostDir - 1).nLostRecDir + drvFul.PartDirFileFAT32(0).delDir(drvFul.PartDirFileFAT32(0).nDelDir - 1).nDelRecDir
@@ -374,10 +374,10 @@ Partial Module modFAT32
                 Next
                 'Scan file trong phan mo rong cua Lost Directory
                 For J = 0 To drvFul.PartDirFileFAT32(0).delDir(I).nDelRecDir - 1
-                    myStartSectorOrClusterNum = myClusterNum + (drvFul.PartDirFileFAT32(0).delDir(I).delRecDir(J).startCluNum - myRootCluster) * drvFul.DBR(0).sectorsPerCluster
+                    myStartSector = myRootSector + (drvFul.PartDirFileFAT32(0).delDir(I).delRecDir(J).startCluNum - myRootCluster) * drvFul.DBR(0).sectorsPerCluster
                     myDone = False
                     For A = 0 To myAddArrClusDoneLen - 1
-                        If myArrClusterDone(A) = myStartSectorOrClusterNum Then
+                        If myArrClusterDone(A) = myStartSector Then
                             myDone = True
                             Exit For
                         End If
@@ -387,12 +387,12 @@ Partial Module modFAT32
                         If (myAddArrClusDoneLen - 1) Mod 10 = 0 Then
                             ReDim Preserve myArrClusterDone(myAddArrClusDoneLen + 8)
                         End If
-                        myArrClusterDone(myAddArrClusDoneLen - 1) = myStartSectorOrClusterNum
+                        myArrClusterDone(myAddArrClusDoneLen - 1) = myStartSector
                         ' The sector is marked done even when the cluster fails this check, so it
                         ' is not tested again.
                         If CheckClusterValid(drvFul.PartDirFileFAT32(0).delDir(I).delRecDir(J).startCluNum) Then
                             myClusterSectorNumber = GetNextClusterSectorNumber(1, drvFul.PartDirFileFAT32(0).delDir(I).delRecDir(J).startCluNum)
-                            ParseClusterFAT32(myStartSectorOrClusterNum, myClusterSectorNumber, True)
+                            ParseClusterFAT32(myStartSector, myClusterSectorNumber, True)
                             myPathType.tProg = myPathType.tProg + drvFul.PartDirFileFAT32(0).lostDir(drvFul.PartDirFileFAT32(0).nLostDir - 1).nLostRecDir + drvFul.PartDirFileFAT32(0).delDir(drvFul.PartDirFileFAT32(0).nDelDir - 1).nDelRecDir
                         End If
                     End If

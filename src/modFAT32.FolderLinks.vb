@@ -388,7 +388,7 @@ Partial Module modFAT32
         Dim K As Integer
         Dim delta As Long
         Dim aryItemNum() As Integer
-        Dim lNdChild As Long
+        Dim createdGap As Long
         Dim n As Integer
         Dim fileHeadID As FILEHEAD_ID_FAT32
         Try
@@ -417,14 +417,14 @@ Partial Module modFAT32
                                 (drvFul.PartDirFileFAT32(pPart - 1).delDir(I).delRecDir(J).startCluNum = _
                                 (drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusHeadFAT32(K).parCluNum And &HFFFF)) Then
 
-                                lNdChild = DateDiff("s", _
+                                createdGap = DateDiff("s", _
                                                     drvFul.PartDirFileFAT32(pPart - 1).delDir(I).delRecDir(J).fCreatedTime, _
                                                     drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusHeadFAT32(K).cluTop.createdTime)
 
                                 ' A created-time gap of 0 to 5 seconds accepts this head at once,
                                 ' and the full 32-bit number replaces the record's start cluster.
                                 ' Any other gap keeps the head as a candidate.
-                                If (lNdChild <= JustifiedTime) And (lNdChild >= 0) Then
+                                If (createdGap <= JustifiedTime) And (createdGap >= 0) Then
                                     ' Assign the varification of parent cluster to the leaving entry.
                                     ' If it is the valid one, then get out the loop. Or check other
                                     ' clusters within the created time period.

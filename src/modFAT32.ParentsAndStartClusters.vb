@@ -414,23 +414,23 @@ Partial Module modFAT32
     ''' stepping 65536 clusters at a time.
     ''' </summary>
     Private Sub FileSizeMatchWithoutHeadFAT32(ByRef recordFile As REC_FILE_FAT32, ByVal refClusterNumber As Long)
-        Dim bFileSizeMatched As Boolean
+        Dim bSecondPass As Boolean
         Dim bFileEndFound As Boolean
         Dim higher16 As Long
         Dim lenFileInSectors As Long
-        Dim lenLastFileInSectors As Integer
+        Dim posLastByte As Integer
         Dim i As Integer
         Dim tempSectorNum, tempSectorNumRaw As Long
         Dim dataBlock() As Byte
         Try
-            bFileSizeMatched = False
+            bSecondPass = False
             'Get the cluster base high 16 bit
             higher16 = (refClusterNumber And &HFFFF0000) \ 65536
             ReDim dataBlock(drvFul.bytesPerSector - 1)
             lenFileInSectors = CInt((recordFile.fSize - 1) \ drvFul.bytesPerSector + 1)
             'Value in the last sector is not equal to zero, the file size is matched
             '+ 1 was for the consideration that the index start at 0
-            lenLastFileInSectors = recordFile.fSize - (lenFileInSectors - 1) * drvFul.bytesPerSector - 1
+            posLastByte = recordFile.fSize - (lenFileInSectors - 1) * drvFul.bytesPerSector - 1
             i = drvFul.bytesPerSector - 1
             ' First candidate: the last sector of the file when its start cluster is startCluNum
             ' plus higher16 * 65536.
@@ -446,7 +446,7 @@ Partial Module modFAT32
                     ErrInfo = ErrInfo & "modFAT32<FileSizeMatchWithoutHeadFAT32>: Some errors have been occured while reading sector data" & vbNewLine
                     Exit Sub
                 End If
-                If FileSizeMatchFAT32(dataBlock, lenLastFileInSectors, i) = CheckFileEndFAT32.FileEnd Then
+                If FileSizeMatchFAT32(dataBlock, posLastByte, i) = CheckFileEndFAT32.FileEnd Then
                     bFileEndFound = True
                     Exit Do
                 End If
@@ -456,17 +456,17 @@ Partial Module modFAT32
                 ' And binds tighter than Or: the first pass goes on while the file still fits on
                 ' the partition, the second pass while it stays below the first candidate. The
                 ' empty Then branch just loops again.
-                If tempSectorNum + lenFileInSectors <= drvFul.TABLE(pPartFul - 1).lastSectorFAT32 And Not bFileSizeMatched Or _
-                    tempSectorNum < tempSectorNumRaw And bFileSizeMatched Then
+                If tempSectorNum + lenFileInSectors <= drvFul.TABLE(pPartFul - 1).lastSectorFAT32 And Not bSecondPass Or _
+                    tempSectorNum < tempSectorNumRaw And bSecondPass Then
                     'Add file offset is alternative with minus file offset
                     'So tempSector should divide by 2 when higher16 changes its operator from "+" to "-"
-                ElseIf Not bFileSizeMatched Then
+                ElseIf Not bSecondPass Then
                     ' After the first pass runs off the partition, a nonzero higher16 restarts at
-                    ' high word 0 so the lower high words are tried too; bFileSizeMatched marks
+                    ' high word 0 so the lower high words are tried too; bSecondPass marks
                     ' this second pass.
                     If higher16 > 0 Then
                         tempSectorNum = drvFul.TABLE(pPartFul - 1).sectorNumRootFolderFAT32 + (recordFile.startCluNum - drvFul.DBR(pPartFul - 1).clusterNumRootFolderFAT32) * drvFul.DBR(pPartFul - 1).sectorsPerCluster + lenFileInSectors - 1
-                        bFileSizeMatched = True
+                        bSecondPass = True
                     Else
                         Exit Do
                     End If

@@ -1,7 +1,5 @@
 Option Explicit On
 
-Imports System.Runtime.InteropServices
-
 Module modDBR
 
     ''' <summary>

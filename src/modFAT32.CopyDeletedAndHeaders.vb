@@ -65,7 +65,7 @@ Partial Module modFAT32
                 ' Every early exit closes and deletes the partial output itself, because Exit Sub
                 ' never reaches the close at the end of the Try. Errors are appended to ErrInfo
                 ' rather than thrown.
-                If Not FxSetFilePointer(hDisk, CLng(sectorNum * drvFul.bytesPerSector), FILE_BEGIN) Then
+                If Not FxSetFilePointer(hDisk, sectorNum * drvFul.bytesPerSector, FILE_BEGIN) Then
                     ErrInfo &= "modFAT32<CopyDeletedFileFAT32>: Some errors have been occured while setting file pointer" + vbCrLf
                     If outStream IsNot Nothing Then
                         outStream.Close()
@@ -100,12 +100,12 @@ Partial Module modFAT32
                     ' totalBytes counts only full chunks. The tail write size below is fileSize
                     ' minus this.
                     totalBytes += CopyChunkBytes
-                    frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(CDbl(myPathType.pProg) / CDbl(myPathType.tProg) * 100, "00.00") + "%", True)
+                    frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
                 Else
                     myFileType.accCopyFileSize += CopyChunkBytes
                     myFileType.pProg = CInt((myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1 - 1)
                     totalBytes += CopyChunkBytes
-                    frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(CDbl(myFileType.pProg) / CDbl(myFileType.tProg) * 100, "00.00") + "%", False)
+                    frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
                 End If
             Next
             If Not bIsInvalid Then '读剩下的R个簇
@@ -116,7 +116,7 @@ Partial Module modFAT32
                     ' Otherwise the remaining clusters are skipped without an error entry, and the
                     ' output keeps only the full chunks.
                     If sectorNum + R * drvFul.DBR(cNd.pPart - 1).sectorsPerCluster <= drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + drvFul.MBR(cNd.pPart - 1).logicalSectorsVolume Then '如果读的不超出总分区扇区...
-                        If Not FxSetFilePointer(hDisk, CLng(sectorNum * drvFul.bytesPerSector), FILE_BEGIN) Then
+                        If Not FxSetFilePointer(hDisk, sectorNum * drvFul.bytesPerSector, FILE_BEGIN) Then
                             ErrInfo &= "modFAT32<CopyDeletedFileFAT32>: Some errors have been occured while setting file pointer" + vbCrLf
                             If outStream IsNot Nothing Then
                                 outStream.Close()
@@ -146,11 +146,11 @@ Partial Module modFAT32
                         If bPathType Then
                             myPathType.accCopyFileSize += fileSize - totalBytes
                             myPathType.pProg = CInt((myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1 - 1)
-                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(CDbl(myPathType.pProg) / CDbl(myPathType.tProg) * 100, "00.00") + "%", True)
+                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
                         Else
                             myFileType.accCopyFileSize += fileSize - totalBytes
                             myFileType.pProg = CInt((myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1 - 1)
-                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(CDbl(myFileType.pProg) / CDbl(myFileType.tProg) * 100, "00.00") + "%", False)
+                            frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
                         End If
                     End If
                 End If

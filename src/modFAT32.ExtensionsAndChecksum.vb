@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 Partial Module modFAT32
 
     'ファイル拡張子からシグネチャの調査

@@ -1,4 +1,3 @@
-Imports System.Runtime.InteropServices
 Partial Module modFAT32
     ''' <summary>
     ''' Decides whether the first sector of a cluster looks like a FAT32 directory; only that one
@@ -211,7 +210,7 @@ Partial Module modFAT32
                 For iElement = 0 To 0
                     ' The entry is read as a little-endian 32-bit value, so bytes 10 27 00 00
                     ' (hex) give 0x2710 = cluster 10000.
-                    If iBlock + iElement * 4 < CInt(drvFul.bytesPerSector) Then
+                    If iBlock + iElement * 4 < drvFul.bytesPerSector Then
                         ' This formular is important since it is used to find the next cluster number 
                         ' The next cluster logical number 
                         nCluNum = CLng(bufTable(iBlock + iElement * 4)) + CLng(bufTable(iBlock + iElement * 4 + 1)) * 256 + _

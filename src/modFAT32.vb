@@ -88,7 +88,7 @@ Partial Module modFAT32
                 Next
             Next
             If tableSecNumRem > 0 Then
-                tableBytes = CInt(tableSecNumRem * DBR.BytesPerSector)
+                tableBytes = tableSecNumRem * DBR.BytesPerSector
                 ReDim tableSubSecBufExt(DBR.BytesPerSector - 1)
                 ReDim tableSubSecBakExt(DBR.BytesPerSector - 1)
 

@@ -132,9 +132,9 @@ Partial Module modFAT32
     ''' a CluHeadFAT32 with that parCluNum, ".." as startCluNum and its last record as cluBottom.
     ''' A link page, whose folder is not known yet, is kept with its records as a CluLinkFAT32
     ''' for FixFolderFileMoreCluster, with its first and last records as cluTop and cluBottom.
-    ''' flag False leaves the deleted entries out.
+    ''' bWithDeleted False leaves the deleted entries out.
     ''' </summary>
-    Public Sub ParseOneClusterFAT32(ByRef buffer() As Byte, ByVal sector As Long, ByVal pos As Integer, ByVal pageType As CluPageTypeFAT32, ByVal flag As Boolean)
+    Public Sub ParseOneClusterFAT32(ByRef buffer() As Byte, ByVal sector As Long, ByVal pos As Integer, ByVal pageType As CluPageTypeFAT32, ByVal bWithDeleted As Boolean)
         Dim myCluHead As CluHeadFAT32
         Dim myCluLink As CluLinkFAT32
         Dim nEntries As Integer
@@ -152,7 +152,7 @@ Partial Module modFAT32
                 myCluHead.cluTop.createdTime = GetFileCreatedTimeFAT32(buffer, pos, 13)
                 myCluHead.cluTop.firstRecordType = CluFirstRecTypeFAT32.CluFirstRecFull
                 myCluLink = New CluLinkFAT32
-                GetClusterRecordsFAT32(buffer, pos, nEntries, flag, myCluLink)
+                GetClusterRecordsFAT32(buffer, pos, nEntries, bWithDeleted, myCluLink)
                 AddFolderFileGroupFAT32(pPartFul, myCluHead.parCluNum, myCluHead.parCluNum, myCluLink, True)
                 drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.nCluHeadFAT32 += 1
                 ReDim Preserve drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.clusHeadFAT32(drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.nCluHeadFAT32 - 1)
@@ -163,7 +163,7 @@ Partial Module modFAT32
                 myCluLink.linkFixStatus = CluFixStatusFAT32.unFix
                 ' A first record begun in the previous cluster is decoded with the part of its
                 ' long name found here; FixFolderFileMoreCluster completes it.
-                GetClusterRecordsFAT32(buffer, pos, nEntries, flag, myCluLink)
+                GetClusterRecordsFAT32(buffer, pos, nEntries, bWithDeleted, myCluLink)
                 drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.nCluLinkFAT32 += 1
                 ReDim Preserve drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.clusLinkFAT32(drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.nCluLinkFAT32 - 1)
                 drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.clusLinkFAT32(drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.nCluLinkFAT32 - 1) = myCluLink
@@ -178,10 +178,10 @@ Partial Module modFAT32
     ''' entry: the long name is kept when the run's checksum fits the short name (or the entry is
     ''' deleted, E5, its first byte lost), else the 8.3 name is used; the 10 bit marks a folder.
     ''' "." and "..", volume labels and entries whose times do not decode are passed over, and so
-    ''' is a long-name run cut off by the end. A first byte of 0 ends the listing. flag False
+    ''' is a long-name run cut off by the end. A first byte of 0 ends the listing. bWithDeleted False
     ''' leaves the deleted entries out.
     ''' </summary>
-    Private Sub GetClusterRecordsFAT32(ByRef a() As Byte, ByVal pos As Integer, ByVal nEntries As Integer, ByVal flag As Boolean, ByRef cluLink As CluLinkFAT32)
+    Private Sub GetClusterRecordsFAT32(ByRef a() As Byte, ByVal pos As Integer, ByVal nEntries As Integer, ByVal bWithDeleted As Boolean, ByRef cluLink As CluLinkFAT32)
         Dim i, p, nLong, posLong As Integer
         Dim bDel As Boolean
         Dim fNameShort, fNameExtension, fNameLong As String
@@ -200,7 +200,7 @@ Partial Module modFAT32
                 bDel = (a(p) = &HE5)
                 ' Attribute bit 8 is set in volume labels and in the CF entries passed over by
                 ' GetClusterLastRecordFAT32.
-                If a(p) <> &H2E AndAlso (a(p + 11) And &H8) = 0 AndAlso (flag Or Not bDel) AndAlso IsValidDateTimeFAT32(a, pos, i) Then
+                If a(p) <> &H2E AndAlso (a(p + 11) And &H8) = 0 AndAlso (bWithDeleted Or Not bDel) AndAlso IsValidDateTimeFAT32(a, pos, i) Then
                     fNameShort = GetFileNameShortFAT32(a, p, 0)
                     fNameExtension = GetFileNameExtensionFAT32(a, p, 8)
                     fNameLong = ""
@@ -414,9 +414,9 @@ Partial Module modFAT32
     ''' one-cluster folder) up to the first that is not a directory page, since a deleted folder's
     ''' chain is free in the table. Appends one lost and one deleted group for it, so the caller
     ''' finds them last: parCluNum is the folder's cluster, ROOT_RECORD_NUM_FAT32 for the root.
-    ''' flag False leaves the deleted entries out.
+    ''' bWithDeleted False leaves the deleted entries out.
     ''' </summary>
-    Public Sub ParseClusterFAT32(ByVal startSector As Long, ByVal nextClusterSectors() As Long, ByVal flag As Boolean)
+    Public Sub ParseClusterFAT32(ByVal startSector As Long, ByVal nextClusterSectors() As Long, ByVal bWithDeleted As Boolean)
         Dim cluBytes, nClu As Integer
         Dim cluBuf() As Byte
         Dim dirBuf() As Byte = Nothing
@@ -443,7 +443,7 @@ Partial Module modFAT32
             Loop While nextClusterSectors IsNot Nothing AndAlso nClu <= nextClusterSectors.Length
             ' The records of all clusters are decoded as one listing, so a record split across a
             ' cluster boundary is read whole.
-            If nClu > 0 Then GetClusterRecordsFAT32(dirBuf, 0, nClu * cluBytes \ 32, flag, myCluLink)
+            If nClu > 0 Then GetClusterRecordsFAT32(dirBuf, 0, nClu * cluBytes \ 32, bWithDeleted, myCluLink)
             myCluNum = (startSector - drvFul.TABLE(pPartFul - 1).sectorNumRootFolderFAT32) \ drvFul.DBR(pPartFul - 1).sectorsPerCluster + drvFul.DBR(pPartFul - 1).clusterNumRootFolderFAT32
             If startSector = drvFul.TABLE(pPartFul - 1).sectorNumRootFolderFAT32 Then myParCluNum = ROOT_RECORD_NUM_FAT32 Else myParCluNum = myCluNum
             AddFolderFileGroupFAT32(pPartFul, myParCluNum, myCluNum, myCluLink, True)

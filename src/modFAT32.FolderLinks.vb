@@ -7,7 +7,7 @@ Partial Module modFAT32
     Private Function CheckClusterValid(ByVal CluNum As Long) As Boolean
         Dim bRecFolderRdFAT32 As Boolean
         Dim I As Integer
-        Dim bParentCluFound As Boolean
+        Dim bVolumeLabelFound As Boolean
         Dim J As Integer
 
         Dim bBuf() As Byte
@@ -31,7 +31,7 @@ Partial Module modFAT32
             End If
 
             ' Determine the block contains file and folder entries we are interested in.
-            bParentCluFound = False
+            bVolumeLabelFound = False
             ' A subdirectory's first cluster starts with "." at byte 0 and ".." at byte 32, padded
             ' with spaces (ASCII 46 and 32). That pattern alone is accepted without checking the
             ' other entries.
@@ -51,8 +51,8 @@ Partial Module modFAT32
                 If (bBuf(11 + I * 32) = 8) And (bBuf(12 + I * 32) = 0) And (bBuf(I * 32) <> 0) Then ' normal
                     ' Attribute 8 is the volume label. One is allowed per sector; a second one
                     ' rejects the cluster.
-                    If Not bParentCluFound Then
-                        bParentCluFound = True
+                    If Not bVolumeLabelFound Then
+                        bVolumeLabelFound = True
                     Else
                         Exit Function
                     End If
@@ -114,7 +114,7 @@ Partial Module modFAT32
     Public Function CheckFolderFileRecordFAT32(ByRef buffer() As Byte, ByVal sector As Long, ByVal pos As Integer) As CluPageTypeFAT32
         Dim I As Integer
         Dim J As Integer
-        Dim bParentCluFound As Boolean
+        Dim bVolumeLabelFound As Boolean
 
         CheckFolderFileRecordFAT32 = CluPageTypeFAT32.InvalidLinkPage
         Try
@@ -125,11 +125,11 @@ Partial Module modFAT32
                 Return CluPageTypeFAT32.HeadPage
             End If
 
-            bParentCluFound = False
+            bVolumeLabelFound = False
             For I = 0 To drvFul.bytesPerSector \ 32 - 1
                 If (buffer(pos + 11 + I * 32) = 8) And (buffer(pos + 12 + I * 32) = 0) And (buffer(pos + I * 32) <> 0) Then ' volume label
-                    If Not bParentCluFound Then
-                        bParentCluFound = True
+                    If Not bVolumeLabelFound Then
+                        bVolumeLabelFound = True
                     Else
                         Exit Function
                     End If
@@ -173,7 +173,7 @@ Partial Module modFAT32
         GetNextClusterSectorNumber = Nothing
 
         Dim iOffSet As Long
-        Dim iClu As Long
+        Dim iTableSector As Long
         Dim iSector As Long
         Dim iBlock As Integer
         Dim iElement As Integer
@@ -187,13 +187,13 @@ Partial Module modFAT32
 
         Try
             Do While True
-                ' Each FAT32 entry is 4 bytes, so iClu is the sector within the FAT and iBlock the
+                ' Each FAT32 entry is 4 bytes, so iTableSector is the sector within the FAT and iBlock the
                 ' byte offset inside it. With 512-byte sectors, cluster 1000 gives 4000 \ 512 =
                 ' sector 7 and offset 4000 - 3584 = 416.
-                iClu = (4 * parentCluNum) \ drvFul.bytesPerSector
-                iBlock = (4 * parentCluNum) - (drvFul.bytesPerSector * iClu)
+                iTableSector = (4 * parentCluNum) \ drvFul.bytesPerSector
+                iBlock = (4 * parentCluNum) - (drvFul.bytesPerSector * iTableSector)
 
-                iSector = drvFul.TABLE(pPart - 1).tableHeadSectorFAT32 + iClu
+                iSector = drvFul.TABLE(pPart - 1).tableHeadSectorFAT32 + iTableSector
 
                 If Not FxSetFilePointer(hDisk, iSector * drvFul.bytesPerSector, FILE_BEGIN) Then
                     ErrInfo = ErrInfo + "modFAT32<GetNextClusterSectorNumber>: Some errors have been occured while setting file pointer" & vbCrLf

@@ -112,9 +112,9 @@ Partial Module modFAT32
             myCluLink.cluTop.fNameExtension = GetFileNameExtensionFAT32(a, pos, m)
             'Lay ngay file duoc tao
             m = &HD
-            Dim temp As String = GetFileCreatedTimeFAT32(a, pos, m)
-            If temp <> "N/A" Then
-                myCluLink.cluTop.createdTime = temp
+            Dim recCreatedTime As String = GetFileCreatedTimeFAT32(a, pos, m)
+            If recCreatedTime <> "N/A" Then
+                myCluLink.cluTop.createdTime = recCreatedTime
             Else
                 ' A bad creation time marks the whole record invalid.
                 myCluLink.cluTop.firstRecordType = CluFirstRecTypeFAT32.CluFirstRecInvalid
@@ -132,9 +132,9 @@ Partial Module modFAT32
     ''' a CluHeadFAT32 with that parCluNum, ".." as startCluNum and its last record as cluBottom.
     ''' A link page, whose folder is not known yet, is kept with its records as a CluLinkFAT32
     ''' for FixFolderFileMoreCluster, with its first and last records as cluTop and cluBottom.
-    ''' flag False leaves the deleted entries out.
+    ''' bWithDeleted False leaves the deleted entries out.
     ''' </summary>
-    Public Sub ParseOneClusterFAT32(ByRef buffer() As Byte, ByVal sector As Long, ByVal pos As Integer, ByVal pageType As CluPageTypeFAT32, ByVal flag As Boolean)
+    Public Sub ParseOneClusterFAT32(ByRef buffer() As Byte, ByVal sector As Long, ByVal pos As Integer, ByVal pageType As CluPageTypeFAT32, ByVal bWithDeleted As Boolean)
         Dim myCluHead As CluHeadFAT32
         Dim myCluLink As CluLinkFAT32
         Dim nEntries As Integer
@@ -152,7 +152,7 @@ Partial Module modFAT32
                 myCluHead.cluTop.createdTime = GetFileCreatedTimeFAT32(buffer, pos, 13)
                 myCluHead.cluTop.firstRecordType = CluFirstRecTypeFAT32.CluFirstRecFull
                 myCluLink = New CluLinkFAT32
-                GetClusterRecordsFAT32(buffer, pos, nEntries, flag, myCluLink)
+                GetClusterRecordsFAT32(buffer, pos, nEntries, bWithDeleted, myCluLink)
                 AddFolderFileGroupFAT32(pPartFul, myCluHead.parCluNum, myCluHead.parCluNum, myCluLink, True)
                 drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.nCluHeadFAT32 += 1
                 ReDim Preserve drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.clusHeadFAT32(drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.nCluHeadFAT32 - 1)
@@ -163,7 +163,7 @@ Partial Module modFAT32
                 myCluLink.linkFixStatus = CluFixStatusFAT32.unFix
                 ' A first record begun in the previous cluster is decoded with the part of its
                 ' long name found here; FixFolderFileMoreCluster completes it.
-                GetClusterRecordsFAT32(buffer, pos, nEntries, flag, myCluLink)
+                GetClusterRecordsFAT32(buffer, pos, nEntries, bWithDeleted, myCluLink)
                 drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.nCluLinkFAT32 += 1
                 ReDim Preserve drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.clusLinkFAT32(drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.nCluLinkFAT32 - 1)
                 drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.clusLinkFAT32(drvFul.PartDirFileFAT32(pPartFul - 1).recDirFile.nCluLinkFAT32 - 1) = myCluLink
@@ -178,10 +178,10 @@ Partial Module modFAT32
     ''' entry: the long name is kept when the run's checksum fits the short name (or the entry is
     ''' deleted, E5, its first byte lost), else the 8.3 name is used; the 10 bit marks a folder.
     ''' "." and "..", volume labels and entries whose times do not decode are passed over, and so
-    ''' is a long-name run cut off by the end. A first byte of 0 ends the listing. flag False
+    ''' is a long-name run cut off by the end. A first byte of 0 ends the listing. bWithDeleted False
     ''' leaves the deleted entries out.
     ''' </summary>
-    Private Sub GetClusterRecordsFAT32(ByRef a() As Byte, ByVal pos As Integer, ByVal nEntries As Integer, ByVal flag As Boolean, ByRef cluLink As CluLinkFAT32)
+    Private Sub GetClusterRecordsFAT32(ByRef a() As Byte, ByVal pos As Integer, ByVal nEntries As Integer, ByVal bWithDeleted As Boolean, ByRef cluLink As CluLinkFAT32)
         Dim i, p, nLong, posLong As Integer
         Dim bDel As Boolean
         Dim fNameShort, fNameExtension, fNameLong As String
@@ -200,7 +200,7 @@ Partial Module modFAT32
                 bDel = (a(p) = &HE5)
                 ' Attribute bit 8 is set in volume labels and in the CF entries passed over by
                 ' GetClusterLastRecordFAT32.
-                If a(p) <> &H2E AndAlso (a(p + 11) And &H8) = 0 AndAlso (flag Or Not bDel) AndAlso IsValidDateTimeFAT32(a, pos, i) Then
+                If a(p) <> &H2E AndAlso (a(p + 11) And &H8) = 0 AndAlso (bWithDeleted Or Not bDel) AndAlso IsValidDateTimeFAT32(a, pos, i) Then
                     fNameShort = GetFileNameShortFAT32(a, p, 0)
                     fNameExtension = GetFileNameExtensionFAT32(a, p, 8)
                     fNameLong = ""
@@ -317,22 +317,22 @@ Partial Module modFAT32
         Return k
     End Function
     Public Sub ScanFAT32PartialPartition()
-        Dim myClusterNum As Long = drvFul.TABLE(0).sectorNumRootFolderFAT32
+        Dim myRootSector As Long = drvFul.TABLE(0).sectorNumRootFolderFAT32
         Dim myRootCluster As Long = drvFul.DBR(0).clusterNumRootFolderFAT32
-        Dim myStartSectorOrClusterNum As Long
+        Dim myStartSector As Long
         Dim myClusterSectorNumber() As Long = Nothing
         Dim myArrClusterDone() As Long = {}, myDone As Boolean = False
         myPathType.pProg = 0
         myPathType.tProg = 1
         Try
             'Chi quet Cluster trong cua RDB
-            myStartSectorOrClusterNum = myClusterNum
+            myStartSector = myRootSector
             myClusterSectorNumber = GetNextClusterSectorNumber(1, myRootCluster)
-            ParseClusterFAT32(myStartSectorOrClusterNum, myClusterSectorNumber, True)
+            ParseClusterFAT32(myStartSector, myClusterSectorNumber, True)
             myPathType.tProg = myPathType.tProg + drvFul.PartDirFileFAT32(0).lostDir(0).nLostRecDir + drvFul.PartDirFileFAT32(0).delDir(0).nDelRecDir
             ReDim myArrClusterDone(9) 'Mang rong 10 ban ghi
             Dim myAddArrClusDoneLen As Integer = 1
-            myArrClusterDone(0) = myStartSectorOrClusterNum
+            myArrClusterDone(0) = myStartSector
             Dim A, I, J As Integer
             I = 0
             Do
@@ -340,12 +340,12 @@ Partial Module modFAT32
                     ' A start cluster becomes a sector by counting clusters from the root. For
                     ' root sector 16384, root cluster 2, 8 sectors per cluster and cluster 10:
                     ' 16384 + 8*8 = 16448.
-                    myStartSectorOrClusterNum = myClusterNum + (drvFul.PartDirFileFAT32(0).lostDir(I).lostRecDir(J).startCluNum - myRootCluster) * drvFul.DBR(0).sectorsPerCluster
+                    myStartSector = myRootSector + (drvFul.PartDirFileFAT32(0).lostDir(I).lostRecDir(J).startCluNum - myRootCluster) * drvFul.DBR(0).sectorsPerCluster
                     myDone = False
                     ' Linear search of the start sectors already parsed, so a cluster reached from
                     ' several entries is parsed once.
                     For A = 0 To myAddArrClusDoneLen - 1
-                        If myArrClusterDone(A) = myStartSectorOrClusterNum Then
+                        If myArrClusterDone(A) = myStartSector Then
                             myDone = True
                             Exit For
                         End If
@@ -357,9 +357,9 @@ Partial Module modFAT32
                         If (myAddArrClusDoneLen - 1) Mod 10 = 0 Then
                             ReDim Preserve myArrClusterDone(myAddArrClusDoneLen + 8)
                         End If
-                        myArrClusterDone(myAddArrClusDoneLen - 1) = myStartSectorOrClusterNum
+                        myArrClusterDone(myAddArrClusDoneLen - 1) = myStartSector
                         myClusterSectorNumber = GetNextClusterSectorNumber(1, drvFul.PartDirFileFAT32(0).lostDir(I).lostRecDir(J).startCluNum)
-                        ParseClusterFAT32(myStartSectorOrClusterNum, myClusterSectorNumber, True)
+                        ParseClusterFAT32(myStartSector, myClusterSectorNumber, True)
                         ' tProg grows with the record counts of the last lostDir and delDir groups
                         ' after each parse.
                         myPathType.tProg = myPathType.tProg + drvFul.PartDirFileFAT32(0).lostDir(drvFul.PartDirFileFAT32(0).nLostDir - 1).nLostRecDir + drvFul.PartDirFileFAT32(0).delDir(drvFul.PartDirFileFAT32(0).nDelDir - 1).nDelRecDir
@@ -374,10 +374,10 @@ Partial Module modFAT32
                 Next
                 'Scan file trong phan mo rong cua Lost Directory
                 For J = 0 To drvFul.PartDirFileFAT32(0).delDir(I).nDelRecDir - 1
-                    myStartSectorOrClusterNum = myClusterNum + (drvFul.PartDirFileFAT32(0).delDir(I).delRecDir(J).startCluNum - myRootCluster) * drvFul.DBR(0).sectorsPerCluster
+                    myStartSector = myRootSector + (drvFul.PartDirFileFAT32(0).delDir(I).delRecDir(J).startCluNum - myRootCluster) * drvFul.DBR(0).sectorsPerCluster
                     myDone = False
                     For A = 0 To myAddArrClusDoneLen - 1
-                        If myArrClusterDone(A) = myStartSectorOrClusterNum Then
+                        If myArrClusterDone(A) = myStartSector Then
                             myDone = True
                             Exit For
                         End If
@@ -387,12 +387,12 @@ Partial Module modFAT32
                         If (myAddArrClusDoneLen - 1) Mod 10 = 0 Then
                             ReDim Preserve myArrClusterDone(myAddArrClusDoneLen + 8)
                         End If
-                        myArrClusterDone(myAddArrClusDoneLen - 1) = myStartSectorOrClusterNum
+                        myArrClusterDone(myAddArrClusDoneLen - 1) = myStartSector
                         ' The sector is marked done even when the cluster fails this check, so it
                         ' is not tested again.
                         If CheckClusterValid(drvFul.PartDirFileFAT32(0).delDir(I).delRecDir(J).startCluNum) Then
                             myClusterSectorNumber = GetNextClusterSectorNumber(1, drvFul.PartDirFileFAT32(0).delDir(I).delRecDir(J).startCluNum)
-                            ParseClusterFAT32(myStartSectorOrClusterNum, myClusterSectorNumber, True)
+                            ParseClusterFAT32(myStartSector, myClusterSectorNumber, True)
                             myPathType.tProg = myPathType.tProg + drvFul.PartDirFileFAT32(0).lostDir(drvFul.PartDirFileFAT32(0).nLostDir - 1).nLostRecDir + drvFul.PartDirFileFAT32(0).delDir(drvFul.PartDirFileFAT32(0).nDelDir - 1).nDelRecDir
                         End If
                     End If
@@ -414,9 +414,9 @@ Partial Module modFAT32
     ''' one-cluster folder) up to the first that is not a directory page, since a deleted folder's
     ''' chain is free in the table. Appends one lost and one deleted group for it, so the caller
     ''' finds them last: parCluNum is the folder's cluster, ROOT_RECORD_NUM_FAT32 for the root.
-    ''' flag False leaves the deleted entries out.
+    ''' bWithDeleted False leaves the deleted entries out.
     ''' </summary>
-    Public Sub ParseClusterFAT32(ByVal startSector As Long, ByVal nextClusterSectors() As Long, ByVal flag As Boolean)
+    Public Sub ParseClusterFAT32(ByVal startSector As Long, ByVal nextClusterSectors() As Long, ByVal bWithDeleted As Boolean)
         Dim cluBytes, nClu As Integer
         Dim cluBuf() As Byte
         Dim dirBuf() As Byte = Nothing
@@ -443,7 +443,7 @@ Partial Module modFAT32
             Loop While nextClusterSectors IsNot Nothing AndAlso nClu <= nextClusterSectors.Length
             ' The records of all clusters are decoded as one listing, so a record split across a
             ' cluster boundary is read whole.
-            If nClu > 0 Then GetClusterRecordsFAT32(dirBuf, 0, nClu * cluBytes \ 32, flag, myCluLink)
+            If nClu > 0 Then GetClusterRecordsFAT32(dirBuf, 0, nClu * cluBytes \ 32, bWithDeleted, myCluLink)
             myCluNum = (startSector - drvFul.TABLE(pPartFul - 1).sectorNumRootFolderFAT32) \ drvFul.DBR(pPartFul - 1).sectorsPerCluster + drvFul.DBR(pPartFul - 1).clusterNumRootFolderFAT32
             If startSector = drvFul.TABLE(pPartFul - 1).sectorNumRootFolderFAT32 Then myParCluNum = ROOT_RECORD_NUM_FAT32 Else myParCluNum = myCluNum
             AddFolderFileGroupFAT32(pPartFul, myParCluNum, myCluNum, myCluLink, True)

@@ -1,4 +1,3 @@
-Imports System.Runtime.InteropServices
 Partial Module modFAT32
     ''' <summary>
     ''' Decides whether the first sector of a cluster looks like a FAT32 directory; only that one
@@ -8,7 +7,7 @@ Partial Module modFAT32
     Private Function CheckClusterValid(ByVal CluNum As Long) As Boolean
         Dim bRecFolderRdFAT32 As Boolean
         Dim I As Integer
-        Dim bParentCluFound As Boolean
+        Dim bVolumeLabelFound As Boolean
         Dim J As Integer
 
         Dim bBuf() As Byte
@@ -32,7 +31,7 @@ Partial Module modFAT32
             End If
 
             ' Determine the block contains file and folder entries we are interested in.
-            bParentCluFound = False
+            bVolumeLabelFound = False
             ' A subdirectory's first cluster starts with "." at byte 0 and ".." at byte 32, padded
             ' with spaces (ASCII 46 and 32). That pattern alone is accepted without checking the
             ' other entries.
@@ -52,8 +51,8 @@ Partial Module modFAT32
                 If (bBuf(11 + I * 32) = 8) And (bBuf(12 + I * 32) = 0) And (bBuf(I * 32) <> 0) Then ' normal
                     ' Attribute 8 is the volume label. One is allowed per sector; a second one
                     ' rejects the cluster.
-                    If Not bParentCluFound Then
-                        bParentCluFound = True
+                    If Not bVolumeLabelFound Then
+                        bVolumeLabelFound = True
                     Else
                         Exit Function
                     End If
@@ -115,7 +114,7 @@ Partial Module modFAT32
     Public Function CheckFolderFileRecordFAT32(ByRef buffer() As Byte, ByVal sector As Long, ByVal pos As Integer) As CluPageTypeFAT32
         Dim I As Integer
         Dim J As Integer
-        Dim bParentCluFound As Boolean
+        Dim bVolumeLabelFound As Boolean
 
         CheckFolderFileRecordFAT32 = CluPageTypeFAT32.InvalidLinkPage
         Try
@@ -126,11 +125,11 @@ Partial Module modFAT32
                 Return CluPageTypeFAT32.HeadPage
             End If
 
-            bParentCluFound = False
+            bVolumeLabelFound = False
             For I = 0 To drvFul.bytesPerSector \ 32 - 1
                 If (buffer(pos + 11 + I * 32) = 8) And (buffer(pos + 12 + I * 32) = 0) And (buffer(pos + I * 32) <> 0) Then ' volume label
-                    If Not bParentCluFound Then
-                        bParentCluFound = True
+                    If Not bVolumeLabelFound Then
+                        bVolumeLabelFound = True
                     Else
                         Exit Function
                     End If
@@ -174,7 +173,7 @@ Partial Module modFAT32
         GetNextClusterSectorNumber = Nothing
 
         Dim iOffSet As Long
-        Dim iClu As Long
+        Dim iTableSector As Long
         Dim iSector As Long
         Dim iBlock As Integer
         Dim iElement As Integer
@@ -188,13 +187,13 @@ Partial Module modFAT32
 
         Try
             Do While True
-                ' Each FAT32 entry is 4 bytes, so iClu is the sector within the FAT and iBlock the
+                ' Each FAT32 entry is 4 bytes, so iTableSector is the sector within the FAT and iBlock the
                 ' byte offset inside it. With 512-byte sectors, cluster 1000 gives 4000 \ 512 =
                 ' sector 7 and offset 4000 - 3584 = 416.
-                iClu = (4 * parentCluNum) \ drvFul.bytesPerSector
-                iBlock = (4 * parentCluNum) - (drvFul.bytesPerSector * iClu)
+                iTableSector = (4 * parentCluNum) \ drvFul.bytesPerSector
+                iBlock = (4 * parentCluNum) - (drvFul.bytesPerSector * iTableSector)
 
-                iSector = drvFul.TABLE(pPart - 1).tableHeadSectorFAT32 + iClu
+                iSector = drvFul.TABLE(pPart - 1).tableHeadSectorFAT32 + iTableSector
 
                 If Not FxSetFilePointer(hDisk, iSector * drvFul.bytesPerSector, FILE_BEGIN) Then
                     ErrInfo = ErrInfo + "modFAT32<GetNextClusterSectorNumber>: Some errors have been occured while setting file pointer" & vbCrLf
@@ -211,7 +210,7 @@ Partial Module modFAT32
                 For iElement = 0 To 0
                     ' The entry is read as a little-endian 32-bit value, so bytes 10 27 00 00
                     ' (hex) give 0x2710 = cluster 10000.
-                    If iBlock + iElement * 4 < CInt(drvFul.bytesPerSector) Then
+                    If iBlock + iElement * 4 < drvFul.bytesPerSector Then
                         ' This formular is important since it is used to find the next cluster number 
                         ' The next cluster logical number 
                         nCluNum = CLng(bufTable(iBlock + iElement * 4)) + CLng(bufTable(iBlock + iElement * 4 + 1)) * 256 + _
@@ -223,7 +222,7 @@ Partial Module modFAT32
                         (nCluNum - drvFul.DBR(pPart - 1).clusterNumRootFolderFAT32) * drvFul.DBR(pPart - 1).sectorsPerCluster
 
                         ' Cluster numbers from 268435448 to 268435455 mark the end of the chain.
-                        If Not ((nCluNum >= 268435448) And (nCluNum <= 268435455)) Then
+                        If Not ((nCluNum >= SIGN_FAT32.STOP_CLUSTER_HEAD) And (nCluNum <= SIGN_FAT32.STOP_CLUSTER_END)) Then
                             ' Only clusters that follow the start are collected, so the start
                             ' cluster's own sector is never in the result. A start whose entry
                             ' already holds an end-of-chain mark returns Nothing.
@@ -388,7 +387,7 @@ Partial Module modFAT32
         Dim K As Integer
         Dim delta As Long
         Dim aryItemNum() As Integer
-        Dim lNdChild As Long
+        Dim createdGap As Long
         Dim n As Integer
         Dim fileHeadID As FILEHEAD_ID_FAT32
         Try
@@ -417,14 +416,14 @@ Partial Module modFAT32
                                 (drvFul.PartDirFileFAT32(pPart - 1).delDir(I).delRecDir(J).startCluNum = _
                                 (drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusHeadFAT32(K).parCluNum And &HFFFF)) Then
 
-                                lNdChild = DateDiff("s", _
+                                createdGap = DateDiff("s", _
                                                     drvFul.PartDirFileFAT32(pPart - 1).delDir(I).delRecDir(J).fCreatedTime, _
                                                     drvFul.PartDirFileFAT32(pPart - 1).recDirFile.clusHeadFAT32(K).cluTop.createdTime)
 
                                 ' A created-time gap of 0 to 5 seconds accepts this head at once,
                                 ' and the full 32-bit number replaces the record's start cluster.
                                 ' Any other gap keeps the head as a candidate.
-                                If (lNdChild <= 5) And (lNdChild >= 0) Then
+                                If (createdGap <= JustifiedTime) And (createdGap >= 0) Then
                                     ' Assign the varification of parent cluster to the leaving entry.
                                     ' If it is the valid one, then get out the loop. Or check other
                                     ' clusters within the created time period.

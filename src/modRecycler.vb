@@ -23,7 +23,7 @@ Module modRecycler
     ''' </summary>
     Public Sub FixRecyclerFolderFileInfoNTFS()
         Try
-            Dim cNdS_ As dynNode = Nothing
+            Dim cNdRecycler As dynNode = Nothing
             Dim iFile As Integer
             Dim iFileCount As Integer
 
@@ -37,17 +37,17 @@ Module modRecycler
 
                 ' The nodes collection is 1-based, so this runs from 1 to count inclusive.
                 For iFile = 1 To iFileCount
-                    cNdS_ = drvFul.PartDirFileNTFS(pDR).cNdLost.nodes(iFile)
+                    cNdRecycler = drvFul.PartDirFileNTFS(pDR).cNdLost.nodes(iFile)
 
                     '开始处理RECYCLER\S-1-5-21-1063502441-964766451-682353524-1003\Info2
-                    If cNdS_.text.ToUpper = "RECYCLER" Then
-                        If Collect_RECYCLER_S_NTFS(cNdS_) = -1 Then
+                    If cNdRecycler.text.ToUpper = "RECYCLER" Then
+                        If Collect_RECYCLER_S_NTFS(cNdRecycler) = -1 Then
                             ErrInfo = ErrInfo + "modRecycler<FixRecyclerFolderFileInfoNTFS>: " + _
                                       "Some errors have been occured while scanning Recycler" + vbCrLf
                         End If
-                    ElseIf cNdS_.text.ToUpper = "$RECYCLE.BIN" Then
+                    ElseIf cNdRecycler.text.ToUpper = "$RECYCLE.BIN" Then
                         '处理$RECYCLE.BIN
-                        If Collect_RECYCLEBIN_S_NTFS(cNdS_) = -1 Then
+                        If Collect_RECYCLEBIN_S_NTFS(cNdRecycler) = -1 Then
                             ErrInfo = ErrInfo + "modRecycler<FixRecyclerFolderFileInfoNTFS>: " + _
                                       "Some errors have been occured while scanning RecycleBin" + vbCrLf
                         End If
@@ -134,16 +134,16 @@ Module modRecycler
         Try
             Dim iFileCount As Integer
             Dim iFile As Integer
-            Dim cNdS_XXXX_ As dynNode
+            Dim cNdEntry As dynNode
             iFileCount = cNdS_.nodes.count
             For iFile = 1 To iFileCount
-                cNdS_XXXX_ = cNdS_.nodes.Item(iFile)
-                If cNdS_XXXX_.text = "INFO2" Then
-                    cNdINFO2 = cNdS_XXXX_
-                ElseIf cNdS_XXXX_.text = "desktop.ini" Then
+                cNdEntry = cNdS_.nodes.Item(iFile)
+                If cNdEntry.text = "INFO2" Then
+                    cNdINFO2 = cNdEntry
+                ElseIf cNdEntry.text = "desktop.ini" Then
                     '系统文档,无他用!
                 Else
-                    If cNdS_XXXX_.dirMark = True Then
+                    If cNdEntry.dirMark = True Then
                         '找到目录
                         myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer = myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer + 1
                         ' Same chunk-of-10 growth as the owner arrays. All five per-entry arrays
@@ -155,11 +155,11 @@ Module modRecycler
                             ReDim Preserve myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).folderIs(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer + 8)
                             ReDim Preserve myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).cNd(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer + 8)
                         End If
-                        myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).modifiedTime(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = cNdS_XXXX_.mTime
-                        myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).recordNum(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = cNdS_XXXX_.fileRecNumNTFS
-                        myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).fileName(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = cNdS_XXXX_.text
+                        myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).modifiedTime(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = cNdEntry.mTime
+                        myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).recordNum(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = cNdEntry.fileRecNumNTFS
+                        myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).fileName(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = cNdEntry.text
                         myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).folderIs(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = True
-                        myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).cNd(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = cNdS_XXXX_
+                        myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).cNd(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = cNdEntry
                     Else
                         '找到文件
                         myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer = myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer + 1
@@ -170,11 +170,11 @@ Module modRecycler
                             ReDim Preserve myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).folderIs(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer + 8)
                             ReDim Preserve myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).cNd(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer + 8)
                         End If
-                        myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).modifiedTime(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = cNdS_XXXX_.mTime
-                        myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).recordNum(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = cNdS_XXXX_.fileRecNumNTFS
-                        myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).fileName(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = cNdS_XXXX_.text
+                        myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).modifiedTime(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = cNdEntry.mTime
+                        myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).recordNum(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = cNdEntry.fileRecNumNTFS
+                        myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).fileName(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = cNdEntry.text
                         myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).folderIs(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = False
-                        myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).cNd(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = cNdS_XXXX_
+                        myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).cNd(myRecycler.recyclerDelete(myRecycler.pointerRecycler - 1).pointer - 1) = cNdEntry
                     End If
                 End If
             Next
@@ -191,11 +191,11 @@ Module modRecycler
     Private Function ReadINFO20NTFS(ByVal INFO2cNd As dynNode, ByVal pointerSubRecycler As Integer) As Integer
         Dim retValue As Integer = -1
         Try
-            Dim P1 As Integer
-            Dim P2 As Integer
-            Dim P3 As Integer
-            Dim P4 As Integer
-            Dim P5 As Integer
+            Dim pHead0X10 As Integer
+            Dim pHead0X20 As Integer
+            Dim pHead0X30 As Integer
+            Dim pHead0X40 As Integer
+            Dim pHead0X50 As Integer
 
             Dim iRecordLen As Integer
 
@@ -232,36 +232,36 @@ Module modRecycler
                 Return retValue
             End If
             ' The file record header holds the offset to its first attribute at 0x14. Only the low
-            ' byte is read here. For example, a value of 0x38 with curPointerRecord 0 gives P1 =
+            ' byte is read here. For example, a value of 0x38 with curPointerRecord 0 gives pHead0X10 =
             ' 56.
-            P1 = B(curBlkFileRec.curPointerRecord + &H14) + curBlkFileRec.curPointerRecord
+            pHead0X10 = B(curBlkFileRec.curPointerRecord + &H14) + curBlkFileRec.curPointerRecord
             ' The attributes are walked in ascending type order: 0x10, 0x20, 0x30, 0x40, 0x50,
             ' then 0x80. Each step starts at the offset the previous one returned, so the order
             ' cannot change. Any -1 aborts.
-            P2 = Check0X10NTFS(B, P1, curBlkFileRec.curModifiedTime)
-            If P2 = -1 Then
+            pHead0X20 = Check0X10NTFS(B, pHead0X10, curBlkFileRec.curModifiedTime)
+            If pHead0X20 = -1 Then
                 Return retValue
             End If
-            P3 = Check0X20NTFS(B, P2, curBlkFileRec.curFound0X20, curBlkFileRec.curFileRealSize, INFO2cNd.pMFT, INFO2cNd.pPart)
-            If P3 = -1 Then
-                Return retValue
-            End If
-
-            P4 = Check0X30NTFS(B, P3, curBlkFileRec)
-            If P4 = -1 Then
-                Return retValue
-            End If
-            P5 = Check0X40NTFS(B, P4)
-            If P5 = -1 Then
-                Return retValue
-            End If
-            Dim P6 As Integer = Check0X50NTFS(B, P5)
-            If P6 = -1 Then
+            pHead0X30 = Check0X20NTFS(B, pHead0X20, curBlkFileRec.curFound0X20, curBlkFileRec.curFileRealSize, INFO2cNd.pMFT, INFO2cNd.pPart)
+            If pHead0X30 = -1 Then
                 Return retValue
             End If
 
-            Dim pSubRecycler As Integer = Check0X80NTFS(B, curBlkFileRec.curFileRealSize, curBlkFileRec.curPointerRecord, P6, pointerSubRecycler, -1, INFO2cNd.pMFT, INFO2cNd.pPart)
-            If pSubRecycler = -1 Then
+            pHead0X40 = Check0X30NTFS(B, pHead0X30, curBlkFileRec)
+            If pHead0X40 = -1 Then
+                Return retValue
+            End If
+            pHead0X50 = Check0X40NTFS(B, pHead0X40)
+            If pHead0X50 = -1 Then
+                Return retValue
+            End If
+            Dim pHead0X80 As Integer = Check0X50NTFS(B, pHead0X50)
+            If pHead0X80 = -1 Then
+                Return retValue
+            End If
+
+            Dim ret0X80 As Integer = Check0X80NTFS(B, curBlkFileRec.curFileRealSize, curBlkFileRec.curPointerRecord, pHead0X80, pointerSubRecycler, -1, INFO2cNd.pMFT, INFO2cNd.pPart)
+            If ret0X80 = -1 Then
                 Return retValue
             End If
             retValue = 0
@@ -372,17 +372,17 @@ Module modRecycler
         Try
             Dim iFileCount As Integer
             Dim iFile As Integer
-            Dim cNdS_XXXX_ As dynNode
+            Dim cNdEntry As dynNode
             iFileCount = cNdS_.nodes.count
             For iFile = 1 To iFileCount
-                cNdS_XXXX_ = cNdS_.nodes.Item(iFile)
-                If cNdS_XXXX_.text = "desktop.ini" Then
+                cNdEntry = cNdS_.nodes.Item(iFile)
+                If cNdEntry.text = "desktop.ini" Then
                     '系统文档,无他用!
                     Continue For
                 End If
 
-                If cNdS_XXXX_.dirMark = True Then
-                    If VB.Left(cNdS_XXXX_.text.ToUpper, 2) = "$R" Then
+                If cNdEntry.dirMark = True Then
+                    If VB.Left(cNdEntry.text.ToUpper, 2) = "$R" Then
 
                         retValue = True
                         '找到DATA索引文件目录,则建立回收站的所有者条目
@@ -396,13 +396,13 @@ Module modRecycler
                             ReDim Preserve myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).folderIsSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR + 8)
                             ReDim Preserve myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).cNdSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR + 8)
                         End If
-                        myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).modifiedTimeSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = cNdS_XXXX_.mTime
-                        myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).recordNumSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = cNdS_XXXX_.fileRecNumNTFS
-                        myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).fileNameSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = cNdS_XXXX_.text
+                        myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).modifiedTimeSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = cNdEntry.mTime
+                        myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).recordNumSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = cNdEntry.fileRecNumNTFS
+                        myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).fileNameSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = cNdEntry.text
                         myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).folderIsSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = True
-                        myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).cNdSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = cNdS_XXXX_
+                        myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).cNdSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = cNdEntry
                     End If
-                ElseIf VB.Left(cNdS_XXXX_.text.ToUpper, 2) = "$I" Then
+                ElseIf VB.Left(cNdEntry.text.ToUpper, 2) = "$I" Then
 
                     retValue = True
 
@@ -415,12 +415,12 @@ Module modRecycler
                         ReDim Preserve myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).folderIsSI(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSI + 8)
                         ReDim Preserve myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).cNdSI(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSI + 8)
                     End If
-                    myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).modifiedTimeSI(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSI - 1) = cNdS_XXXX_.mTime
-                    myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).recordNumberSI(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSI - 1) = cNdS_XXXX_.fileRecNumNTFS
-                    myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).fileNameSI(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSI - 1) = cNdS_XXXX_.text
+                    myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).modifiedTimeSI(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSI - 1) = cNdEntry.mTime
+                    myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).recordNumberSI(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSI - 1) = cNdEntry.fileRecNumNTFS
+                    myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).fileNameSI(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSI - 1) = cNdEntry.text
                     myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).folderIsSI(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSI - 1) = False
-                    myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).cNdSI(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSI - 1) = cNdS_XXXX_
-                ElseIf VB.Left(cNdS_XXXX_.text.ToUpper, 2) = "$R" Then
+                    myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).cNdSI(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSI - 1) = cNdEntry
+                ElseIf VB.Left(cNdEntry.text.ToUpper, 2) = "$R" Then
 
                     retValue = True
                     '找到DATA索引文件目录,则建立回收站的所有者条目
@@ -432,11 +432,11 @@ Module modRecycler
                         ReDim Preserve myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).folderIsSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR + 8)
                         ReDim Preserve myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).cNdSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR + 8)
                     End If
-                    myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).modifiedTimeSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = cNdS_XXXX_.mTime
-                    myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).recordNumSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = cNdS_XXXX_.fileRecNumNTFS
-                    myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).fileNameSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = cNdS_XXXX_.text
+                    myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).modifiedTimeSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = cNdEntry.mTime
+                    myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).recordNumSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = cNdEntry.fileRecNumNTFS
+                    myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).fileNameSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = cNdEntry.text
                     myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).folderIsSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = False
-                    myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).cNdSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = cNdS_XXXX_
+                    myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).cNdSR(myRecycler.recyclerBinDelete(myRecycler.pointerRecyclerBin - 1).pointerSR - 1) = cNdEntry
                 End If
             Next
         Catch ex As Exception
@@ -448,11 +448,11 @@ Module modRecycler
     Private Function RecoverRecyclerBinSI(ByVal pointerSubRecyclerBin As Integer, ByVal pointerDeleteSI As Integer) As Integer
         Dim retValue As Integer = -1
         Try
-            Dim P1 As Integer
-            Dim P2 As Integer
-            Dim P3 As Integer
-            Dim P4 As Integer
-            Dim P5 As Integer
+            Dim pHead0X10 As Integer
+            Dim pHead0X20 As Integer
+            Dim pHead0X40 As Integer
+            Dim pHead0X50 As Integer
+            Dim pHead0X80 As Integer
 
             Dim iFileRecordNumber As Long
             Dim iRecordLen As Integer
@@ -488,30 +488,30 @@ Module modRecycler
                 Return retValue
             End If
             ' Low byte of the first-attribute offset at 0x14, added to the record start.
-            P1 = B(curBlkFileRec.curPointerRecord + &H14) + curBlkFileRec.curPointerRecord
-            P2 = Check0X10NTFS(B, P1, curBlkFileRec.curModifiedTime)
-            If P2 = -1 Then
+            pHead0X10 = B(curBlkFileRec.curPointerRecord + &H14) + curBlkFileRec.curPointerRecord
+            pHead0X20 = Check0X10NTFS(B, pHead0X10, curBlkFileRec.curModifiedTime)
+            If pHead0X20 = -1 Then
                 Return retValue
             End If
-            Dim P3Attr0X20 As Integer = Check0X20NTFS(B, P2, curBlkFileRec.curFound0X20, curBlkFileRec.curFileRealSize, myRecycler.recyclerBinDelete(pointerSubRecyclerBin).cNdSI(pointerDeleteSI).pMFT, myRecycler.recyclerBinDelete(pointerSubRecyclerBin).cNdSI(pointerDeleteSI).pPart)
-            If P3Attr0X20 = -1 Then
+            Dim pHead0X30 As Integer = Check0X20NTFS(B, pHead0X20, curBlkFileRec.curFound0X20, curBlkFileRec.curFileRealSize, myRecycler.recyclerBinDelete(pointerSubRecyclerBin).cNdSI(pointerDeleteSI).pMFT, myRecycler.recyclerBinDelete(pointerSubRecyclerBin).cNdSI(pointerDeleteSI).pPart)
+            If pHead0X30 = -1 Then
                 Return retValue
             End If
-            P3 = Check0X30NTFS(B, P3Attr0X20, curBlkFileRec)
-            If P3 = -1 Then
+            pHead0X40 = Check0X30NTFS(B, pHead0X30, curBlkFileRec)
+            If pHead0X40 = -1 Then
                 Return retValue
             End If
-            P4 = Check0X40NTFS(B, P3)
-            If P4 = -1 Then
+            pHead0X50 = Check0X40NTFS(B, pHead0X40)
+            If pHead0X50 = -1 Then
                 Return retValue
             End If
-            P5 = Check0X50NTFS(B, P4)
-            If P5 = -1 Then
+            pHead0X80 = Check0X50NTFS(B, pHead0X50)
+            If pHead0X80 = -1 Then
                 Return retValue
             End If
 
-            Dim p6 As Integer = Check0X80NTFS(B, curBlkFileRec.curFileRealSize, curBlkFileRec.curPointerRecord, P5, pointerSubRecyclerBin, pointerDeleteSI, myRecycler.recyclerBinDelete(pointerSubRecyclerBin).cNdSI(pointerDeleteSI).pMFT, myRecycler.recyclerBinDelete(pointerSubRecyclerBin).cNdSI(pointerDeleteSI).pPart)
-            If p6 = -1 Then
+            Dim ret0X80 As Integer = Check0X80NTFS(B, curBlkFileRec.curFileRealSize, curBlkFileRec.curPointerRecord, pHead0X80, pointerSubRecyclerBin, pointerDeleteSI, myRecycler.recyclerBinDelete(pointerSubRecyclerBin).cNdSI(pointerDeleteSI).pMFT, myRecycler.recyclerBinDelete(pointerSubRecyclerBin).cNdSI(pointerDeleteSI).pPart)
+            If ret0X80 = -1 Then
                 Return retValue
             End If
             retValue = 0

@@ -1323,14 +1323,14 @@ Partial Module modNTFS
             For i As Integer = 0 To dataRunFile.nDataRun - 1
                 Application.DoEvents()
                 'Length allocated exceeds 2MB
-                Dim length10MBytesWriteLoop As Integer = (dataRunFile.dataRunLen(i) - 1) \ TenMillionBytesToCluster
-                Dim IntegerModLen10MBytes As Integer = dataRunFile.dataRunLen(i) - length10MBytesWriteLoop * TenMillionBytesToCluster
+                Dim length2MBytesWriteLoop As Integer = (dataRunFile.dataRunLen(i) - 1) \ TenMillionBytesToCluster
+                Dim IntegerModLen2MBytes As Integer = dataRunFile.dataRunLen(i) - length2MBytesWriteLoop * TenMillionBytesToCluster
                 If i <> dataRunFile.nDataRun - 1 Then
                     'Length to write bytes less than 2MB in iterate loop.
                     Dim j1 As Integer = 0
-                    If length10MBytesWriteLoop > 0 Then
+                    If length2MBytesWriteLoop > 0 Then
                         ReDim extractByte(2 * 1024 * 1024 - 1)
-                        For j1 = 0 To length10MBytesWriteLoop - 1
+                        For j1 = 0 To length2MBytesWriteLoop - 1
                             If dataRunFile.Invalid(i) = False Then
                                 'Read Sector Data of ending iterate item
                                 Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
@@ -1372,8 +1372,8 @@ Partial Module modNTFS
                             End If
                         Next
                     End If
-                    If IntegerModLen10MBytes > 0 Then
-                        ReDim extractByte(IntegerModLen10MBytes * CInt(lenBlock) - 1)
+                    If IntegerModLen2MBytes > 0 Then
+                        ReDim extractByte(IntegerModLen2MBytes * lenBlock - 1)
                         If dataRunFile.Invalid(i) = False Then
                             'Read Sector Data of ending iterate item
                             Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
@@ -1387,7 +1387,7 @@ Partial Module modNTFS
                             End If
                             If ReadFile(hDisk, _
                                         extractByte, _
-                                        IntegerModLen10MBytes * CInt(lenBlock), _
+                                        IntegerModLen2MBytes * lenBlock, _
                                         0, _
                                         0) = 0 Then
                                 ErrInfo = ErrInfo & "modNTFS<CopyLargeFileRecordNTFS>: Some errors have been occured while reading sector data" & vbCrLf
@@ -1397,17 +1397,17 @@ Partial Module modNTFS
                         While ReadOutputFile.CanWrite = False
                             Application.DoEvents()
                         End While
-                        ReadOutputFile.Write(extractByte, 0, IntegerModLen10MBytes * CInt(lenBlock))
+                        ReadOutputFile.Write(extractByte, 0, IntegerModLen2MBytes * lenBlock)
                         If bPathType = True Then
-                            myPathType.accCopyFileSize = myPathType.accCopyFileSize + CLng(IntegerModLen10MBytes * lenBlock)
+                            myPathType.accCopyFileSize = myPathType.accCopyFileSize + IntegerModLen2MBytes * lenBlock
                             myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
-                            writedSizes = writedSizes + CLng(IntegerModLen10MBytes * CInt(lenBlock))
+                            writedSizes = writedSizes + IntegerModLen2MBytes * lenBlock
                             Application.DoEvents()
                             frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myPathType.pProg / myPathType.tProg * 100, "0.00") & "%", True)
                         Else
-                            myFileType.accCopyFileSize = myFileType.accCopyFileSize + CLng(IntegerModLen10MBytes * lenBlock)
+                            myFileType.accCopyFileSize = myFileType.accCopyFileSize + IntegerModLen2MBytes * lenBlock
                             myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1
-                            writedSizes = writedSizes + CLng(IntegerModLen10MBytes * CInt(lenBlock))
+                            writedSizes = writedSizes + IntegerModLen2MBytes * lenBlock
                             Application.DoEvents()
                             frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myFileType.pProg / myFileType.tProg * 100, "0.00") & "%", False)
                         End If
@@ -1416,10 +1416,10 @@ Partial Module modNTFS
                 Else
                     'Length to write bytes less than 2MB in iterate loop.
                     Dim j1 As Integer = 0
-                    If IntegerModLen10MBytes > 0 Then
-                        If length10MBytesWriteLoop > 0 Then
+                    If IntegerModLen2MBytes > 0 Then
+                        If length2MBytesWriteLoop > 0 Then
                             ReDim extractByte(2 * 1024 * 1024 - 1)
-                            For j1 = 0 To length10MBytesWriteLoop - 1
+                            For j1 = 0 To length2MBytesWriteLoop - 1
                                 If dataRunFile.Invalid(i) = False Then
                                     'Read Sector Data of ending iterate item
                                     Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
@@ -1461,7 +1461,7 @@ Partial Module modNTFS
                                 End If
                             Next
                         End If
-                        ReDim extractByte(IntegerModLen10MBytes * CInt(lenBlock) - 1)
+                        ReDim extractByte(IntegerModLen2MBytes * lenBlock - 1)
                         If dataRunFile.Invalid(i) = False Then
                             'Read Sector Data of ending iterate item
                             Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
@@ -1475,7 +1475,7 @@ Partial Module modNTFS
                             End If
                             If ReadFile(hDisk, _
                                         extractByte, _
-                                        IntegerModLen10MBytes * CInt(lenBlock), _
+                                        IntegerModLen2MBytes * lenBlock, _
                                         0, _
                                         0) = 0 Then
                                 ErrInfo = ErrInfo & "modNTFS<CopyLargeFileRecordNTFS>: Some errors have been occured while reading sector data" & vbCrLf
@@ -1499,8 +1499,8 @@ Partial Module modNTFS
                         End If
                     Else
                         ReDim extractByte(2 * 1024 * 1024 - 1)
-                        For j1 = 0 To length10MBytesWriteLoop - 1
-                            If j1 <> length10MBytesWriteLoop - 1 Then
+                        For j1 = 0 To length2MBytesWriteLoop - 1
+                            If j1 <> length2MBytesWriteLoop - 1 Then
                                 If dataRunFile.Invalid(i) = False Then
                                     'Read Sector Data of ending iterate item
                                     Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
@@ -1640,13 +1640,13 @@ errHandler:
                     ReDim extractByte(2 * 1024 * 1024 - 1)
                 End If
                 'Length allocated exceeds 2MB
-                Dim length10MBytesWriteLoop As Integer = (dataRunFile.dataRunLen(i) - 1S) \ TenMillionBytesToCluster
-                Dim IntegerModLen10MBytes As Integer = dataRunFile.dataRunLen(i) - length10MBytesWriteLoop * TenMillionBytesToCluster
+                Dim length2MBytesWriteLoop As Integer = (dataRunFile.dataRunLen(i) - 1S) \ TenMillionBytesToCluster
+                Dim IntegerModLen2MBytes As Integer = dataRunFile.dataRunLen(i) - length2MBytesWriteLoop * TenMillionBytesToCluster
                 If i <> dataRunFile.nDataRun - 1S Then
                     'Length to write bytes less than 2MB in iterate loop.
                     Dim j1 As Integer = 0S
-                    If length10MBytesWriteLoop > 0S Then
-                        For j1 = 0S To length10MBytesWriteLoop - 1S
+                    If length2MBytesWriteLoop > 0S Then
+                        For j1 = 0S To length2MBytesWriteLoop - 1S
                             'Give progress status
                             Application.DoEvents()
                             pgValue = pgValue + CInt(40L * 1024 * 1024 * 1000 \ cNd.fileSize)
@@ -1675,7 +1675,7 @@ errHandler:
                             allocateBytesBeforeRead = allocateBytesBeforeRead + 2 * 1024 * 1024
                         Next
                     End If
-                    If IntegerModLen10MBytes > 0S Then
+                    If IntegerModLen2MBytes > 0S Then
                         If dataRunFile.Invalid(i) = False Then
                             'Read Sector Data of ending iterate item
                             Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
@@ -1697,16 +1697,16 @@ errHandler:
                             End If
                         End If
                         'Replace data bytes to the output data of this function (ExtractLargeFileRecordNTFS) 
-                        Array.Copy(extractByte, 0, ExtractLargeFileRecordNTFS, allocateBytesBeforeRead, IntegerModLen10MBytes * CInt(lenBlock))
-                        allocateBytesBeforeRead = allocateBytesBeforeRead + IntegerModLen10MBytes * CInt(lenBlock)
+                        Array.Copy(extractByte, 0, ExtractLargeFileRecordNTFS, allocateBytesBeforeRead, IntegerModLen2MBytes * lenBlock)
+                        allocateBytesBeforeRead = allocateBytesBeforeRead + IntegerModLen2MBytes * lenBlock
                     End If
                     'Ending iterate item
                 Else
                     'Length to write bytes less than 2MB in iterate loop.
                     Dim j1 As Integer = 0S
-                    If IntegerModLen10MBytes > 0S Then
-                        If length10MBytesWriteLoop > 0S Then
-                            For j1 = 0S To length10MBytesWriteLoop - 1S
+                    If IntegerModLen2MBytes > 0S Then
+                        If length2MBytesWriteLoop > 0S Then
+                            For j1 = 0S To length2MBytesWriteLoop - 1S
                                 'Give progress status
                                 Application.DoEvents()
                                 pgValue = pgValue + CInt(40L * 1024 * 1024 * 1000 \ cNd.fileSize)
@@ -1759,8 +1759,8 @@ errHandler:
                         Array.Copy(extractByte, 0, ExtractLargeFileRecordNTFS, allocateBytesBeforeRead, CInt(cNd.fileSize - allocateBytesBeforeRead))
                         allocateBytesBeforeRead = CInt(cNd.fileSize - allocateBytesBeforeRead)
                     Else
-                        For j1 = 0S To length10MBytesWriteLoop - 1S
-                            If j1 <> length10MBytesWriteLoop - 1S Then
+                        For j1 = 0S To length2MBytesWriteLoop - 1S
+                            If j1 <> length2MBytesWriteLoop - 1S Then
                                 If dataRunFile.Invalid(i) = False Then
                                     'Read Sector Data of ending iterate item
                                     Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _

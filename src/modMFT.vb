@@ -102,7 +102,7 @@ Module modMFT
             ' The expected count is one sequence word plus one word per 512-byte stride. For a
             ' 1024-byte record that is 1024 \ 512 + 1 = 3. The stride is 512 whatever
             ' BytesPerSector is.
-            If countFix0XAA <> (DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 + 1) Then
+            If countFix0XAA <> (DBR.BytesPerSector * DBR.sectorsPerFileRecord \ ModifiedValueStride + 1) Then
                 Return GetMFT
             End If
             Dim byteTempFixHead() As Byte
@@ -113,10 +113,10 @@ Module modMFT
                 ' byteTempFixHead.
                 byteTempFixHead(i) = byteBufMFT(byteBufMFT(4) + i)
             Next
-            For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 Step 1
+            For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ ModifiedValueStride Step 1
                 ' Every 512-byte stride must end with the sequence number. Otherwise the record
                 ' was torn or misread.
-                If (byteTempFixHead(0) <> byteBufMFT(512 * i - 2)) Or (byteTempFixHead(1) <> byteBufMFT(512 * i - 1)) Then
+                If (byteTempFixHead(0) <> byteBufMFT(ModifiedValueStride * i - 2)) Or (byteTempFixHead(1) <> byteBufMFT(ModifiedValueStride * i - 1)) Then
                     ErrInfo = ErrInfo & "modMFT<GetMFT>: Some errors have been occured while reading modified values " & _
                                                          "in $MFT record" & vbCrLf
                     Return GetMFT
@@ -124,9 +124,9 @@ Module modMFT
             Next
             ' Writes saved words back over the sequence number at stride ends before attributes
             ' are parsed. For a 1024-byte record this loop runs for i = 1 and 2.
-            For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 Step 1
-                byteBufMFT(512 * i - 2) = byteTempFixHead(2 * i)
-                byteBufMFT(512 * i - 1) = byteTempFixHead(2 * i + 1)
+            For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ ModifiedValueStride Step 1
+                byteBufMFT(ModifiedValueStride * i - 2) = byteTempFixHead(2 * i)
+                byteBufMFT(ModifiedValueStride * i - 1) = byteTempFixHead(2 * i + 1)
             Next
 
             Dim pHead0X10 As Integer, pHead0X30 As Integer, pHead0X80 As Integer
@@ -257,7 +257,7 @@ Module modMFT
                 countFix0XAA = byteBufVolume(6)
                 ' Same update sequence rules as GetMFT. A count mismatch returns -1 without
                 ' logging.
-                If countFix0XAA <> (DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 + 1) Then
+                If countFix0XAA <> (DBR.BytesPerSector * DBR.sectorsPerFileRecord \ ModifiedValueStride + 1) Then
                     Return GetVolume
                 End If
                 Dim byteTempFixHead() As Byte
@@ -266,16 +266,16 @@ Module modMFT
                 For i = 0 To countFix0XAA * 2 - 1 Step 1
                     byteTempFixHead(i) = byteBufVolume(byteBufVolume(4) + i)
                 Next
-                For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 Step 1
-                    If (byteTempFixHead(0) <> byteBufVolume(512 * i - 2)) Or (byteTempFixHead(1) <> byteBufVolume(512 * i - 1)) Then
+                For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ ModifiedValueStride Step 1
+                    If (byteTempFixHead(0) <> byteBufVolume(ModifiedValueStride * i - 2)) Or (byteTempFixHead(1) <> byteBufVolume(ModifiedValueStride * i - 1)) Then
                         ErrInfo = ErrInfo & "modMFT<GetVolume>: Some errors have been occured while reading modified values " & _
                                                              "in $Volume" & vbCrLf
                         Return GetVolume
                     End If
                 Next
-                For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 Step 1
-                    byteBufVolume(512 * i - 2) = byteTempFixHead(2 * i)
-                    byteBufVolume(512 * i - 1) = byteTempFixHead(2 * i + 1)
+                For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ ModifiedValueStride Step 1
+                    byteBufVolume(ModifiedValueStride * i - 2) = byteTempFixHead(2 * i)
+                    byteBufVolume(ModifiedValueStride * i - 1) = byteTempFixHead(2 * i + 1)
                 Next
                 Dim pHead0X10 As Integer, pHead0X30 As Integer, pHead0X40 As Integer, _
                     pHead0X50 As Integer, pHead0X60 As Integer, pData0X60 As Integer, _

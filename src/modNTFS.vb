@@ -93,7 +93,7 @@ Partial Module modNTFS
         Try
             'Parse modified values
             Dim modifiedNumber As Integer = dataBytes(pointerInBlock + CInt(FILE_REC_NTFS.OFFSET_FILERECORD_GET_MODIFIED_VALUE_NUMBER))
-            If modifiedNumber <> (drvFul.bytesPerSector * drvFul.DBR(pPartition - 1).sectorsPerFileRecord \ MFTSectorsPerFileRecord + 1S) Then
+            If modifiedNumber <> (drvFul.bytesPerSector * drvFul.DBR(pPartition - 1).sectorsPerFileRecord \ ModifiedValueStride + 1S) Then
                 Exit Function
             End If
 
@@ -103,17 +103,17 @@ Partial Module modNTFS
             For i = 0 To modifiedNumber * 2S - 1
                 extractModifiedValue(i) = dataBytes(pointerInBlock + dataBytes(pointerInBlock + CInt(FILE_REC_NTFS.OFFSET_FILERECORD_GET_MODIFIED_VALUE)) + i)
             Next
-            For i = 1 To drvFul.bytesPerSector * drvFul.DBR(pPartition - 1).sectorsPerFileRecord \ MFTSectorsPerFileRecord
-                If extractModifiedValue(0S) <> dataBytes(pointerInBlock + MFTSectorsPerFileRecord * i - 2S) Or _
-                extractModifiedValue(1S) <> dataBytes(pointerInBlock + MFTSectorsPerFileRecord * i - 1S) Then
+            For i = 1 To drvFul.bytesPerSector * drvFul.DBR(pPartition - 1).sectorsPerFileRecord \ ModifiedValueStride
+                If extractModifiedValue(0S) <> dataBytes(pointerInBlock + ModifiedValueStride * i - 2S) Or _
+                extractModifiedValue(1S) <> dataBytes(pointerInBlock + ModifiedValueStride * i - 1S) Then
                     Exit Function
                 End If
             Next
 
             'Modify current modified values for each fixed file record
-            For i = 1 To drvFul.bytesPerSector * drvFul.DBR(pPartition - 1).sectorsPerFileRecord \ MFTSectorsPerFileRecord
-                dataBytes(pointerInBlock + MFTSectorsPerFileRecord * i - 2S) = extractModifiedValue(2S * i)
-                dataBytes(pointerInBlock + MFTSectorsPerFileRecord * i - 1S) = extractModifiedValue(2S * i + 1S)
+            For i = 1 To drvFul.bytesPerSector * drvFul.DBR(pPartition - 1).sectorsPerFileRecord \ ModifiedValueStride
+                dataBytes(pointerInBlock + ModifiedValueStride * i - 2S) = extractModifiedValue(2S * i)
+                dataBytes(pointerInBlock + ModifiedValueStride * i - 1S) = extractModifiedValue(2S * i + 1S)
             Next
             CheckModifiedValueNTFS = 0
         Catch ex As Exception
@@ -557,8 +557,8 @@ Partial Module modNTFS
                     If pointerDeleteSI <> functionReturnValueOnError Then
                         Dim sourcePath As String = ""
                         Dim k As Integer
-                        While dataBytes(header0X80 + MFTRecordNum + MFTRecordNum + 2S * k) <> 0S
-                            Dim hByte As Integer = header0X80 + MFTRecordNum + MFTRecordNum + 2S * k
+                        While dataBytes(header0X80 + ResidentHeaderLength + CInt(SI_INFO.OFFSET_HEADER_FILE_NAME) + 2S * k) <> 0S
+                            Dim hByte As Integer = header0X80 + ResidentHeaderLength + CInt(SI_INFO.OFFSET_HEADER_FILE_NAME) + 2S * k
                             Dim lByte As Integer = hByte + 1S
                             sourcePath = sourcePath + ChrW(dataBytes(hByte) + dataBytes(lByte) * 256)
                             k = k + 1S
@@ -2665,9 +2665,10 @@ errHandler:
     Public tenMillionBytesToRecord As Integer
     'Define the MFT number
     Public Const MFTMirrRecordNum As Integer = 4
-    Public Const MFTRecordNum As Integer = 24
-    'Size of sectors per file record
-    Public Const MFTSectorsPerFileRecord As Integer = 512
+    'Length of a resident attribute's header: its content starts there
+    Public Const ResidentHeaderLength As Integer = 24
+    'Each stride of this many bytes in a file record ends with a modified value (update sequence)
+    Public Const ModifiedValueStride As Integer = 512
     'Temporary records kept before they are handed on to the records sorted by parent record number
     Public Const TmpRecordNumNTFS As Integer = 1000
 

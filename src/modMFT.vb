@@ -170,9 +170,8 @@ Module modMFT
                               CLng(byteBufMFT(pHead0X80 + 48 + 1)) * 256 + _
                               CLng(byteBufMFT(pHead0X80 + 48 + 2)) * 65536 + _
                               CLng(byteBufMFT(pHead0X80 + 48 + 3)) * 16777216
-            Dim curDatarun As DATA_RUN_LARGE_INDEX_NTFS : Dim tempVal As Integer
-            tempVal = GetDataRunLargeIndexNTFS(-1, pDataRunMFT, byteBufMFT, curDatarun)
-            If tempVal = -1 Then
+            Dim curDatarun As DATA_RUN_LARGE_INDEX_NTFS
+            If GetDataRunLargeIndexNTFS(-1, pDataRunMFT, byteBufMFT, curDatarun) = -1 Then
                 ErrInfo = ErrInfo & "modMFT<GetMFT>: Some errors have been occured while processing " & _
                                                      "GetDataRunLargeIndexNTFS" & vbCrLf
                 Return GetMFT
@@ -438,7 +437,7 @@ Module modMFT
             Application.DoEvents()
             If drvFast(pDrive).DBR(pPartFast - 1).partitionType = DBR_FILE_SYSTEM_FLAGS.PARTITION_NTFS Then
                 ReDim sectorsBuffer(drvFast(pDrive).DBR(pPartFast - 1).sectorsPerFileRecord * drvFast(pDrive).bytesPerSector - 1)
-                Dim flagvalue As FILE_DIR_FLAG_NTFS, mftFileRecordAddress As Long, iVolume As Integer, _
+                Dim flagvalue As FILE_DIR_FLAG_NTFS, mftFileRecordAddress As Long, lenAttribute As Integer, _
                     mftExtMFTStartSector As Long
                 Dim i As Integer : For i = 1 To pPartFast - 1
                     ' Adds the start plus length of every earlier partition to the base sector.
@@ -495,16 +494,16 @@ Module modMFT
                 End If
                 ' Each attribute's length is the 16-bit value at header +4. Adding it gives the
                 ' next attribute, e.g. 56 + 96 = 152.
-                iVolume = sectorsBuffer(lengthByte + 4) + CInt(256 * sectorsBuffer(lengthByte + 4 + 1))
-                offsetHead0X10 = lengthByte + iVolume
+                lenAttribute = sectorsBuffer(lengthByte + 4) + 256 * sectorsBuffer(lengthByte + 4 + 1)
+                offsetHead0X10 = lengthByte + lenAttribute
                 'Check type 0X30
                 If (sectorsBuffer(offsetHead0X10) <> &H30) Or (sectorsBuffer(offsetHead0X10 + 1) <> 0) Or (sectorsBuffer(offsetHead0X10 + 2) <> 0) Or (sectorsBuffer(offsetHead0X10 + 3) <> 0) Then
                     ErrInfo = ErrInfo & "modMFT<ReadVolume>: Some errors have been occured while reading 0X30 type" & vbCrLf
                     SaveToLogWithData(sectorsBuffer, pDrive)
                     Return infoScan
                 End If
-                iVolume = sectorsBuffer(offsetHead0X10 + 4) + CInt(256 * sectorsBuffer(offsetHead0X10 + 4 + 1))
-                offsetHead0X30 = offsetHead0X10 + iVolume
+                lenAttribute = sectorsBuffer(offsetHead0X10 + 4) + 256 * sectorsBuffer(offsetHead0X10 + 4 + 1)
+                offsetHead0X30 = offsetHead0X10 + lenAttribute
                 'Check type 0X40
                 If (sectorsBuffer(offsetHead0X30) <> &H40) Or (sectorsBuffer(offsetHead0X30 + 1) <> 0) Or (sectorsBuffer(offsetHead0X30 + 2) <> 0) Or (sectorsBuffer(offsetHead0X30 + 3) <> 0) Then
                     'this node is null, passing through
@@ -512,16 +511,16 @@ Module modMFT
                 Else
                     ' Types 0x40 and 0x50 are optional. When one is absent, the offset stays where
                     ' it was.
-                    iVolume = sectorsBuffer(offsetHead0X30 + 4) + CInt(256 * sectorsBuffer(offsetHead0X30 + 4 + 1))
-                    offsetHead0X40 = offsetHead0X30 + iVolume
+                    lenAttribute = sectorsBuffer(offsetHead0X30 + 4) + 256 * sectorsBuffer(offsetHead0X30 + 4 + 1)
+                    offsetHead0X40 = offsetHead0X30 + lenAttribute
                 End If
                 'Check type 0X50
                 If (sectorsBuffer(offsetHead0X40) <> &H50) Or (sectorsBuffer(offsetHead0X40 + 1) <> 0) Or (sectorsBuffer(offsetHead0X40 + 2) <> 0) Or (sectorsBuffer(offsetHead0X40 + 3) <> 0) Then
                     'this node is null, passing through
                     offsetHead0X50 = offsetHead0X40
                 Else
-                    iVolume = sectorsBuffer(offsetHead0X40 + 4) + CInt(256 * sectorsBuffer(offsetHead0X40 + 4 + 1))
-                    offsetHead0X50 = offsetHead0X40 + iVolume
+                    lenAttribute = sectorsBuffer(offsetHead0X40 + 4) + 256 * sectorsBuffer(offsetHead0X40 + 4 + 1)
+                    offsetHead0X50 = offsetHead0X40 + lenAttribute
                 End If
                 'Check type 0X60
                 If (sectorsBuffer(offsetHead0X50) <> &H60) Or (sectorsBuffer(offsetHead0X50 + 1) <> 0) Or (sectorsBuffer(offsetHead0X50 + 2) <> 0) Or (sectorsBuffer(offsetHead0X50 + 3) <> 0) Then

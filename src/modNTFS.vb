@@ -2557,7 +2557,7 @@ errHandler:
 
         Dim bFileExist As Boolean
         Dim position, hPosition, lPosition As Integer
-        Dim i, j, lenItem, tempBuff, nDR, nLen As Integer
+        Dim i, j, lenItem, nDR, nLen As Integer
         Dim trDRecNum() As Long = New Long() {}
         Dim nDRecNum As Integer
         Dim sIndex As Boolean
@@ -2569,8 +2569,7 @@ errHandler:
                     lenItem = sectorData(position + CInt(INDEX_NTFS.OFFSET_INDEX_SERIAL_HEADER_GET_SIZE_OF_INDEX_ALLOC_SERIAL)) + _
                     sectorData(position + CInt(INDEX_NTFS.OFFSET_INDEX_SERIAL_HEADER_GET_SIZE_OF_INDEX_ALLOC_SERIAL) + 1S) * 256
                     If lenItem > CInt(INDEX_NTFS.OFFSET_INDEX_SERIAL_HEADER_GET_FILE_NAME_SPACE) Then
-                        tempBuff = sectorData(position + CInt(INDEX_NTFS.OFFSET_INDEX_SERIAL_HEADER_GET_FILE_NAME_SPACE))
-                        If tempBuff = CInt(SPACE_FILE_NAME_NTFS.DOS) Then
+                        If sectorData(position + CInt(INDEX_NTFS.OFFSET_INDEX_SERIAL_HEADER_GET_FILE_NAME_SPACE)) = CInt(SPACE_FILE_NAME_NTFS.DOS) Then
                             sIndex = True
                         End If
                         If sIndex = True Then

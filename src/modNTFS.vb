@@ -352,7 +352,7 @@ Partial Module modNTFS
             Dim pointer0X30 As Integer
             Dim pointer0X30Body As Integer
             Dim contentLengthOfheaderInfo As Integer
-            Dim lenFileName As Integer
+            Dim lengthOf0X30 As Integer
             While dataBytes(header0X30) = &H30S And _
             dataBytes(header0X30 + 1S) = 0 And _
             dataBytes(header0X30 + 2S) = 0 And _
@@ -448,12 +448,12 @@ Partial Module modNTFS
                     End If
                 End If
                 'Skips to the next attribute
-                lenFileName = dataBytes(header0X30 + CInt(FILE_REC_NTFS.OFFSET_0X30_GET_0X30_LENGTH)) + _
+                lengthOf0X30 = dataBytes(header0X30 + CInt(FILE_REC_NTFS.OFFSET_0X30_GET_0X30_LENGTH)) + _
                 dataBytes(header0X30 + CInt(FILE_REC_NTFS.OFFSET_0X30_GET_0X30_LENGTH) + 1S) * 256
-                If lenFileName = 0S Then
+                If lengthOf0X30 = 0S Then
                     Exit Function
                 End If
-                header0X30 = header0X30 + lenFileName
+                header0X30 = header0X30 + lengthOf0X30
             End While
             'Skips to the next attribute
             pointer0X30 = header0X30

@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 Partial Module modNTFS
     'Return value of Length MFT information item
     Public Function GetFileRecordSectorsNTFS(ByVal fileRecordNum As Long, ByVal pointerMFT As Integer, ByVal pPartition As Integer) As Long

@@ -131,7 +131,7 @@ Module modMFT
             Dim pHead0X10 As Integer, pHead0X30 As Integer, pHead0X80 As Integer
             ' The first attribute offset is the byte at record header +20, relative to the record
             ' start.
-            pHead0X10 = CInt(byteBufMFT(curBLK.curPointerRecord + 20)) + curBLK.curPointerRecord
+            pHead0X10 = byteBufMFT(curBLK.curPointerRecord + 20) + curBLK.curPointerRecord
             pHead0X30 = Check0X10NTFS(byteBufMFT, pHead0X10, curBLK.curModifiedTime)
             If pHead0X30 = -1 Then
                 ErrInfo = ErrInfo & "modMFT<GetMFT>: Some errors have been occured while reading 0X10 type" & vbCrLf
@@ -190,7 +190,7 @@ Module modMFT
                 For i = 0 To MFT.pMFT - 1 Step 1
                     ' Stores the run's first sector, e.g. LCN 786432 × 8 sectors per cluster =
                     ' 6291456.
-                    MFT.cluMFT(i) = curDatarun.dataRun(i) * CLng(DBR.sectorsPerCluster)
+                    MFT.cluMFT(i) = curDatarun.dataRun(i) * DBR.sectorsPerCluster
                     ' Records per run: its sectors divided by the sectors per record. With 8
                     ' sectors per cluster and 2 per record, a 64-cluster run holds 256 records;
                     ' with 1 and 2, it holds 32.
@@ -278,7 +278,7 @@ Module modMFT
                 Dim pHead0X10 As Integer, pHead0X30 As Integer, pHead0X40 As Integer, _
                     pHead0X50 As Integer, pHead0X60 As Integer, pData0X60 As Integer, _
                     curVolumeNameLen As Integer
-                pHead0X10 = CInt(byteBufVolume(curBLK.curPointerRecord + 20)) + curBLK.curPointerRecord
+                pHead0X10 = byteBufVolume(curBLK.curPointerRecord + 20) + curBLK.curPointerRecord
                 pHead0X30 = Check0X10NTFS(byteBufVolume, pHead0X10, curBLK.curModifiedTime)
                 If pHead0X30 = -1 Then
                     ErrInfo = ErrInfo & "modMFT<GetVolume>: Some errors have been occured while reading 0X10 type" & vbCrLf
@@ -444,7 +444,7 @@ Module modMFT
                 Next
                 '$MFT bytePosition = startLcnMFT * sectorsPerCluster + partitionStartSector + $MFT record number * sectorsPerFileRecord
                 mftFileRecordAddress = mftExtMFTStartSector + _
-                        (drvFast(pDrive).DBR(pPartFast - 1).startLcnMFT * CLng(drvFast(pDrive).DBR(pPartFast - 1).sectorsPerCluster) + _
+                        (drvFast(pDrive).DBR(pPartFast - 1).startLcnMFT * drvFast(pDrive).DBR(pPartFast - 1).sectorsPerCluster + _
                         drvFast(pDrive).MBR(pPartFast - 1).logicalStartSectors) + VOLUME_RECORD_NUM * drvFast(pDrive).DBR(pPartFast - 1).sectorsPerFileRecord
                 If FxSetFilePointer(hDisk, mftFileRecordAddress * drvFast(pDrive).bytesPerSector, 0) = False Then
                     ErrInfo += "modMFT<ReadVolume>: Some errors have been occured while setting file pointer" & vbCrLf

@@ -1,4 +1,3 @@
-Imports System.Runtime.InteropServices
 Imports System.Text
 
 Module modMFT
@@ -102,7 +101,7 @@ Module modMFT
             ' The expected count is one sequence word plus one word per 512-byte stride. For a
             ' 1024-byte record that is 1024 \ 512 + 1 = 3. The stride is 512 whatever
             ' BytesPerSector is.
-            If countFix0XAA <> (DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 + 1) Then
+            If countFix0XAA <> (DBR.BytesPerSector * DBR.sectorsPerFileRecord \ ModifiedValueStride + 1) Then
                 Return GetMFT
             End If
             Dim byteTempFixHead() As Byte
@@ -113,10 +112,10 @@ Module modMFT
                 ' byteTempFixHead.
                 byteTempFixHead(i) = byteBufMFT(byteBufMFT(4) + i)
             Next
-            For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 Step 1
+            For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ ModifiedValueStride Step 1
                 ' Every 512-byte stride must end with the sequence number. Otherwise the record
                 ' was torn or misread.
-                If (byteTempFixHead(0) <> byteBufMFT(512 * i - 2)) Or (byteTempFixHead(1) <> byteBufMFT(512 * i - 1)) Then
+                If (byteTempFixHead(0) <> byteBufMFT(ModifiedValueStride * i - 2)) Or (byteTempFixHead(1) <> byteBufMFT(ModifiedValueStride * i - 1)) Then
                     ErrInfo = ErrInfo & "modMFT<GetMFT>: Some errors have been occured while reading modified values " & _
                                                          "in $MFT record" & vbCrLf
                     Return GetMFT
@@ -124,15 +123,15 @@ Module modMFT
             Next
             ' Writes saved words back over the sequence number at stride ends before attributes
             ' are parsed. For a 1024-byte record this loop runs for i = 1 and 2.
-            For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 Step 1
-                byteBufMFT(512 * i - 2) = byteTempFixHead(2 * i)
-                byteBufMFT(512 * i - 1) = byteTempFixHead(2 * i + 1)
+            For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ ModifiedValueStride Step 1
+                byteBufMFT(ModifiedValueStride * i - 2) = byteTempFixHead(2 * i)
+                byteBufMFT(ModifiedValueStride * i - 1) = byteTempFixHead(2 * i + 1)
             Next
 
             Dim pHead0X10 As Integer, pHead0X30 As Integer, pHead0X80 As Integer
             ' The first attribute offset is the byte at record header +20, relative to the record
             ' start.
-            pHead0X10 = CInt(byteBufMFT(curBLK.curPointerRecord + 20)) + curBLK.curPointerRecord
+            pHead0X10 = byteBufMFT(curBLK.curPointerRecord + 20) + curBLK.curPointerRecord
             pHead0X30 = Check0X10NTFS(byteBufMFT, pHead0X10, curBLK.curModifiedTime)
             If pHead0X30 = -1 Then
                 ErrInfo = ErrInfo & "modMFT<GetMFT>: Some errors have been occured while reading 0X10 type" & vbCrLf
@@ -170,9 +169,8 @@ Module modMFT
                               CLng(byteBufMFT(pHead0X80 + 48 + 1)) * 256 + _
                               CLng(byteBufMFT(pHead0X80 + 48 + 2)) * 65536 + _
                               CLng(byteBufMFT(pHead0X80 + 48 + 3)) * 16777216
-            Dim curDatarun As DATA_RUN_LARGE_INDEX_NTFS : Dim tempVal As Integer
-            tempVal = GetDataRunLargeIndexNTFS(-1, pDataRunMFT, byteBufMFT, curDatarun)
-            If tempVal = -1 Then
+            Dim curDatarun As DATA_RUN_LARGE_INDEX_NTFS
+            If GetDataRunLargeIndexNTFS(-1, pDataRunMFT, byteBufMFT, curDatarun) = -1 Then
                 ErrInfo = ErrInfo & "modMFT<GetMFT>: Some errors have been occured while processing " & _
                                                      "GetDataRunLargeIndexNTFS" & vbCrLf
                 Return GetMFT
@@ -192,7 +190,7 @@ Module modMFT
                 For i = 0 To MFT.pMFT - 1 Step 1
                     ' Stores the run's first sector, e.g. LCN 786432 × 8 sectors per cluster =
                     ' 6291456.
-                    MFT.cluMFT(i) = curDatarun.dataRun(i) * CLng(DBR.sectorsPerCluster)
+                    MFT.cluMFT(i) = curDatarun.dataRun(i) * DBR.sectorsPerCluster
                     ' Records per run: its sectors divided by the sectors per record. With 8
                     ' sectors per cluster and 2 per record, a 64-cluster run holds 256 records;
                     ' with 1 and 2, it holds 32.
@@ -257,7 +255,7 @@ Module modMFT
                 countFix0XAA = byteBufVolume(6)
                 ' Same update sequence rules as GetMFT. A count mismatch returns -1 without
                 ' logging.
-                If countFix0XAA <> (DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 + 1) Then
+                If countFix0XAA <> (DBR.BytesPerSector * DBR.sectorsPerFileRecord \ ModifiedValueStride + 1) Then
                     Return GetVolume
                 End If
                 Dim byteTempFixHead() As Byte
@@ -266,21 +264,21 @@ Module modMFT
                 For i = 0 To countFix0XAA * 2 - 1 Step 1
                     byteTempFixHead(i) = byteBufVolume(byteBufVolume(4) + i)
                 Next
-                For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 Step 1
-                    If (byteTempFixHead(0) <> byteBufVolume(512 * i - 2)) Or (byteTempFixHead(1) <> byteBufVolume(512 * i - 1)) Then
+                For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ ModifiedValueStride Step 1
+                    If (byteTempFixHead(0) <> byteBufVolume(ModifiedValueStride * i - 2)) Or (byteTempFixHead(1) <> byteBufVolume(ModifiedValueStride * i - 1)) Then
                         ErrInfo = ErrInfo & "modMFT<GetVolume>: Some errors have been occured while reading modified values " & _
                                                              "in $Volume" & vbCrLf
                         Return GetVolume
                     End If
                 Next
-                For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ 512 Step 1
-                    byteBufVolume(512 * i - 2) = byteTempFixHead(2 * i)
-                    byteBufVolume(512 * i - 1) = byteTempFixHead(2 * i + 1)
+                For i = 1 To DBR.BytesPerSector * DBR.sectorsPerFileRecord \ ModifiedValueStride Step 1
+                    byteBufVolume(ModifiedValueStride * i - 2) = byteTempFixHead(2 * i)
+                    byteBufVolume(ModifiedValueStride * i - 1) = byteTempFixHead(2 * i + 1)
                 Next
                 Dim pHead0X10 As Integer, pHead0X30 As Integer, pHead0X40 As Integer, _
                     pHead0X50 As Integer, pHead0X60 As Integer, pData0X60 As Integer, _
                     curVolumeNameLen As Integer
-                pHead0X10 = CInt(byteBufVolume(curBLK.curPointerRecord + 20)) + curBLK.curPointerRecord
+                pHead0X10 = byteBufVolume(curBLK.curPointerRecord + 20) + curBLK.curPointerRecord
                 pHead0X30 = Check0X10NTFS(byteBufVolume, pHead0X10, curBLK.curModifiedTime)
                 If pHead0X30 = -1 Then
                     ErrInfo = ErrInfo & "modMFT<GetVolume>: Some errors have been occured while reading 0X10 type" & vbCrLf
@@ -438,7 +436,7 @@ Module modMFT
             Application.DoEvents()
             If drvFast(pDrive).DBR(pPartFast - 1).partitionType = DBR_FILE_SYSTEM_FLAGS.PARTITION_NTFS Then
                 ReDim sectorsBuffer(drvFast(pDrive).DBR(pPartFast - 1).sectorsPerFileRecord * drvFast(pDrive).bytesPerSector - 1)
-                Dim flagvalue As FILE_DIR_FLAG_NTFS, mftFileRecordAddress As Long, iVolume As Integer, _
+                Dim flagvalue As FILE_DIR_FLAG_NTFS, mftFileRecordAddress As Long, lenAttribute As Integer, _
                     mftExtMFTStartSector As Long
                 Dim i As Integer : For i = 1 To pPartFast - 1
                     ' Adds the start plus length of every earlier partition to the base sector.
@@ -446,7 +444,7 @@ Module modMFT
                 Next
                 '$MFT bytePosition = startLcnMFT * sectorsPerCluster + partitionStartSector + $MFT record number * sectorsPerFileRecord
                 mftFileRecordAddress = mftExtMFTStartSector + _
-                        (drvFast(pDrive).DBR(pPartFast - 1).startLcnMFT * CLng(drvFast(pDrive).DBR(pPartFast - 1).sectorsPerCluster) + _
+                        (drvFast(pDrive).DBR(pPartFast - 1).startLcnMFT * drvFast(pDrive).DBR(pPartFast - 1).sectorsPerCluster + _
                         drvFast(pDrive).MBR(pPartFast - 1).logicalStartSectors) + VOLUME_RECORD_NUM * drvFast(pDrive).DBR(pPartFast - 1).sectorsPerFileRecord
                 If FxSetFilePointer(hDisk, mftFileRecordAddress * drvFast(pDrive).bytesPerSector, 0) = False Then
                     ErrInfo += "modMFT<ReadVolume>: Some errors have been occured while setting file pointer" & vbCrLf
@@ -495,16 +493,16 @@ Module modMFT
                 End If
                 ' Each attribute's length is the 16-bit value at header +4. Adding it gives the
                 ' next attribute, e.g. 56 + 96 = 152.
-                iVolume = sectorsBuffer(lengthByte + 4) + CInt(256 * sectorsBuffer(lengthByte + 4 + 1))
-                offsetHead0X10 = lengthByte + iVolume
+                lenAttribute = sectorsBuffer(lengthByte + 4) + 256 * sectorsBuffer(lengthByte + 4 + 1)
+                offsetHead0X10 = lengthByte + lenAttribute
                 'Check type 0X30
                 If (sectorsBuffer(offsetHead0X10) <> &H30) Or (sectorsBuffer(offsetHead0X10 + 1) <> 0) Or (sectorsBuffer(offsetHead0X10 + 2) <> 0) Or (sectorsBuffer(offsetHead0X10 + 3) <> 0) Then
                     ErrInfo = ErrInfo & "modMFT<ReadVolume>: Some errors have been occured while reading 0X30 type" & vbCrLf
                     SaveToLogWithData(sectorsBuffer, pDrive)
                     Return infoScan
                 End If
-                iVolume = sectorsBuffer(offsetHead0X10 + 4) + CInt(256 * sectorsBuffer(offsetHead0X10 + 4 + 1))
-                offsetHead0X30 = offsetHead0X10 + iVolume
+                lenAttribute = sectorsBuffer(offsetHead0X10 + 4) + 256 * sectorsBuffer(offsetHead0X10 + 4 + 1)
+                offsetHead0X30 = offsetHead0X10 + lenAttribute
                 'Check type 0X40
                 If (sectorsBuffer(offsetHead0X30) <> &H40) Or (sectorsBuffer(offsetHead0X30 + 1) <> 0) Or (sectorsBuffer(offsetHead0X30 + 2) <> 0) Or (sectorsBuffer(offsetHead0X30 + 3) <> 0) Then
                     'this node is null, passing through
@@ -512,16 +510,16 @@ Module modMFT
                 Else
                     ' Types 0x40 and 0x50 are optional. When one is absent, the offset stays where
                     ' it was.
-                    iVolume = sectorsBuffer(offsetHead0X30 + 4) + CInt(256 * sectorsBuffer(offsetHead0X30 + 4 + 1))
-                    offsetHead0X40 = offsetHead0X30 + iVolume
+                    lenAttribute = sectorsBuffer(offsetHead0X30 + 4) + 256 * sectorsBuffer(offsetHead0X30 + 4 + 1)
+                    offsetHead0X40 = offsetHead0X30 + lenAttribute
                 End If
                 'Check type 0X50
                 If (sectorsBuffer(offsetHead0X40) <> &H50) Or (sectorsBuffer(offsetHead0X40 + 1) <> 0) Or (sectorsBuffer(offsetHead0X40 + 2) <> 0) Or (sectorsBuffer(offsetHead0X40 + 3) <> 0) Then
                     'this node is null, passing through
                     offsetHead0X50 = offsetHead0X40
                 Else
-                    iVolume = sectorsBuffer(offsetHead0X40 + 4) + CInt(256 * sectorsBuffer(offsetHead0X40 + 4 + 1))
-                    offsetHead0X50 = offsetHead0X40 + iVolume
+                    lenAttribute = sectorsBuffer(offsetHead0X40 + 4) + 256 * sectorsBuffer(offsetHead0X40 + 4 + 1)
+                    offsetHead0X50 = offsetHead0X40 + lenAttribute
                 End If
                 'Check type 0X60
                 If (sectorsBuffer(offsetHead0X50) <> &H60) Or (sectorsBuffer(offsetHead0X50 + 1) <> 0) Or (sectorsBuffer(offsetHead0X50 + 2) <> 0) Or (sectorsBuffer(offsetHead0X50 + 3) <> 0) Then

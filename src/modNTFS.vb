@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 Partial Module modNTFS
     'Return value of Length MFT information item
     Public Function GetFileRecordSectorsNTFS(ByVal fileRecordNum As Long, ByVal pointerMFT As Integer, ByVal pPartition As Integer) As Long
@@ -93,7 +91,7 @@ Partial Module modNTFS
         Try
             'Parse modified values
             Dim modifiedNumber As Integer = dataBytes(pointerInBlock + CInt(FILE_REC_NTFS.OFFSET_FILERECORD_GET_MODIFIED_VALUE_NUMBER))
-            If modifiedNumber <> (drvFul.bytesPerSector * drvFul.DBR(pPartition - 1).sectorsPerFileRecord \ MFTSectorsPerFileRecord + 1S) Then
+            If modifiedNumber <> (drvFul.bytesPerSector * drvFul.DBR(pPartition - 1).sectorsPerFileRecord \ ModifiedValueStride + 1S) Then
                 Exit Function
             End If
 
@@ -103,17 +101,17 @@ Partial Module modNTFS
             For i = 0 To modifiedNumber * 2S - 1
                 extractModifiedValue(i) = dataBytes(pointerInBlock + dataBytes(pointerInBlock + CInt(FILE_REC_NTFS.OFFSET_FILERECORD_GET_MODIFIED_VALUE)) + i)
             Next
-            For i = 1 To drvFul.bytesPerSector * drvFul.DBR(pPartition - 1).sectorsPerFileRecord \ MFTSectorsPerFileRecord
-                If extractModifiedValue(0S) <> dataBytes(pointerInBlock + MFTSectorsPerFileRecord * i - 2S) Or _
-                extractModifiedValue(1S) <> dataBytes(pointerInBlock + MFTSectorsPerFileRecord * i - 1S) Then
+            For i = 1 To drvFul.bytesPerSector * drvFul.DBR(pPartition - 1).sectorsPerFileRecord \ ModifiedValueStride
+                If extractModifiedValue(0S) <> dataBytes(pointerInBlock + ModifiedValueStride * i - 2S) Or _
+                extractModifiedValue(1S) <> dataBytes(pointerInBlock + ModifiedValueStride * i - 1S) Then
                     Exit Function
                 End If
             Next
 
             'Modify current modified values for each fixed file record
-            For i = 1 To drvFul.bytesPerSector * drvFul.DBR(pPartition - 1).sectorsPerFileRecord \ MFTSectorsPerFileRecord
-                dataBytes(pointerInBlock + MFTSectorsPerFileRecord * i - 2S) = extractModifiedValue(2S * i)
-                dataBytes(pointerInBlock + MFTSectorsPerFileRecord * i - 1S) = extractModifiedValue(2S * i + 1S)
+            For i = 1 To drvFul.bytesPerSector * drvFul.DBR(pPartition - 1).sectorsPerFileRecord \ ModifiedValueStride
+                dataBytes(pointerInBlock + ModifiedValueStride * i - 2S) = extractModifiedValue(2S * i)
+                dataBytes(pointerInBlock + ModifiedValueStride * i - 1S) = extractModifiedValue(2S * i + 1S)
             Next
             CheckModifiedValueNTFS = 0
         Catch ex As Exception
@@ -352,7 +350,7 @@ Partial Module modNTFS
             Dim pointer0X30 As Integer
             Dim pointer0X30Body As Integer
             Dim contentLengthOfheaderInfo As Integer
-            Dim lenFileName As Integer
+            Dim lengthOf0X30 As Integer
             While dataBytes(header0X30) = &H30S And _
             dataBytes(header0X30 + 1S) = 0 And _
             dataBytes(header0X30 + 2S) = 0 And _
@@ -448,12 +446,12 @@ Partial Module modNTFS
                     End If
                 End If
                 'Skips to the next attribute
-                lenFileName = dataBytes(header0X30 + CInt(FILE_REC_NTFS.OFFSET_0X30_GET_0X30_LENGTH)) + _
+                lengthOf0X30 = dataBytes(header0X30 + CInt(FILE_REC_NTFS.OFFSET_0X30_GET_0X30_LENGTH)) + _
                 dataBytes(header0X30 + CInt(FILE_REC_NTFS.OFFSET_0X30_GET_0X30_LENGTH) + 1S) * 256
-                If lenFileName = 0S Then
+                If lengthOf0X30 = 0S Then
                     Exit Function
                 End If
-                header0X30 = header0X30 + lenFileName
+                header0X30 = header0X30 + lengthOf0X30
             End While
             'Skips to the next attribute
             pointer0X30 = header0X30
@@ -557,8 +555,8 @@ Partial Module modNTFS
                     If pointerDeleteSI <> functionReturnValueOnError Then
                         Dim sourcePath As String = ""
                         Dim k As Integer
-                        While dataBytes(header0X80 + MFTRecordNum + MFTRecordNum + 2S * k) <> 0S
-                            Dim hByte As Integer = header0X80 + MFTRecordNum + MFTRecordNum + 2S * k
+                        While dataBytes(header0X80 + ResidentHeaderLength + CInt(SI_INFO.OFFSET_HEADER_FILE_NAME) + 2S * k) <> 0S
+                            Dim hByte As Integer = header0X80 + ResidentHeaderLength + CInt(SI_INFO.OFFSET_HEADER_FILE_NAME) + 2S * k
                             Dim lByte As Integer = hByte + 1S
                             sourcePath = sourcePath + ChrW(dataBytes(hByte) + dataBytes(lByte) * 256)
                             k = k + 1S
@@ -1323,14 +1321,14 @@ Partial Module modNTFS
             For i As Integer = 0 To dataRunFile.nDataRun - 1
                 Application.DoEvents()
                 'Length allocated exceeds 2MB
-                Dim length10MBytesWriteLoop As Integer = (dataRunFile.dataRunLen(i) - 1) \ CopyChunkClusters
-                Dim IntegerModLen10MBytes As Integer = dataRunFile.dataRunLen(i) - length10MBytesWriteLoop * CopyChunkClusters
+                Dim length2MBytesWriteLoop As Integer = (dataRunFile.dataRunLen(i) - 1) \ CopyChunkClusters
+                Dim IntegerModLen2MBytes As Integer = dataRunFile.dataRunLen(i) - length2MBytesWriteLoop * CopyChunkClusters
                 If i <> dataRunFile.nDataRun - 1 Then
                     'Length to write bytes less than 2MB in iterate loop.
                     Dim j1 As Integer = 0
-                    If length10MBytesWriteLoop > 0 Then
+                    If length2MBytesWriteLoop > 0 Then
                         ReDim extractByte(2 * 1024 * 1024 - 1)
-                        For j1 = 0 To length10MBytesWriteLoop - 1
+                        For j1 = 0 To length2MBytesWriteLoop - 1
                             If dataRunFile.Invalid(i) = False Then
                                 'Read Sector Data of ending iterate item
                                 Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
@@ -1372,8 +1370,8 @@ Partial Module modNTFS
                             End If
                         Next
                     End If
-                    If IntegerModLen10MBytes > 0 Then
-                        ReDim extractByte(IntegerModLen10MBytes * CInt(lenBlock) - 1)
+                    If IntegerModLen2MBytes > 0 Then
+                        ReDim extractByte(IntegerModLen2MBytes * lenBlock - 1)
                         If dataRunFile.Invalid(i) = False Then
                             'Read Sector Data of ending iterate item
                             Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
@@ -1387,7 +1385,7 @@ Partial Module modNTFS
                             End If
                             If ReadFile(hDisk, _
                                         extractByte, _
-                                        IntegerModLen10MBytes * CInt(lenBlock), _
+                                        IntegerModLen2MBytes * lenBlock, _
                                         0, _
                                         0) = 0 Then
                                 ErrInfo = ErrInfo & "modNTFS<CopyLargeFileRecordNTFS>: Some errors have been occured while reading sector data" & vbCrLf
@@ -1397,17 +1395,17 @@ Partial Module modNTFS
                         While ReadOutputFile.CanWrite = False
                             Application.DoEvents()
                         End While
-                        ReadOutputFile.Write(extractByte, 0, IntegerModLen10MBytes * CInt(lenBlock))
+                        ReadOutputFile.Write(extractByte, 0, IntegerModLen2MBytes * lenBlock)
                         If bPathType = True Then
-                            myPathType.accCopyFileSize = myPathType.accCopyFileSize + CLng(IntegerModLen10MBytes * lenBlock)
+                            myPathType.accCopyFileSize = myPathType.accCopyFileSize + IntegerModLen2MBytes * lenBlock
                             myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
-                            writedSizes = writedSizes + CLng(IntegerModLen10MBytes * CInt(lenBlock))
+                            writedSizes = writedSizes + IntegerModLen2MBytes * lenBlock
                             Application.DoEvents()
                             frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myPathType.pProg / myPathType.tProg * 100, "0.00") & "%", True)
                         Else
-                            myFileType.accCopyFileSize = myFileType.accCopyFileSize + CLng(IntegerModLen10MBytes * lenBlock)
+                            myFileType.accCopyFileSize = myFileType.accCopyFileSize + IntegerModLen2MBytes * lenBlock
                             myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1
-                            writedSizes = writedSizes + CLng(IntegerModLen10MBytes * CInt(lenBlock))
+                            writedSizes = writedSizes + IntegerModLen2MBytes * lenBlock
                             Application.DoEvents()
                             frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myFileType.pProg / myFileType.tProg * 100, "0.00") & "%", False)
                         End If
@@ -1416,10 +1414,10 @@ Partial Module modNTFS
                 Else
                     'Length to write bytes less than 2MB in iterate loop.
                     Dim j1 As Integer = 0
-                    If IntegerModLen10MBytes > 0 Then
-                        If length10MBytesWriteLoop > 0 Then
+                    If IntegerModLen2MBytes > 0 Then
+                        If length2MBytesWriteLoop > 0 Then
                             ReDim extractByte(2 * 1024 * 1024 - 1)
-                            For j1 = 0 To length10MBytesWriteLoop - 1
+                            For j1 = 0 To length2MBytesWriteLoop - 1
                                 If dataRunFile.Invalid(i) = False Then
                                     'Read Sector Data of ending iterate item
                                     Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
@@ -1461,7 +1459,7 @@ Partial Module modNTFS
                                 End If
                             Next
                         End If
-                        ReDim extractByte(IntegerModLen10MBytes * CInt(lenBlock) - 1)
+                        ReDim extractByte(IntegerModLen2MBytes * lenBlock - 1)
                         If dataRunFile.Invalid(i) = False Then
                             'Read Sector Data of ending iterate item
                             Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
@@ -1475,7 +1473,7 @@ Partial Module modNTFS
                             End If
                             If ReadFile(hDisk, _
                                         extractByte, _
-                                        IntegerModLen10MBytes * CInt(lenBlock), _
+                                        IntegerModLen2MBytes * lenBlock, _
                                         0, _
                                         0) = 0 Then
                                 ErrInfo = ErrInfo & "modNTFS<CopyLargeFileRecordNTFS>: Some errors have been occured while reading sector data" & vbCrLf
@@ -1499,8 +1497,8 @@ Partial Module modNTFS
                         End If
                     Else
                         ReDim extractByte(2 * 1024 * 1024 - 1)
-                        For j1 = 0 To length10MBytesWriteLoop - 1
-                            If j1 <> length10MBytesWriteLoop - 1 Then
+                        For j1 = 0 To length2MBytesWriteLoop - 1
+                            If j1 <> length2MBytesWriteLoop - 1 Then
                                 If dataRunFile.Invalid(i) = False Then
                                     'Read Sector Data of ending iterate item
                                     Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
@@ -1640,13 +1638,13 @@ errHandler:
                     ReDim extractByte(2 * 1024 * 1024 - 1)
                 End If
                 'Length allocated exceeds 2MB
-                Dim length10MBytesWriteLoop As Integer = (dataRunFile.dataRunLen(i) - 1S) \ CopyChunkClusters
-                Dim IntegerModLen10MBytes As Integer = dataRunFile.dataRunLen(i) - length10MBytesWriteLoop * CopyChunkClusters
+                Dim length2MBytesWriteLoop As Integer = (dataRunFile.dataRunLen(i) - 1S) \ CopyChunkClusters
+                Dim IntegerModLen2MBytes As Integer = dataRunFile.dataRunLen(i) - length2MBytesWriteLoop * CopyChunkClusters
                 If i <> dataRunFile.nDataRun - 1S Then
                     'Length to write bytes less than 2MB in iterate loop.
                     Dim j1 As Integer = 0S
-                    If length10MBytesWriteLoop > 0S Then
-                        For j1 = 0S To length10MBytesWriteLoop - 1S
+                    If length2MBytesWriteLoop > 0S Then
+                        For j1 = 0S To length2MBytesWriteLoop - 1S
                             'Give progress status
                             Application.DoEvents()
                             pgValue = pgValue + CInt(40L * 1024 * 1024 * 1000 \ cNd.fileSize)
@@ -1675,7 +1673,7 @@ errHandler:
                             allocateBytesBeforeRead = allocateBytesBeforeRead + 2 * 1024 * 1024
                         Next
                     End If
-                    If IntegerModLen10MBytes > 0S Then
+                    If IntegerModLen2MBytes > 0S Then
                         If dataRunFile.Invalid(i) = False Then
                             'Read Sector Data of ending iterate item
                             Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
@@ -1697,16 +1695,16 @@ errHandler:
                             End If
                         End If
                         'Replace data bytes to the output data of this function (ExtractLargeFileRecordNTFS) 
-                        Array.Copy(extractByte, 0, ExtractLargeFileRecordNTFS, allocateBytesBeforeRead, IntegerModLen10MBytes * CInt(lenBlock))
-                        allocateBytesBeforeRead = allocateBytesBeforeRead + IntegerModLen10MBytes * CInt(lenBlock)
+                        Array.Copy(extractByte, 0, ExtractLargeFileRecordNTFS, allocateBytesBeforeRead, IntegerModLen2MBytes * lenBlock)
+                        allocateBytesBeforeRead = allocateBytesBeforeRead + IntegerModLen2MBytes * lenBlock
                     End If
                     'Ending iterate item
                 Else
                     'Length to write bytes less than 2MB in iterate loop.
                     Dim j1 As Integer = 0S
-                    If IntegerModLen10MBytes > 0S Then
-                        If length10MBytesWriteLoop > 0S Then
-                            For j1 = 0S To length10MBytesWriteLoop - 1S
+                    If IntegerModLen2MBytes > 0S Then
+                        If length2MBytesWriteLoop > 0S Then
+                            For j1 = 0S To length2MBytesWriteLoop - 1S
                                 'Give progress status
                                 Application.DoEvents()
                                 pgValue = pgValue + CInt(40L * 1024 * 1024 * 1000 \ cNd.fileSize)
@@ -1759,8 +1757,8 @@ errHandler:
                         Array.Copy(extractByte, 0, ExtractLargeFileRecordNTFS, allocateBytesBeforeRead, CInt(cNd.fileSize - allocateBytesBeforeRead))
                         allocateBytesBeforeRead = CInt(cNd.fileSize - allocateBytesBeforeRead)
                     Else
-                        For j1 = 0S To length10MBytesWriteLoop - 1S
-                            If j1 <> length10MBytesWriteLoop - 1S Then
+                        For j1 = 0S To length2MBytesWriteLoop - 1S
+                            If j1 <> length2MBytesWriteLoop - 1S Then
                                 If dataRunFile.Invalid(i) = False Then
                                     'Read Sector Data of ending iterate item
                                     Dim sectorToRead As Long = drvFul.DBR(cNd.pPart - 1).absoluteSectorsNum + _
@@ -2557,7 +2555,7 @@ errHandler:
 
         Dim bFileExist As Boolean
         Dim position, hPosition, lPosition As Integer
-        Dim i, j, lenItem, tempBuff, nDR, nLen As Integer
+        Dim i, j, lenItem, nDR, nLen As Integer
         Dim trDRecNum() As Long = New Long() {}
         Dim nDRecNum As Integer
         Dim sIndex As Boolean
@@ -2569,8 +2567,7 @@ errHandler:
                     lenItem = sectorData(position + CInt(INDEX_NTFS.OFFSET_INDEX_SERIAL_HEADER_GET_SIZE_OF_INDEX_ALLOC_SERIAL)) + _
                     sectorData(position + CInt(INDEX_NTFS.OFFSET_INDEX_SERIAL_HEADER_GET_SIZE_OF_INDEX_ALLOC_SERIAL) + 1S) * 256
                     If lenItem > CInt(INDEX_NTFS.OFFSET_INDEX_SERIAL_HEADER_GET_FILE_NAME_SPACE) Then
-                        tempBuff = sectorData(position + CInt(INDEX_NTFS.OFFSET_INDEX_SERIAL_HEADER_GET_FILE_NAME_SPACE))
-                        If tempBuff = CInt(SPACE_FILE_NAME_NTFS.DOS) Then
+                        If sectorData(position + CInt(INDEX_NTFS.OFFSET_INDEX_SERIAL_HEADER_GET_FILE_NAME_SPACE)) = CInt(SPACE_FILE_NAME_NTFS.DOS) Then
                             sIndex = True
                         End If
                         If sIndex = True Then
@@ -2665,9 +2662,10 @@ errHandler:
     Public tenMillionBytesToRecord As Integer
     'Define the MFT number
     Public Const MFTMirrRecordNum As Integer = 4
-    Public Const MFTRecordNum As Integer = 24
-    'Size of sectors per file record
-    Public Const MFTSectorsPerFileRecord As Integer = 512
+    'Length of a resident attribute's header: its content starts there
+    Public Const ResidentHeaderLength As Integer = 24
+    'Each stride of this many bytes in a file record ends with a modified value (update sequence)
+    Public Const ModifiedValueStride As Integer = 512
     'Temporary records kept before they are handed on to the records sorted by parent record number
     Public Const TmpRecordNumNTFS As Integer = 1000
 

@@ -182,52 +182,52 @@ Module modWMI
                 Next
             Next
 
-            ' temp1(0) starts as the first volume. With no volumes at all, index 0 does not exist
+            ' curRun(0) starts as the first volume. With no volumes at all, index 0 does not exist
             ' and control goes to the Catch block.
-            Dim temp1 As New LogicalDisk : temp1.pointLogicalDisk = 1 : ReDim temp1.diskName(0), temp1.FileSystem(0), temp1.diskVolumeLabel(0), temp1.Capacity(0), temp1.PhysicalHandler(0), temp1.Index(0), temp1.volumeSerialNumber(0)
-            temp1.diskName(0) = myLogicalDisk.diskName(0) : temp1.FileSystem(0) = myLogicalDisk.FileSystem(0) : temp1.diskVolumeLabel(0) = myLogicalDisk.diskVolumeLabel(0)
-            temp1.Capacity(0) = myLogicalDisk.Capacity(0) : temp1.PhysicalHandler(0) = myLogicalDisk.PhysicalHandler(0) : temp1.Index(0) = myLogicalDisk.Index(0) : temp1.volumeSerialNumber(0) = myLogicalDisk.volumeSerialNumber(0)
+            Dim curRun As New LogicalDisk : curRun.pointLogicalDisk = 1 : ReDim curRun.diskName(0), curRun.FileSystem(0), curRun.diskVolumeLabel(0), curRun.Capacity(0), curRun.PhysicalHandler(0), curRun.Index(0), curRun.volumeSerialNumber(0)
+            curRun.diskName(0) = myLogicalDisk.diskName(0) : curRun.FileSystem(0) = myLogicalDisk.FileSystem(0) : curRun.diskVolumeLabel(0) = myLogicalDisk.diskVolumeLabel(0)
+            curRun.Capacity(0) = myLogicalDisk.Capacity(0) : curRun.PhysicalHandler(0) = myLogicalDisk.PhysicalHandler(0) : curRun.Index(0) = myLogicalDisk.Index(0) : curRun.volumeSerialNumber(0) = myLogicalDisk.volumeSerialNumber(0)
 
             ' Volumes are taken as runs of consecutive entries with the same DiskIndex. j marks
-            ' where the current run starts and temp1(0) holds its first volume. A run is handed to
+            ' where the current run starts and curRun(0) holds its first volume. A run is handed to
             ' its disk when the DiskIndex changes. Example: DiskIndex 0,0,1,1,1 gives runs [0,2)
             ' and [2,5). PutRunOnDisk keeps all the volumes of a disk whose volumes come in several
             ' runs.
             j = 0 : For i = 1 To myLogicalDisk.pointLogicalDisk - 1
-                If Not myLogicalDisk.PhysicalHandler(i) = temp1.PhysicalHandler(0) Then
-                    Dim j2 As Integer
+                If Not myLogicalDisk.PhysicalHandler(i) = curRun.PhysicalHandler(0) Then
+                    Dim diskSlot As Integer
                     ' This finds the disk slot whose path carries the run's disk number. If no
-                    ' slot matches (disk -1, volumes with no partition), j2 ends at nMyDisk and the
+                    ' slot matches (disk -1, volumes with no partition), diskSlot ends at nMyDisk and the
                     ' run is given to no disk.
-                    For j2 = 0 To myComputer.nMyDisk - 1
-                        If myComputer.myPhysicalHandler(j2) = ("\\.\PhysicalDrive" & temp1.PhysicalHandler(0)) Then Exit For
+                    For diskSlot = 0 To myComputer.nMyDisk - 1
+                        If myComputer.myPhysicalHandler(diskSlot) = ("\\.\PhysicalDrive" & curRun.PhysicalHandler(0)) Then Exit For
                     Next
                     ' A run whose first volume sits on partition 0 is copied as it is; the copy
                     ' puts each volume at its rank by partition index.
-                    If temp1.Index(0) = 0 Then
+                    If curRun.Index(0) = 0 Then
                         ' i - j is the run length. A run starting at 2 that ends before index 5
                         ' holds 3 volumes.
-                        PutRunOnDisk(j2, j, i) : j = i
-                        ' temp1(0) is seeded with the first volume of the next run.
-                        temp1.diskName(0) = myLogicalDisk.diskName(j) : temp1.FileSystem(0) = myLogicalDisk.FileSystem(j) : temp1.diskVolumeLabel(0) = myLogicalDisk.diskVolumeLabel(j)
-                        temp1.Capacity(0) = myLogicalDisk.Capacity(j) : temp1.PhysicalHandler(0) = myLogicalDisk.PhysicalHandler(j) : temp1.Index(0) = myLogicalDisk.Index(j) : temp1.volumeSerialNumber(0) = myLogicalDisk.volumeSerialNumber(j)
+                        PutRunOnDisk(diskSlot, j, i) : j = i
+                        ' curRun(0) is seeded with the first volume of the next run.
+                        curRun.diskName(0) = myLogicalDisk.diskName(j) : curRun.FileSystem(0) = myLogicalDisk.FileSystem(j) : curRun.diskVolumeLabel(0) = myLogicalDisk.diskVolumeLabel(j)
+                        curRun.Capacity(0) = myLogicalDisk.Capacity(j) : curRun.PhysicalHandler(0) = myLogicalDisk.PhysicalHandler(j) : curRun.Index(0) = myLogicalDisk.Index(j) : curRun.volumeSerialNumber(0) = myLogicalDisk.volumeSerialNumber(j)
                     Else
-                        ' The run is reversed first. temp1 receives it backwards, and it is then
+                        ' The run is reversed first. curRun receives it backwards, and it is then
                         ' copied back over positions j to i-1. Partition indexes 2,1,0 become
                         ' 0,1,2; the copy to the disk then puts each volume at its rank by
                         ' partition index, whatever order the run had.
-                        temp1.pointLogicalDisk = i - j : ReDim temp1.diskName(temp1.pointLogicalDisk - 1), temp1.FileSystem(temp1.pointLogicalDisk - 1), temp1.diskVolumeLabel(temp1.pointLogicalDisk - 1), temp1.Capacity(temp1.pointLogicalDisk - 1), temp1.PhysicalHandler(temp1.pointLogicalDisk - 1), temp1.Index(temp1.pointLogicalDisk - 1), temp1.volumeSerialNumber(temp1.pointLogicalDisk - 1)
+                        curRun.pointLogicalDisk = i - j : ReDim curRun.diskName(curRun.pointLogicalDisk - 1), curRun.FileSystem(curRun.pointLogicalDisk - 1), curRun.diskVolumeLabel(curRun.pointLogicalDisk - 1), curRun.Capacity(curRun.pointLogicalDisk - 1), curRun.PhysicalHandler(curRun.pointLogicalDisk - 1), curRun.Index(curRun.pointLogicalDisk - 1), curRun.volumeSerialNumber(curRun.pointLogicalDisk - 1)
                         For k = j To i - 1
-                            temp1.diskName(i - 1 - k) = myLogicalDisk.diskName(k) : temp1.FileSystem(i - 1 - k) = myLogicalDisk.FileSystem(k) : temp1.diskVolumeLabel(i - 1 - k) = myLogicalDisk.diskVolumeLabel(k)
-                            temp1.Capacity(i - 1 - k) = myLogicalDisk.Capacity(k) : temp1.PhysicalHandler(i - 1 - k) = myLogicalDisk.PhysicalHandler(k) : temp1.Index(i - 1 - k) = myLogicalDisk.Index(k) : temp1.volumeSerialNumber(i - 1 - k) = myLogicalDisk.volumeSerialNumber(k)
+                            curRun.diskName(i - 1 - k) = myLogicalDisk.diskName(k) : curRun.FileSystem(i - 1 - k) = myLogicalDisk.FileSystem(k) : curRun.diskVolumeLabel(i - 1 - k) = myLogicalDisk.diskVolumeLabel(k)
+                            curRun.Capacity(i - 1 - k) = myLogicalDisk.Capacity(k) : curRun.PhysicalHandler(i - 1 - k) = myLogicalDisk.PhysicalHandler(k) : curRun.Index(i - 1 - k) = myLogicalDisk.Index(k) : curRun.volumeSerialNumber(i - 1 - k) = myLogicalDisk.volumeSerialNumber(k)
                         Next
                         For k = j To i - 1
-                            myLogicalDisk.diskName(k) = temp1.diskName(k - j) : myLogicalDisk.FileSystem(k) = temp1.FileSystem(k - j) : myLogicalDisk.diskVolumeLabel(k) = temp1.diskVolumeLabel(k - j)
-                            myLogicalDisk.Capacity(k) = temp1.Capacity(k - j) : myLogicalDisk.PhysicalHandler(k) = temp1.PhysicalHandler(k - j) : myLogicalDisk.Index(k) = temp1.Index(k - j) : myLogicalDisk.volumeSerialNumber(k) = temp1.volumeSerialNumber(k - j)
+                            myLogicalDisk.diskName(k) = curRun.diskName(k - j) : myLogicalDisk.FileSystem(k) = curRun.FileSystem(k - j) : myLogicalDisk.diskVolumeLabel(k) = curRun.diskVolumeLabel(k - j)
+                            myLogicalDisk.Capacity(k) = curRun.Capacity(k - j) : myLogicalDisk.PhysicalHandler(k) = curRun.PhysicalHandler(k - j) : myLogicalDisk.Index(k) = curRun.Index(k - j) : myLogicalDisk.volumeSerialNumber(k) = curRun.volumeSerialNumber(k - j)
                         Next
-                        PutRunOnDisk(j2, j, i) : j = i
-                        temp1.diskName(0) = myLogicalDisk.diskName(j) : temp1.FileSystem(0) = myLogicalDisk.FileSystem(j) : temp1.diskVolumeLabel(0) = myLogicalDisk.diskVolumeLabel(j)
-                        temp1.Capacity(0) = myLogicalDisk.Capacity(j) : temp1.PhysicalHandler(0) = myLogicalDisk.PhysicalHandler(j) : temp1.Index(0) = myLogicalDisk.Index(j) : temp1.volumeSerialNumber(0) = myLogicalDisk.volumeSerialNumber(j)
+                        PutRunOnDisk(diskSlot, j, i) : j = i
+                        curRun.diskName(0) = myLogicalDisk.diskName(j) : curRun.FileSystem(0) = myLogicalDisk.FileSystem(j) : curRun.diskVolumeLabel(0) = myLogicalDisk.diskVolumeLabel(j)
+                        curRun.Capacity(0) = myLogicalDisk.Capacity(j) : curRun.PhysicalHandler(0) = myLogicalDisk.PhysicalHandler(j) : curRun.Index(0) = myLogicalDisk.Index(j) : curRun.volumeSerialNumber(0) = myLogicalDisk.volumeSerialNumber(j)
                     End If
                 End If
             Next
@@ -235,31 +235,31 @@ Module modWMI
             ' The loop never flushes the last run itself. After the For loop ends, i equals
             ' pointLogicalDisk, so i - j below is the length of that last run. Example: 5 volumes
             ' whose last run starts at 3 give 2.
-            Dim i2 As Integer
-            For i2 = 0 To myComputer.nMyDisk - 1
-                If myComputer.myPhysicalHandler(i2) = ("\\.\PhysicalDrive" & temp1.PhysicalHandler(0)) Then Exit For
+            Dim lastDiskSlot As Integer
+            For lastDiskSlot = 0 To myComputer.nMyDisk - 1
+                If myComputer.myPhysicalHandler(lastDiskSlot) = ("\\.\PhysicalDrive" & curRun.PhysicalHandler(0)) Then Exit For
             Next
-            If temp1.Index(0) = 0 Then
-                PutRunOnDisk(i2, j, i)
+            If curRun.Index(0) = 0 Then
+                PutRunOnDisk(lastDiskSlot, j, i)
             Else
-                temp1.pointLogicalDisk = i - j : ReDim temp1.diskName(temp1.pointLogicalDisk - 1), temp1.FileSystem(temp1.pointLogicalDisk - 1), temp1.diskVolumeLabel(temp1.pointLogicalDisk - 1), temp1.Capacity(temp1.pointLogicalDisk - 1), temp1.PhysicalHandler(temp1.pointLogicalDisk - 1), temp1.Index(temp1.pointLogicalDisk - 1), temp1.volumeSerialNumber(temp1.pointLogicalDisk - 1)
+                curRun.pointLogicalDisk = i - j : ReDim curRun.diskName(curRun.pointLogicalDisk - 1), curRun.FileSystem(curRun.pointLogicalDisk - 1), curRun.diskVolumeLabel(curRun.pointLogicalDisk - 1), curRun.Capacity(curRun.pointLogicalDisk - 1), curRun.PhysicalHandler(curRun.pointLogicalDisk - 1), curRun.Index(curRun.pointLogicalDisk - 1), curRun.volumeSerialNumber(curRun.pointLogicalDisk - 1)
                 For k = j To i - 1
-                    temp1.diskName(i - 1 - k) = myLogicalDisk.diskName(k) : temp1.FileSystem(i - 1 - k) = myLogicalDisk.FileSystem(k) : temp1.diskVolumeLabel(i - 1 - k) = myLogicalDisk.diskVolumeLabel(k)
-                    temp1.Capacity(i - 1 - k) = myLogicalDisk.Capacity(k) : temp1.PhysicalHandler(i - 1 - k) = myLogicalDisk.PhysicalHandler(k) : temp1.Index(i - 1 - k) = myLogicalDisk.Index(k) : temp1.volumeSerialNumber(i - 1 - k) = myLogicalDisk.volumeSerialNumber(k)
+                    curRun.diskName(i - 1 - k) = myLogicalDisk.diskName(k) : curRun.FileSystem(i - 1 - k) = myLogicalDisk.FileSystem(k) : curRun.diskVolumeLabel(i - 1 - k) = myLogicalDisk.diskVolumeLabel(k)
+                    curRun.Capacity(i - 1 - k) = myLogicalDisk.Capacity(k) : curRun.PhysicalHandler(i - 1 - k) = myLogicalDisk.PhysicalHandler(k) : curRun.Index(i - 1 - k) = myLogicalDisk.Index(k) : curRun.volumeSerialNumber(i - 1 - k) = myLogicalDisk.volumeSerialNumber(k)
                 Next
                 For k = j To i - 1
-                    myLogicalDisk.diskName(k) = temp1.diskName(k - j) : myLogicalDisk.FileSystem(k) = temp1.FileSystem(k - j) : myLogicalDisk.diskVolumeLabel(k) = temp1.diskVolumeLabel(k - j)
-                    myLogicalDisk.Capacity(k) = temp1.Capacity(k - j) : myLogicalDisk.PhysicalHandler(k) = temp1.PhysicalHandler(k - j) : myLogicalDisk.Index(k) = temp1.Index(k - j) : myLogicalDisk.volumeSerialNumber(k) = temp1.volumeSerialNumber(k - j)
+                    myLogicalDisk.diskName(k) = curRun.diskName(k - j) : myLogicalDisk.FileSystem(k) = curRun.FileSystem(k - j) : myLogicalDisk.diskVolumeLabel(k) = curRun.diskVolumeLabel(k - j)
+                    myLogicalDisk.Capacity(k) = curRun.Capacity(k - j) : myLogicalDisk.PhysicalHandler(k) = curRun.PhysicalHandler(k - j) : myLogicalDisk.Index(k) = curRun.Index(k - j) : myLogicalDisk.volumeSerialNumber(k) = curRun.volumeSerialNumber(k - j)
                 Next
-                PutRunOnDisk(i2, j, i)
+                PutRunOnDisk(lastDiskSlot, j, i)
             End If
             ' Clearing myLogicalDisk resets pointLogicalDisk to 0, so the next call starts an
             ' empty flat list.
-            myLogicalDisk = Nothing : temp1 = Nothing
+            myLogicalDisk = Nothing : curRun = Nothing
 
-            ' temp2 only serves as a one-slot holder for the swap. Disks that received no volumes
+            ' swapDisk only serves as a one-slot holder for the swap. Disks that received no volumes
             ' keep pointLogicalDisk 0 and Nothing arrays.
-            Dim temp2 As New Computer : temp2.nMyDisk = 1 : ReDim temp2.bytesPerSector(temp2.nMyDisk - 1), temp2.myDisk(temp2.nMyDisk - 1), temp2.myModel(temp2.nMyDisk - 1), temp2.myPhysicalHandler(temp2.nMyDisk - 1), temp2.totalSectors(temp2.nMyDisk - 1)
+            Dim swapDisk As New Computer : swapDisk.nMyDisk = 1 : ReDim swapDisk.bytesPerSector(swapDisk.nMyDisk - 1), swapDisk.myDisk(swapDisk.nMyDisk - 1), swapDisk.myModel(swapDisk.nMyDisk - 1), swapDisk.myPhysicalHandler(swapDisk.nMyDisk - 1), swapDisk.totalSectors(swapDisk.nMyDisk - 1)
             ' This exchange sort moves all parallel disk arrays at once. Each array must be
             ' swapped together or the slots stop matching. Assigning a LogicalDisk copies the
             ' structure while its arrays remain shared references, which is enough for a swap.
@@ -269,9 +269,9 @@ Module modWMI
                     ' so PhysicalDrive10 sorts after PhysicalDrive2. The prefix must match the one
                     ' built when the disks were read.
                     If CInt(Replace(myComputer.myPhysicalHandler(i), "\\.\PhysicalDrive", "")) > CInt(Replace(myComputer.myPhysicalHandler(j), "\\.\PhysicalDrive", "")) Then
-                        temp2.bytesPerSector(temp2.nMyDisk - 1) = myComputer.bytesPerSector(j) : temp2.myDisk(temp2.nMyDisk - 1) = myComputer.myDisk(j) : temp2.myModel(temp2.nMyDisk - 1) = myComputer.myModel(j) : temp2.myPhysicalHandler(temp2.nMyDisk - 1) = myComputer.myPhysicalHandler(j) : temp2.totalSectors(temp2.nMyDisk - 1) = myComputer.totalSectors(j)
+                        swapDisk.bytesPerSector(swapDisk.nMyDisk - 1) = myComputer.bytesPerSector(j) : swapDisk.myDisk(swapDisk.nMyDisk - 1) = myComputer.myDisk(j) : swapDisk.myModel(swapDisk.nMyDisk - 1) = myComputer.myModel(j) : swapDisk.myPhysicalHandler(swapDisk.nMyDisk - 1) = myComputer.myPhysicalHandler(j) : swapDisk.totalSectors(swapDisk.nMyDisk - 1) = myComputer.totalSectors(j)
                         myComputer.bytesPerSector(j) = myComputer.bytesPerSector(i) : myComputer.myDisk(j) = myComputer.myDisk(i) : myComputer.myModel(j) = myComputer.myModel(i) : myComputer.myPhysicalHandler(j) = myComputer.myPhysicalHandler(i) : myComputer.totalSectors(j) = myComputer.totalSectors(i)
-                        myComputer.bytesPerSector(i) = temp2.bytesPerSector(temp2.nMyDisk - 1) : myComputer.myDisk(i) = temp2.myDisk(temp2.nMyDisk - 1) : myComputer.myModel(i) = temp2.myModel(temp2.nMyDisk - 1) : myComputer.myPhysicalHandler(i) = temp2.myPhysicalHandler(temp2.nMyDisk - 1) : myComputer.totalSectors(i) = temp2.totalSectors(temp2.nMyDisk - 1)
+                        myComputer.bytesPerSector(i) = swapDisk.bytesPerSector(swapDisk.nMyDisk - 1) : myComputer.myDisk(i) = swapDisk.myDisk(swapDisk.nMyDisk - 1) : myComputer.myModel(i) = swapDisk.myModel(swapDisk.nMyDisk - 1) : myComputer.myPhysicalHandler(i) = swapDisk.myPhysicalHandler(swapDisk.nMyDisk - 1) : myComputer.totalSectors(i) = swapDisk.totalSectors(swapDisk.nMyDisk - 1)
                     End If
                 Next
             Next

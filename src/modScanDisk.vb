@@ -13,29 +13,29 @@ Partial Module modScanDisk
         Dim j As Integer = 0
         Dim data() As Byte
         Dim bScanMFT As Boolean
-        Dim tenMByteRangeNum As Integer
-        Dim tenMBytesSectorsNum As Integer
-        Dim tm As Integer
-        Dim cupt1 As modFAT32.CluPageTypeFAT32
-        Dim cupt2 As modFAT32.CluPageTypeFAT32
+        Dim blocksNum As Integer
+        Dim tailSectorsNum As Integer
+        Dim overlapBytes As Integer
+        Dim blockPageType As modFAT32.CluPageTypeFAT32
+        Dim tailPageType As modFAT32.CluPageTypeFAT32
 
         Try
             ' The buffer holds 2 MiB plus 256 extra sectors, so a record or cluster that starts
             ' near the end of a block can be parsed without a second read. A cluster of up to 256
             ' sectors that starts at the last sector of the block still fits.
-            tm = drvFul.bytesPerSector * 256
-            ReDim data(2 * 1024 * 1024 + tm - 1)
-            ' With 512-byte sectors, tm is 131,072, the buffer is 2,228,224 bytes and
+            overlapBytes = drvFul.bytesPerSector * 256
+            ReDim data(2 * 1024 * 1024 + overlapBytes - 1)
+            ' With 512-byte sectors, overlapBytes is 131,072, the buffer is 2,228,224 bytes and
             ' TenMillionBytesToSectors is 4096.
             TenMillionBytesToSectors = 2 * 1024 * 1024 \ drvFul.bytesPerSector
 
             ' These are the whole blocks and the leftover sector count. Example: 10,000 sectors of
             ' 512 bytes give 2 blocks of 4096 sectors and 1,808 leftover sectors.
-            tenMByteRangeNum = diskSectorCapacity \ TenMillionBytesToSectors
-            tenMBytesSectorsNum = diskSectorCapacity - tenMByteRangeNum * TenMillionBytesToSectors
+            blocksNum = diskSectorCapacity \ TenMillionBytesToSectors
+            tailSectorsNum = diskSectorCapacity - blocksNum * TenMillionBytesToSectors
             bScanMFT = False
 
-            Do While i <= tenMByteRangeNum - 1
+            Do While i <= blocksNum - 1
                 'the reading data buffer maybe includes the ending of the previous buffer where just only
                 'a part of the file data record is recorded. Thus, we set the relative offset j, so
                 'we can recover the lost data cross two different buffers.
@@ -46,11 +46,11 @@ Partial Module modScanDisk
                 myPathType.pProg = lastSectors + i * TenMillionBytesToSectors + j              'put current scanning sectors
                 frmProgress.DisplayProgressBar(lanScanDisk(0) & " " & myPathType.pProg & " / " & totalSectors, Format(CDbl(myPathType.pProg) / totalSectors * 100, "0.00") & "%", True)
                 secNum = absoluteSectorsNum + i * TenMillionBytesToSectors
-                If FxSetFilePointer(hDisk, CLng(secNum * drvFul.bytesPerSector), 0) = False Then
+                If FxSetFilePointer(hDisk, secNum * drvFul.bytesPerSector, 0) = False Then
                     ErrInfo &= "modScanDisk<ScanFullDisk>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                     Exit Sub
                 End If
-                If ReadFile(hDisk, data, CInt(2 * 1024 * 1024 + tm), 0, 0) = 0 Then
+                If ReadFile(hDisk, data, 2 * 1024 * 1024 + overlapBytes, 0, 0) = 0 Then
                     ErrInfo &= "modScanDisk<ScanFullDisk>: " & "Some errors have been occured while reading sector data" & vbCrLf
                     Exit Sub
                 End If
@@ -59,17 +59,17 @@ Partial Module modScanDisk
                     ' boot signature, so boot sectors fall through to the DBR test. Only sectors
                     ' that are neither are tried as MFT records and then as FAT32 directory
                     ' clusters.
-                    If ScanDiskGetMBR(data, secNum + j, CInt(j * drvFul.bytesPerSector)) <> -1 Then
+                    If ScanDiskGetMBR(data, secNum + j, j * drvFul.bytesPerSector) <> -1 Then
                         j += 1
-                    ElseIf ScanDiskGetDBR(data, secNum + j, CInt(j * drvFul.bytesPerSector)) <> -1 Then
+                    ElseIf ScanDiskGetDBR(data, secNum + j, j * drvFul.bytesPerSector) <> -1 Then
                         j += 1
                     Else
                         ' A FAT32 directory cluster advances j by a whole cluster of the current
                         ' partition pPartFul. This needs a partition to be registered, since
                         ' DBR(pPartFul - 1) is indexed.
-                        If ScanFullDiskNTFS(data, bScanMFT, secNum + j, CInt(j * drvFul.bytesPerSector)) = MFT_TYPE.MFT_NONE Then
-                            cupt1 = CheckFolderFileRecordFAT32(data, secNum + j, CInt(j * drvFul.bytesPerSector))
-                            If cupt1 = CluPageTypeFAT32.InvalidLinkPage Then j += 1 Else ParseOneClusterFAT32(data, secNum + j, CInt(j * drvFul.bytesPerSector), cupt1, True) : j += drvFul.DBR(pPartFul - 1).sectorsPerCluster
+                        If ScanFullDiskNTFS(data, bScanMFT, secNum + j, j * drvFul.bytesPerSector) = MFT_TYPE.MFT_NONE Then
+                            blockPageType = CheckFolderFileRecordFAT32(data, secNum + j, j * drvFul.bytesPerSector)
+                            If blockPageType = CluPageTypeFAT32.InvalidLinkPage Then j += 1 Else ParseOneClusterFAT32(data, secNum + j, j * drvFul.bytesPerSector, blockPageType, True) : j += drvFul.DBR(pPartFul - 1).sectorsPerCluster
                         Else
                             ' An MFT record advances j by the record size once ExtractMFT has set
                             ' sectorsPerFileRecord. Until then the size is 0 and the scan moves
@@ -94,29 +94,29 @@ Partial Module modScanDisk
             myPathType.pProg = lastSectors + i * TenMillionBytesToSectors + j              'put current scanning sectors
             frmProgress.DisplayProgressBar(lanScanDisk(0) & " " & myPathType.pProg & " / " & totalSectors, Format(CDbl(myPathType.pProg) / totalSectors * 100, "0.00") & "%", True)
             secNum = absoluteSectorsNum + i * TenMillionBytesToSectors
-            If FxSetFilePointer(hDisk, CLng(secNum * drvFul.bytesPerSector), 0) = False Then
+            If FxSetFilePointer(hDisk, secNum * drvFul.bytesPerSector, 0) = False Then
                 ErrInfo &= "modScanDisk<ScanFullDisk>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                 Exit Sub
             End If
             ' The last read is sized to the leftover sectors exactly, so there is no overlap area
             ' behind it.
-            ReDim data(tenMBytesSectorsNum * drvFul.bytesPerSector - 1)
-            If ReadFile(hDisk, data, tenMBytesSectorsNum * drvFul.bytesPerSector, 0, 0) = 0 Then
+            ReDim data(tailSectorsNum * drvFul.bytesPerSector - 1)
+            If ReadFile(hDisk, data, tailSectorsNum * drvFul.bytesPerSector, 0, 0) = 0 Then
                 ErrInfo &= "modScanDisk<ScanFullDisk>: " & "Some errors have been occured while reading sector data" & vbCrLf
                 ' A failed tail read still jumps to the progress update, unlike the failures
                 ' above, which leave the bar where it was.
                 GoTo Err
             End If
 
-            Do While j <= tenMBytesSectorsNum - 1
-                If ScanDiskGetMBR(data, secNum + j, CInt(j * drvFul.bytesPerSector)) <> -1 Then
+            Do While j <= tailSectorsNum - 1
+                If ScanDiskGetMBR(data, secNum + j, j * drvFul.bytesPerSector) <> -1 Then
                     j += 1
-                ElseIf ScanDiskGetDBR(data, secNum + j, CInt(j * drvFul.bytesPerSector)) <> -1 Then
+                ElseIf ScanDiskGetDBR(data, secNum + j, j * drvFul.bytesPerSector) <> -1 Then
                     j += 1
                 Else
-                    If ScanFullDiskNTFS(data, bScanMFT, secNum + j, CInt(j * drvFul.bytesPerSector)) = MFT_TYPE.MFT_NONE Then
-                        cupt2 = CheckFolderFileRecordFAT32(data, secNum + j, CInt(j * drvFul.bytesPerSector))
-                        If cupt2 = CluPageTypeFAT32.InvalidLinkPage Then j += 1 Else ParseOneClusterFAT32(data, secNum + j, CInt(j * drvFul.bytesPerSector), cupt2, True) : j += drvFul.DBR(pPartFul - 1).sectorsPerCluster
+                    If ScanFullDiskNTFS(data, bScanMFT, secNum + j, j * drvFul.bytesPerSector) = MFT_TYPE.MFT_NONE Then
+                        tailPageType = CheckFolderFileRecordFAT32(data, secNum + j, j * drvFul.bytesPerSector)
+                        If tailPageType = CluPageTypeFAT32.InvalidLinkPage Then j += 1 Else ParseOneClusterFAT32(data, secNum + j, j * drvFul.bytesPerSector, tailPageType, True) : j += drvFul.DBR(pPartFul - 1).sectorsPerCluster
                     Else
                         If drvFul.DBR(pPartFul - 1).sectorsPerFileRecord <> 0 Then _
                             j += drvFul.DBR(pPartFul - 1).sectorsPerFileRecord Else j += 1

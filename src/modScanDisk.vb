@@ -552,7 +552,7 @@ Static_Section:
         Dim bufRecFileNTFS As BLK_FILE_REC_NTFS
         Dim pModify As Integer
         Dim Pointer_0x10, Pointer_0x20, Pointer_0x30, Pointer_0x40, Pointer_0x50, Pointer_0x80 As Integer
-        Dim bfound99 As Boolean
+        Dim bPartFound As Boolean
         Dim i As Integer
         Dim bufThisMFT As MFT_TYPE
 
@@ -614,14 +614,14 @@ Static_Section:
                             ' stays as it was.
                             If (drvFul.MFT(i).typeMFT(0) = MFT_TYPE.MFTMirr Or drvFul.MFT(i).typeMFT(0) = MFT_TYPE.MFT) And (drvFul.MFT(i).typeMFT(1) = MFT_TYPE.MFT Or drvFul.MFT(i).typeMFT(1) = MFT_TYPE.MFTMirr) Then
                                 pPartFul = i + 1
-                                bfound99 = True
+                                bPartFound = True
                                 Exit For
                             End If
                         End If
                     End If
                 Next
 
-                If bfound99 = False Then
+                If bPartFound = False Then
                     'Check just only $MFTMirr, since I can't get the proper partition index,
                     'so I find the highest partition index.
                     'These subroutine will not cause problem because the recovery routine will detect
@@ -631,7 +631,7 @@ Static_Section:
                         If drvFul.MBR(i).partitionType = MBR_FILE_SYSTEM_FLAGS.PARTITION_NTFS AndAlso drvFul.MFT(i).pMFT > 0 AndAlso _
                                 (drvFul.MFT(i).typeMFT(0) = MFT_TYPE.MFTMirr Or drvFul.MFT(i).typeMFT(0) = MFT_TYPE.MFT) Then
                             pPartFul = i + 1
-                            bfound99 = True
+                            bPartFound = True
                             Exit For
                         End If
                     Next
@@ -771,8 +771,8 @@ Static_Section:
         'MFTMirr - It is a NTFS $MFTMirr
 
         Dim b() As Byte
-        Dim bFound, bFound99 As Boolean
-        Dim rwtNTFS99_1, rwtNTFS99 As DATA_RUN_LARGE_INDEX_NTFS
+        Dim bFound, bPartFound As Boolean
+        Dim dataRunMFT, dataRunMFTMirr As DATA_RUN_LARGE_INDEX_NTFS
         Dim Pointer_0x10, Pointer_0x20, Pointer_0x30, Pointer_0x40, Pointer_0x50, Pointer_0x80 As Integer
         Dim i, j As Integer
         Dim relMFTSectorNum As Long
@@ -781,16 +781,16 @@ Static_Section:
         Dim sectorsPerRecord As Integer
         Dim ptrSectorBuffer As IntPtr
         Dim pinnedSectorBuffer As GCHandle
-        Dim bCheckRecord As Integer
+        Dim nCheckedSectors As Integer
         Dim VolumeName As String
 
         ExtractMFT = MFT_TYPE.MFT_NONE
 
         Try
-            rwtNTFS99 = New DATA_RUN_LARGE_INDEX_NTFS
-            rwtNTFS99_1 = New DATA_RUN_LARGE_INDEX_NTFS
+            dataRunMFTMirr = New DATA_RUN_LARGE_INDEX_NTFS
+            dataRunMFT = New DATA_RUN_LARGE_INDEX_NTFS
             bFound = False
-            bFound99 = False
+            bPartFound = False
 
             ReDim b(drvFul.bytesPerSector - 1)
             pinnedSectorBuffer = GCHandle.Alloc(b, GCHandleType.Pinned)
@@ -837,7 +837,7 @@ Static_Section:
             relMFTMirrSectorNum = CLng(b(Pointer_0x30 + 48)) + CLng(b(Pointer_0x30 + 48 + 1)) * 256 + CLng(b(Pointer_0x30 + 48 + 2)) * 65536 + CLng(b(Pointer_0x30 + 48 + 3)) * 16777216
 
             'Get Data Run to Calculate the $MFT size
-            If GetDataRunLargeIndexNTFS(-1, Pointer_0x80, b, rwtNTFS99_1) = -1 Then
+            If GetDataRunLargeIndexNTFS(-1, Pointer_0x80, b, dataRunMFT) = -1 Then
                 ErrInfo &= "modScanDisk<ExtractMFT>: " & "Some errors have been occured while processing GetDataRunLargeIndexNTFS" & vbCrLf
                 Return ExtractMFT
             End If
@@ -853,7 +853,7 @@ Static_Section:
             ' sectors without a record the search gives up.
             Do
                 nextSectorNum += 1
-                bCheckRecord += 1
+                nCheckedSectors += 1
                 If FxSetFilePointer(hDisk, nextSectorNum * drvFul.bytesPerSector, 0) = False Then
                     ErrInfo &= "modScanDisk<ExtractMFT>: " & "Some errors have been occured while setting file pointer" & vbCrLf
                     Return ExtractMFT
@@ -866,7 +866,7 @@ Static_Section:
                 'so, i may add a function for dealing with this unusual condition.
                 'Actually, $MFTMirr is at the record number 1 in logic.
                 If CheckFileRecordNTFS(b, BFRN.curFileRecordNumber, 0) = -1 Then
-                    If bCheckRecord > 512 Then
+                    If nCheckedSectors > 512 Then
                         Return ExtractMFT
                     End If
                 Else
@@ -905,7 +905,7 @@ Static_Section:
             Pointer_0x80 = Pointer_0x30 + b(Pointer_0x30 + 32)
             relMFTMirrSectorNum = CLng(b(Pointer_0x30 + 48)) + CLng(b(Pointer_0x30 + 48 + 1)) * 256 + CLng(b(Pointer_0x30 + 48 + 2)) * 65536 + CLng(b(Pointer_0x30 + 48 + 3)) * 16777216
             'Get Data Run to Calculate the $MFT size
-            If GetDataRunLargeIndexNTFS(-1, Pointer_0x80, b, rwtNTFS99) = -1 Then
+            If GetDataRunLargeIndexNTFS(-1, Pointer_0x80, b, dataRunMFTMirr) = -1 Then
                 ErrInfo &= "modScanDisk<ExtractMFT>: " & "Some errors have been occured while processing GetDataRunLargeIndexNTFS" & vbCrLf
                 Return ExtractMFT
             End If
@@ -946,14 +946,14 @@ Static_Section:
                     ' sectors. Example: start 2,048 and cluster 786,432 at 8 sectors per cluster
                     ' give 6,293,504. The mirror branch uses the data run read from record 1, and
                     ' the $MFT branch below uses the run from record 0.
-                    If (drvFul.MBR(j).partitionType = MBR_FILE_SYSTEM_FLAGS.PARTITION_NTFS) AndAlso ((fileSectorsNum = drvFul.DBR(j).absoluteSectorsNum + rwtNTFS99.dataRun(0) * drvFul.DBR(j).sectorsPerCluster) Or _
-                        (fileSectorsNum = drvFul.MBR(j).absoluteSectorsNum + drvFul.MBR(j).logicalStartSectors + rwtNTFS99.dataRun(0) * drvFul.DBR(j).sectorsPerCluster)) Then
-                        bFound99 = True
+                    If (drvFul.MBR(j).partitionType = MBR_FILE_SYSTEM_FLAGS.PARTITION_NTFS) AndAlso ((fileSectorsNum = drvFul.DBR(j).absoluteSectorsNum + dataRunMFTMirr.dataRun(0) * drvFul.DBR(j).sectorsPerCluster) Or _
+                        (fileSectorsNum = drvFul.MBR(j).absoluteSectorsNum + drvFul.MBR(j).logicalStartSectors + dataRunMFTMirr.dataRun(0) * drvFul.DBR(j).sectorsPerCluster)) Then
+                        bPartFound = True
                         Exit For
                     End If
                 Next
                 '2. $MFTMirr
-                If bFound99 = False Then
+                If bPartFound = False Then
                     'condition - check expanded MFT and in the same partition
                     For j = tPartFul - 1 To 0 Step -1
                         ' If a partition with the same marking already has a mirror run, this copy
@@ -969,19 +969,19 @@ Static_Section:
                     Next
                 End If
                 '3. Let it go
-                If bFound99 = False Then
+                If bPartFound = False Then
                     For j = tPartFul - 1 To 0 Step -1
                         ' As a last resort, this takes the newest NTFS partition whose table entry
                         ' is confirmed, or whose boot record is confirmed and has no MFT run yet.
                         ' And binds tighter than Or here.
                         If drvFul.MBR(j).partitionType = MBR_FILE_SYSTEM_FLAGS.PARTITION_NTFS AndAlso (drvFul.MBR(j).bIntegrity Or drvFul.DBR(j).bIntegrity And drvFul.MFT(j).pMFT = 0) Then
-                            bFound99 = True
+                            bPartFound = True
                             Exit For
                         End If
                     Next
                 End If
                 ' j still holds the matched index, because each search leaves by Exit For.
-                If bFound99 = True Then
+                If bPartFound = True Then
                     'steps for insert information
                     If drvFul.dskVolume(j) = lanWMI(0) And VolumeName.Length > 0 Then drvFul.dskVolume(j) = VolumeName
                     ' The record size learned above becomes the partition's sectorsPerFileRecord,
@@ -994,7 +994,7 @@ Static_Section:
                     ReDim Preserve drvFul.MFT(j).lenRecNumMFT(drvFul.MFT(j).pMFT - 1)
                     ReDim Preserve drvFul.MFT(j).typeMFT(drvFul.MFT(j).pMFT - 1)
                     ReDim Preserve drvFul.MFT(j).markingMFT(drvFul.MFT(j).pMFT - 1)
-                    drvFul.MFT(j).cluMFT(drvFul.MFT(j).pMFT - 1) = rwtNTFS99.dataRun(0) * drvFul.DBR(j).sectorsPerCluster
+                    drvFul.MFT(j).cluMFT(drvFul.MFT(j).pMFT - 1) = dataRunMFTMirr.dataRun(0) * drvFul.DBR(j).sectorsPerCluster
                     drvFul.MFT(j).sectorsMFT(drvFul.MFT(j).pMFT - 1) = fileSectorsNum
                     drvFul.MFT(j).startRecNumMFT(drvFul.MFT(j).pMFT - 1) = 0
                     drvFul.MFT(j).typeMFT(drvFul.MFT(j).pMFT - 1) = MFT_TYPE.MFTMirr
@@ -1008,14 +1008,14 @@ Static_Section:
             Else
                 '1. right MFT
                 For j = tPartFul - 1 To 0 Step -1
-                    If (drvFul.MBR(j).partitionType = MBR_FILE_SYSTEM_FLAGS.PARTITION_NTFS) AndAlso ((fileSectorsNum = drvFul.DBR(j).absoluteSectorsNum + rwtNTFS99_1.dataRun(0) * drvFul.DBR(j).sectorsPerCluster) Or _
-                        (fileSectorsNum = drvFul.MBR(j).absoluteSectorsNum + drvFul.MBR(j).logicalStartSectors + rwtNTFS99_1.dataRun(0) * drvFul.DBR(j).sectorsPerCluster)) Then
-                        bFound99 = True
+                    If (drvFul.MBR(j).partitionType = MBR_FILE_SYSTEM_FLAGS.PARTITION_NTFS) AndAlso ((fileSectorsNum = drvFul.DBR(j).absoluteSectorsNum + dataRunMFT.dataRun(0) * drvFul.DBR(j).sectorsPerCluster) Or _
+                        (fileSectorsNum = drvFul.MBR(j).absoluteSectorsNum + drvFul.MBR(j).logicalStartSectors + dataRunMFT.dataRun(0) * drvFul.DBR(j).sectorsPerCluster)) Then
+                        bPartFound = True
                         Exit For
                     End If
                 Next
                 '2. $MFTMirr
-                If bFound99 = False Then
+                If bPartFound = False Then
                     'condition - check expanded MFT and in the same partition
                     For j = tPartFul - 1 To 0 Step -1
                         If drvFul.MBR(j).partitionType = MBR_FILE_SYSTEM_FLAGS.PARTITION_NTFS AndAlso drvFul.MFT(j).pMFT > 0 AndAlso (drvFul.MFT(j).markingMFT(0) = relMFTSectorNum) Then
@@ -1029,15 +1029,15 @@ Static_Section:
                     Next
                 End If
                 '3. Let it go
-                If bFound99 = False Then
+                If bPartFound = False Then
                     For j = tPartFul - 1 To 0 Step -1
                         If drvFul.MBR(j).partitionType = MBR_FILE_SYSTEM_FLAGS.PARTITION_NTFS AndAlso (drvFul.MBR(j).bIntegrity Or drvFul.DBR(j).bIntegrity And drvFul.MFT(j).pMFT = 0) Then
-                            bFound99 = True
+                            bPartFound = True
                             Exit For
                         End If
                     Next
                 End If
-                If bFound99 = True Then
+                If bPartFound = True Then
                     'steps for insert information
                     If drvFul.dskVolume(j) = lanWMI(0) And VolumeName.Length > 0 Then drvFul.dskVolume(j) = VolumeName
                     drvFul.DBR(j).sectorsPerFileRecord = sectorsPerRecord
@@ -1048,7 +1048,7 @@ Static_Section:
                     ReDim Preserve drvFul.MFT(j).lenRecNumMFT(drvFul.MFT(j).pMFT - 1)
                     ReDim Preserve drvFul.MFT(j).typeMFT(drvFul.MFT(j).pMFT - 1)
                     ReDim Preserve drvFul.MFT(j).markingMFT(drvFul.MFT(j).pMFT - 1)
-                    drvFul.MFT(j).cluMFT(drvFul.MFT(j).pMFT - 1) = rwtNTFS99_1.dataRun(0) * drvFul.DBR(j).sectorsPerCluster
+                    drvFul.MFT(j).cluMFT(drvFul.MFT(j).pMFT - 1) = dataRunMFT.dataRun(0) * drvFul.DBR(j).sectorsPerCluster
                     drvFul.MFT(j).sectorsMFT(drvFul.MFT(j).pMFT - 1) = fileSectorsNum
                     drvFul.MFT(j).startRecNumMFT(drvFul.MFT(j).pMFT - 1) = 0
                     drvFul.MFT(j).typeMFT(drvFul.MFT(j).pMFT - 1) = MFT_TYPE.MFT
@@ -1089,11 +1089,11 @@ Static_Section:
                 drvFul.MFT(pPartFul - 1).startRecNumMFT(drvFul.MFT(pPartFul - 1).pMFT - 1) = 0
                 If ExtractMFT = MFT_TYPE.MFTMirr Then
                     'MFT Mirror
-                    drvFul.MFT(pPartFul - 1).cluMFT(drvFul.MFT(pPartFul - 1).pMFT - 1) = rwtNTFS99.dataRun(0) * (drvFul.DBR(pPartFul - 1).sectorsPerCluster)
+                    drvFul.MFT(pPartFul - 1).cluMFT(drvFul.MFT(pPartFul - 1).pMFT - 1) = dataRunMFTMirr.dataRun(0) * (drvFul.DBR(pPartFul - 1).sectorsPerCluster)
                     drvFul.MFT(pPartFul - 1).typeMFT(drvFul.MFT(pPartFul - 1).pMFT - 1) = MFT_TYPE.MFTMirr
                 Else
                     'MFT
-                    drvFul.MFT(pPartFul - 1).cluMFT(drvFul.MFT(pPartFul - 1).pMFT - 1) = rwtNTFS99_1.dataRun(0) * (drvFul.DBR(pPartFul - 1).sectorsPerCluster)
+                    drvFul.MFT(pPartFul - 1).cluMFT(drvFul.MFT(pPartFul - 1).pMFT - 1) = dataRunMFT.dataRun(0) * (drvFul.DBR(pPartFul - 1).sectorsPerCluster)
                     drvFul.MFT(pPartFul - 1).typeMFT(drvFul.MFT(pPartFul - 1).pMFT - 1) = MFT_TYPE.MFT
                 End If
                 drvFul.MFT(pPartFul - 1).markingMFT(drvFul.MFT(pPartFul - 1).pMFT - 1) = relMFTSectorNum
@@ -1356,7 +1356,7 @@ Default_Exit:
     ''' folder image and counted in tFolderNum.
     ''' </summary>
     Private Sub CreateNode(ByVal recFile As REC_FILE_NTFS, ByVal imgIdx As ImageIndex, ByVal pPart As Integer, _
-        ByRef mFT As FileType, ByVal RtText As String, ByVal NdText As String)
+        ByRef typeTree As FileType, ByVal RtText As String, ByVal NdText As String)
         'Error line while filtering out hidden file data or that is not $MFT file.
         Dim bFound As Boolean
         Dim i, j, k As Integer
@@ -1365,52 +1365,52 @@ Default_Exit:
         Try
             ' This is a linear search. j keeps the found index through Exit For, or is set to the
             ' new node below.
-            For j = 0 To mFT.nSecNd - 1
-                If mFT.SecNd(j).SecRt.key = RtText Then
+            For j = 0 To typeTree.nSecNd - 1
+                If typeTree.SecNd(j).SecRt.key = RtText Then
                     bFound = True
                     Exit For
                 End If
             Next j
             If bFound = False Then
-                mFT.nSecNd += 1
-                ReDim Preserve mFT.SecNd(mFT.nSecNd - 1)
-                mFT.SecNd(mFT.nSecNd - 1).SecRt = mFT.RtNd.nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, _
+                typeTree.nSecNd += 1
+                ReDim Preserve typeTree.SecNd(typeTree.nSecNd - 1)
+                typeTree.SecNd(typeTree.nSecNd - 1).SecRt = typeTree.RtNd.nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, _
                     RtText, RtText)
-                mFT.SecNd(mFT.nSecNd - 1).SecRt.dirMark = True
-                mFT.SecNd(mFT.nSecNd - 1).SecRt.chkBoxChecked = True
-                mFT.SecNd(mFT.nSecNd - 1).SecRt.imgIndex = ImageIndex.FolderOpenClosed
-                mFT.tFolderNum += 1
-                j = mFT.nSecNd - 1
+                typeTree.SecNd(typeTree.nSecNd - 1).SecRt.dirMark = True
+                typeTree.SecNd(typeTree.nSecNd - 1).SecRt.chkBoxChecked = True
+                typeTree.SecNd(typeTree.nSecNd - 1).SecRt.imgIndex = ImageIndex.FolderOpenClosed
+                typeTree.tFolderNum += 1
+                j = typeTree.nSecNd - 1
             End If
 
             bFound = False
-            For k = 0 To mFT.SecNd(j).nNd - 1
-                If mFT.SecNd(j).Nd(k).key = "LN" & NdText Then
+            For k = 0 To typeTree.SecNd(j).nNd - 1
+                If typeTree.SecNd(j).Nd(k).key = "LN" & NdText Then
                     bFound = True
                     Exit For
                 End If
             Next k
             If bFound = False Then
-                mFT.SecNd(j).nNd += 1
-                ReDim Preserve mFT.SecNd(j).Nd(mFT.SecNd(j).nNd - 1)
-                mFT.SecNd(j).Nd(mFT.SecNd(j).nNd - 1) = mFT.SecNd(j).SecRt.nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, _
+                typeTree.SecNd(j).nNd += 1
+                ReDim Preserve typeTree.SecNd(j).Nd(typeTree.SecNd(j).nNd - 1)
+                typeTree.SecNd(j).Nd(typeTree.SecNd(j).nNd - 1) = typeTree.SecNd(j).SecRt.nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, _
                     "LN" & NdText, NdText)
-                mFT.SecNd(j).Nd(mFT.SecNd(j).nNd - 1).dirMark = True
-                mFT.SecNd(j).Nd(mFT.SecNd(j).nNd - 1).chkBoxChecked = True
-                mFT.SecNd(j).Nd(mFT.SecNd(j).nNd - 1).imgIndex = ImageIndex.FolderOpenClosed
-                mFT.tFolderNum += 1
-                k = mFT.SecNd(j).nNd - 1
+                typeTree.SecNd(j).Nd(typeTree.SecNd(j).nNd - 1).dirMark = True
+                typeTree.SecNd(j).Nd(typeTree.SecNd(j).nNd - 1).chkBoxChecked = True
+                typeTree.SecNd(j).Nd(typeTree.SecNd(j).nNd - 1).imgIndex = ImageIndex.FolderOpenClosed
+                typeTree.tFolderNum += 1
+                k = typeTree.SecNd(j).nNd - 1
             End If
 
             ' Lost files get the key prefix LN and all others DN. nRecKey makes each file key
             ' unique and grows with every file added.
             If imgIdx = ImageIndex.LostFile Then
-                rec = mFT.SecNd(j).Nd(k).nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, _
-                        "LN" & mFT.nRecKey, recFile.fNameFileRec)
+                rec = typeTree.SecNd(j).Nd(k).nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, _
+                        "LN" & typeTree.nRecKey, recFile.fNameFileRec)
             Else
 
-                rec = mFT.SecNd(j).Nd(k).nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, _
-                        "DN" & mFT.nRecKey, recFile.fNameFileRec)
+                rec = typeTree.SecNd(j).Nd(k).nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, _
+                        "DN" & typeTree.nRecKey, recFile.fNameFileRec)
             End If
             rec.dirMark = False
             rec.chkBoxChecked = True
@@ -1421,8 +1421,8 @@ Default_Exit:
             rec.parRecNumNTFS = recFile.parRecNum
             rec.pPart = pPart
             rec.imgIndex = imgIdx
-            mFT.tFileNum += 1
-            mFT.nRecKey += 1
+            typeTree.tFileNum += 1
+            typeTree.nRecKey += 1
 
         Catch ex As Exception
             ErrInfo &= "modScanDisk<CreateNode>: " & ex.ToString & vbCrLf

@@ -773,7 +773,7 @@ Static_Section:
         Dim b() As Byte
         Dim bFound, bPartFound As Boolean
         Dim dataRunMFT, dataRunMFTMirr As DATA_RUN_LARGE_INDEX_NTFS
-        Dim Pointer_0x10, Pointer_0x20, Pointer_0x30, Pointer_0x40, Pointer_0x50, Pointer_0x80 As Integer
+        Dim Pointer_0x10, Pointer_0x30, Pointer_0x80 As Integer
         Dim i, j As Integer
         Dim relMFTSectorNum As Long
         Dim relMFTMirrSectorNum As Long
@@ -1121,7 +1121,7 @@ Static_Section:
             If partitionType = DBR_FILE_SYSTEM_FLAGS.PARTITION_NTFS Then
                 Dim bVolume(drvFul.bytesPerSector - 1) As Byte
                 Dim bufBFRN As New BLK_FILE_REC_NTFS
-                Dim Pointer_0x10, Pointer_0x20, Pointer_0x30, Pointer_0x40, Pointer_0x50 As Integer
+                Dim Pointer_0x10, Pointer_0x30, Pointer_0x40, Pointer_0x50 As Integer
                 Dim ptrSectorBuffer As IntPtr
                 Dim pinnedSectorBuffer As GCHandle
                 Dim nLen As Integer
@@ -1359,7 +1359,7 @@ Default_Exit:
         ByRef typeTree As FileType, ByVal RtText As String, ByVal NdText As String)
         'Error line while filtering out hidden file data or that is not $MFT file.
         Dim bFound As Boolean
-        Dim i, j, k As Integer
+        Dim j, k As Integer
         Dim rec As dynNode
 
         Try

@@ -362,7 +362,7 @@ Module modMBR
         Dim getBuffer As Byte()
         Dim GetMBR_FLAG As Integer = -1
 
-        Dim bDiskFormatType1, bDiskFormatType2, bDiskFormatType3 As Boolean
+        Dim bIsMBR, bIsNTFS, bIsFAT32 As Boolean
         Dim getNum As Integer
 
         Try
@@ -402,7 +402,7 @@ Module modMBR
 
             'Verifique o formato do disco típica da Multi-Partição Registro de Arranque principal (MBR) Fim do valor da assinatura é ：55 AA 
             'Disco último byte assinatura logo begin 446（0 A 445）disco é byte Assinatura 0x55，Seguido pela última 1 Um para 0xAA （byte subscrito é o 510、511)
-            bDiskFormatType1 = (getBuffer(510) = 85) And (getBuffer(511) = 170) And (getBuffer(446) = 128 Or getBuffer(446) = 0) And (getBuffer(462) = 128 Or getBuffer(462) = 0) And (getBuffer(478) = 128 Or getBuffer(478) = 0) And (getBuffer(494) = 128 Or getBuffer(494) = 0)
+            bIsMBR = (getBuffer(510) = 85) And (getBuffer(511) = 170) And (getBuffer(446) = 128 Or getBuffer(446) = 0) And (getBuffer(462) = 128 Or getBuffer(462) = 0) And (getBuffer(478) = 128 Or getBuffer(478) = 0) And (getBuffer(494) = 128 Or getBuffer(494) = 0)
 
             '3 - adição de Disco Boot - Record (Appended Boot Record) verificaçao de typos de formatação adicionada Boot Record 
             'A adição de Disco Boot-Record para o Formato 3，typos adicionado record de arranque são os seguintes：
@@ -417,13 +417,13 @@ Module modMBR
             '②typical boot record FAT3 of		EB5890
             '③typical boot record NTFS of		EB52906E 
 
-            bDiskFormatType2 = ((getBuffer(3) = 78) And (getBuffer(4) = 84) And (getBuffer(5) = 70) And (getBuffer(6) = 83))
+            bIsNTFS = ((getBuffer(3) = 78) And (getBuffer(4) = 84) And (getBuffer(5) = 70) And (getBuffer(6) = 83))
             ' The bytes at offset 82 are compared with fixed values in the same way, and a match
             ' also rejects the sector.
-            bDiskFormatType3 = (getBuffer(82) = 70) And (getBuffer(83) = 65) And (getBuffer(84) = 84) And (getBuffer(85) = 51) And (getBuffer(86) = 50)
+            bIsFAT32 = (getBuffer(82) = 70) And (getBuffer(83) = 65) And (getBuffer(84) = 84) And (getBuffer(85) = 51) And (getBuffer(86) = 50)
 
             'Escolher um desses formatos de disco de caso，é junta o disco do ou no disco fixo
-            If (bDiskFormatType1 = True) And (bDiskFormatType2 = False) And (bDiskFormatType3 = False) Then
+            If (bIsMBR = True) And (bIsNTFS = False) And (bIsFAT32 = False) Then
                 ' The working entry is cleared once per table sector, not once per entry.
                 MBR.Initialize()
             Else
@@ -653,15 +653,15 @@ Module modMBR
         Try
             ' The structure covers 446 + 4 × 16 + 2 = 512 bytes, so the buffer must hold at least
             ' that many.
-            Dim fTemp As New MASTER_BOOT_RECORD
+            Dim bootRecord As New MASTER_BOOT_RECORD
 
-            fTemp.Initialize()
-            fTemp = ByteToStruct(sectorBuffer, fTemp.GetType)
+            bootRecord.Initialize()
+            bootRecord = ByteToStruct(sectorBuffer, bootRecord.GetType)
 
 
             '1、partição principal básica do tipo de estrutura de informação primária
             'obter informações do byte estrtura de informação para a partição principal
-            Select Case fTemp.wMPT(Main_Partition_Num).partitionType
+            Select Case bootRecord.wMPT(Main_Partition_Num).partitionType
                 Case MBR_FILE_SYSTEM_FLAGS.PARTITION_NOT_USED
                     'Partição não utilizada
                     formatData.partitionType = MBR_FILE_SYSTEM_FLAGS.PARTITION_NOT_USED
@@ -712,10 +712,10 @@ Module modMBR
             End Select
 
             '4、nome da partição principal não inicio endereços de partição，activo？
-            If fTemp.wMPT(Main_Partition_Num).activeFlags = &H80 Then
+            If bootRecord.wMPT(Main_Partition_Num).activeFlags = &H80 Then
                 '1 - Partição Ativa
                 formatData.activeFlags = PARTITION_ACTIVE_FLAGS.PARTITION_ACTIVE
-            ElseIf fTemp.wMPT(Main_Partition_Num).activeFlags = 0 Then
+            ElseIf bootRecord.wMPT(Main_Partition_Num).activeFlags = 0 Then
                 '0 - Partição Inactivo
                 formatData.activeFlags = PARTITION_ACTIVE_FLAGS.PARTITION_NOT_ACTIVE
             Else
@@ -732,23 +732,23 @@ Module modMBR
             '0x00，0x02，0x00
             'Os preceitos acima das partições de formatação não mudam，Alterações Cylinder１ido automático se um número de série acrescentado ao transformar a partição é o valor deslocando 2 bits
             '1、Número de diante altura da capa
-            formatData.startHeads = fTemp.wMPT(Main_Partition_Num).startHeads
+            formatData.startHeads = bootRecord.wMPT(Main_Partition_Num).startHeads
             '2、número actual do sector nes el cylindro (Número de sectores del disco rígido, tener un bit 6 longitud del valor del conjunto)
-            formatData.startSectors = CByte(fTemp.wMPT(Main_Partition_Num).startSCA And &H3F)
+            formatData.startSectors = CByte(bootRecord.wMPT(Main_Partition_Num).startSCA And &H3F)
             '3、actual cilindro número（Valor de número de Cilindro del disco rígido　＊　Número de cabezas del disco rígido ＊ numero de sector del disco rígido　＋　numero de cabezas del disco rígido ＊　numero de sector del disco rígido　＋　numero de sectores del disco rígido é Valor limite Para determinar el número de Partición (10bit) Valor representativo（Ansistring(3 Valores máximos representativos)　＋　2 Numeros de bits (9）＋　1　Número de bits (7)）Que es el número de sector physics，se puede extender al más grande）
-            formatData.startCylinders = (fTemp.wMPT(Main_Partition_Num).startSCA And &HC0) * &H4 + fTemp.wMPT(Main_Partition_Num).startSCB
+            formatData.startCylinders = (bootRecord.wMPT(Main_Partition_Num).startSCA And &HC0) * &H4 + bootRecord.wMPT(Main_Partition_Num).startSCB
 
             '5、partição principal de parada再头号
-            formatData.stopHeads = fTemp.wMPT(Main_Partition_Num).stopHeads
+            formatData.stopHeads = bootRecord.wMPT(Main_Partition_Num).stopHeads
             '6、partição principal de parada再扇区号
-            formatData.stopSectors = CByte(fTemp.wMPT(Main_Partition_Num).stopSCA And &H3F)
+            formatData.stopSectors = CByte(bootRecord.wMPT(Main_Partition_Num).stopSCA And &H3F)
             '7、partição principal de parada再柱面号
-            formatData.stopCylinders = (fTemp.wMPT(Main_Partition_Num).stopSCA And &HC0) * &H4 + fTemp.wMPT(Main_Partition_Num).stopSCB
+            formatData.stopCylinders = (bootRecord.wMPT(Main_Partition_Num).stopSCA And &HC0) * &H4 + bootRecord.wMPT(Main_Partition_Num).stopSCB
 
             '3、ピリオド始点のアドレス(相対アドレス)
-            formatData.logicalStartSectors = CLng(fTemp.wMPT(Main_Partition_Num).offsetSectorA) + CLng(fTemp.wMPT(Main_Partition_Num).offsetSectorB) * CLng(&H100) + CLng(fTemp.wMPT(Main_Partition_Num).offsetSectorC) * CLng(&H10000) + CLng(fTemp.wMPT(Main_Partition_Num).offsetSectorD) * CLng(&H1000000)
+            formatData.logicalStartSectors = CLng(bootRecord.wMPT(Main_Partition_Num).offsetSectorA) + CLng(bootRecord.wMPT(Main_Partition_Num).offsetSectorB) * CLng(&H100) + CLng(bootRecord.wMPT(Main_Partition_Num).offsetSectorC) * CLng(&H10000) + CLng(bootRecord.wMPT(Main_Partition_Num).offsetSectorD) * CLng(&H1000000)
             '4、ピリオドのセクタ数
-            formatData.logicalSectorsVolume = CLng(fTemp.wMPT(Main_Partition_Num).sectorVolumeA) + CLng(fTemp.wMPT(Main_Partition_Num).sectorVolumeB) * CLng(&H100) + CLng(fTemp.wMPT(Main_Partition_Num).sectorVolumeC) * CLng(&H10000) + CLng(fTemp.wMPT(Main_Partition_Num).sectorVolumeD) * CLng(&H1000000)
+            formatData.logicalSectorsVolume = CLng(bootRecord.wMPT(Main_Partition_Num).sectorVolumeA) + CLng(bootRecord.wMPT(Main_Partition_Num).sectorVolumeB) * CLng(&H100) + CLng(bootRecord.wMPT(Main_Partition_Num).sectorVolumeC) * CLng(&H10000) + CLng(bootRecord.wMPT(Main_Partition_Num).sectorVolumeD) * CLng(&H1000000)
 
             'Integridade verificada
             MBR.bIntegrity = True

@@ -380,7 +380,6 @@ Module modMBR
                                 0) = False Then
                 ErrInfo &= "modMBR<GetMBR>: Some errors have been occured while setting file pointer" & vbCrLf
 
-                GetMBR_FLAG = GetMBR_FLAG
                 Return GetMBR_FLAG
             End If
 
@@ -391,7 +390,6 @@ Module modMBR
                         0) = 0 Then
                 ErrInfo &= "modMBR<GetMBR>: Some errors have been occured while reading sector data" & vbCrLf
 
-                GetMBR_FLAG = GetMBR_FLAG
                 Return GetMBR_FLAG
             End If
 
@@ -427,7 +425,6 @@ Module modMBR
                 ' The working entry is cleared once per table sector, not once per entry.
                 MBR.Initialize()
             Else
-                GetMBR_FLAG = GetMBR_FLAG
                 Return GetMBR_FLAG
             End If
 
@@ -471,10 +468,7 @@ Module modMBR
                     'Continue a ler disco aumentar o conteúdo dos dados principal partição setor lógico deve passer a numeração física do sector al rede atual Physical Sector Número etc é disco Physical Sector Más lógica do número das partições 
                     'Pode acontecer que a partição Herbert principal estendido eo sector lógico como discos físicos obtido neste caso, dados preservação do Setor Lógico correlativo podem ser omitidos
                     'Executar sempre o programa, tentando obter local físico dados do setor em B2 parição principal setor lógico
-                    If GetMBR(pSector, pDrive) = -1 Then
-                    Else
-
-                    End If
+                    GetMBR(pSector, pDrive)
 
 
                 Else
@@ -668,7 +662,6 @@ Module modMBR
 
                     ' An empty entry returns before the flag, CHS and LBA fields are filled.
                     ' formatData keeps whatever values it held before.
-                    FormatMBR = FormatMBR
                     Return FormatMBR
 
                 Case &H7
@@ -746,9 +739,9 @@ Module modMBR
             formatData.stopCylinders = (bootRecord.wMPT(Main_Partition_Num).stopSCA And &HC0) * &H4 + bootRecord.wMPT(Main_Partition_Num).stopSCB
 
             '3、ピリオド始点のアドレス(相対アドレス)
-            formatData.logicalStartSectors = CLng(bootRecord.wMPT(Main_Partition_Num).offsetSectorA) + CLng(bootRecord.wMPT(Main_Partition_Num).offsetSectorB) * CLng(&H100) + CLng(bootRecord.wMPT(Main_Partition_Num).offsetSectorC) * CLng(&H10000) + CLng(bootRecord.wMPT(Main_Partition_Num).offsetSectorD) * CLng(&H1000000)
+            formatData.logicalStartSectors = CLng(bootRecord.wMPT(Main_Partition_Num).offsetSectorA) + CLng(bootRecord.wMPT(Main_Partition_Num).offsetSectorB) * &H100 + CLng(bootRecord.wMPT(Main_Partition_Num).offsetSectorC) * &H10000 + CLng(bootRecord.wMPT(Main_Partition_Num).offsetSectorD) * &H1000000
             '4、ピリオドのセクタ数
-            formatData.logicalSectorsVolume = CLng(bootRecord.wMPT(Main_Partition_Num).sectorVolumeA) + CLng(bootRecord.wMPT(Main_Partition_Num).sectorVolumeB) * CLng(&H100) + CLng(bootRecord.wMPT(Main_Partition_Num).sectorVolumeC) * CLng(&H10000) + CLng(bootRecord.wMPT(Main_Partition_Num).sectorVolumeD) * CLng(&H1000000)
+            formatData.logicalSectorsVolume = CLng(bootRecord.wMPT(Main_Partition_Num).sectorVolumeA) + CLng(bootRecord.wMPT(Main_Partition_Num).sectorVolumeB) * &H100 + CLng(bootRecord.wMPT(Main_Partition_Num).sectorVolumeC) * &H10000 + CLng(bootRecord.wMPT(Main_Partition_Num).sectorVolumeD) * &H1000000
 
             'Integridade verificada
             MBR.bIntegrity = True

@@ -1,9 +1,3 @@
-#Region "Imports"
-
-Imports System.Runtime.InteropServices
-
-#End Region
-
 Module modMBR
 
 #Region "Variables declaration"

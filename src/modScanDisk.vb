@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 Partial Module modScanDisk
     ''' <summary>
     ''' Scans diskSectorCapacity sectors from absoluteSectorsNum in 2 MiB blocks, then reads the

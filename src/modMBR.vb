@@ -503,7 +503,7 @@ Module modMBR
                         If DBR.partitionType = DBR_FILE_SYSTEM_FLAGS.PARTITION_NTFS Then
 
                             ' VB's Or does not short-circuit, so both GetMFT calls on each side
-                            ' always run. The MFT stored at 497 is whatever the last call left,
+                            ' always run. The MFT stored below is whatever the last call left,
                             ' and it is stored only when all four reads succeed: first the primary
                             ' table, then the mirror. The sector is partition start + startLcnMFT
                             ' × sectorsPerCluster, with the other record a further

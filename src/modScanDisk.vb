@@ -511,7 +511,7 @@ Static_Section:
                     End If
                     ' The first two FAT entries must hold the fixed start values of a FAT32 table;
                     ' otherwise the FAT and root locations stay unset.
-                    If sectorBufferDBR(0) = &HF8 And sectorBufferDBR(1) = &HFF And sectorBufferDBR(2) = &HFF And sectorBufferDBR(3) = &HF And sectorBufferDBR(4) = &HFF _
+                    If sectorBufferDBR(0) = MEDIA_TYPE_HARD_DISK And sectorBufferDBR(1) = &HFF And sectorBufferDBR(2) = &HFF And sectorBufferDBR(3) = &HF And sectorBufferDBR(4) = &HFF _
                     And sectorBufferDBR(5) = &HFF And sectorBufferDBR(6) = &HFF Then
                         drvFul.TABLE(pPartFul - 1).tableHeadSectorFAT32 = secNum
                         ' The root position is computed only when the root starts at cluster 2,

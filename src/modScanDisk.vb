@@ -42,7 +42,7 @@ Partial Module modScanDisk
                 ' DoEvents keeps the window responsive; bExit is only checked once per block.
                 Application.DoEvents()
                 myPathType.pProg = lastSectors + i * TenMillionBytesToSectors + j              'put current scanning sectors
-                frmProgress.DisplayProgressBar(lanScanDisk(0) & " " & myPathType.pProg & " / " & totalSectors, Format(CDbl(myPathType.pProg) / totalSectors * 100, "0.00") & "%", True)
+                frmProgress.DisplayProgressBar(lanScanDisk(0) & " " & myPathType.pProg & " / " & totalSectors, Format(myPathType.pProg / totalSectors * 100, "0.00") & "%", True)
                 secNum = absoluteSectorsNum + i * TenMillionBytesToSectors
                 If FxSetFilePointer(hDisk, secNum * drvFul.bytesPerSector, 0) = False Then
                     ErrInfo &= "modScanDisk<ScanFullDisk>: " & "Some errors have been occured while setting file pointer" & vbCrLf
@@ -90,7 +90,7 @@ Partial Module modScanDisk
             If bExit = True Then Exit Sub
             Application.DoEvents()
             myPathType.pProg = lastSectors + i * TenMillionBytesToSectors + j              'put current scanning sectors
-            frmProgress.DisplayProgressBar(lanScanDisk(0) & " " & myPathType.pProg & " / " & totalSectors, Format(CDbl(myPathType.pProg) / totalSectors * 100, "0.00") & "%", True)
+            frmProgress.DisplayProgressBar(lanScanDisk(0) & " " & myPathType.pProg & " / " & totalSectors, Format(myPathType.pProg / totalSectors * 100, "0.00") & "%", True)
             secNum = absoluteSectorsNum + i * TenMillionBytesToSectors
             If FxSetFilePointer(hDisk, secNum * drvFul.bytesPerSector, 0) = False Then
                 ErrInfo &= "modScanDisk<ScanFullDisk>: " & "Some errors have been occured while setting file pointer" & vbCrLf
@@ -123,7 +123,7 @@ Partial Module modScanDisk
             Loop
 Err:
             myPathType.pProg = lastSectors + i * TenMillionBytesToSectors + j              'put current scanning sectors
-            frmProgress.DisplayProgressBar(lanScanDisk(0) & " " & myPathType.pProg & " / " & totalSectors, Format(CDbl(myPathType.pProg) / totalSectors * 100, "0.00") & "%", True)
+            frmProgress.DisplayProgressBar(lanScanDisk(0) & " " & myPathType.pProg & " / " & totalSectors, Format(myPathType.pProg / totalSectors * 100, "0.00") & "%", True)
 
         Catch ex As Exception
             ' Any exception ends the scan. The message is only appended to ErrInfo and nothing is
@@ -681,7 +681,7 @@ Static_Section:
             End If
 
             'Step 1. Check File Head $10
-            pModify = bufRecFileNTFS.curPointerRecord + CInt(a(bufRecFileNTFS.curPointerRecord + &H14))
+            pModify = bufRecFileNTFS.curPointerRecord + a(bufRecFileNTFS.curPointerRecord + &H14)
             ' The word at record offset 0x14 is the offset of the first attribute; only its low
             ' byte is read.
             Pointer_0x10 = Check0X10NTFS(a, pModify, bufRecFileNTFS.curModifiedTime)
@@ -1151,7 +1151,7 @@ Static_Section:
                 End If
 
                 'Step 1. Check File Head $10
-                Pointer_0x10 = CInt(bVolume(20))
+                Pointer_0x10 = bVolume(20)
                 Pointer_0x10 = Check0X10NTFS(bVolume, Pointer_0x10, bufBFRN.curModifiedTime)
                 If Pointer_0x10 = -1 Then
                     ErrInfo &= "modScanDisk<GetVolumeName>: " & "Some errors have been occured while reading 0X10 type" & vbCrLf

@@ -319,8 +319,8 @@ Public Class dynNodes
         Dim z As Integer
         Dim zdynNode As dynNode
         Dim SortValue As Integer
-        Dim UV As Integer
-        Dim Vw As Integer
+        Dim n As Integer
+        Dim j As Integer
 
         ' Returns False only when there is nothing to sort.
         If m_count = 0 Then Return False
@@ -332,29 +332,29 @@ Public Class dynNodes
             End If
 
             ' Shell sort algorithm
-            UV = m_count
-            y = UV
+            n = m_count
+            y = n
             Do
                 y \= 2
-                z = UV - y
+                z = n - y
                 For x = 0 To z - 1
-                    Vw = x
+                    j = x
                     Do
-                        Dim a As Integer = Vw + y
+                        Dim a As Integer = j + y
 
                         ' The comparison is case-insensitive. With SortValue 1, a left node
                         ' greater than the right one is swapped, giving ascending order; -1 gives
                         ' descending order.
-                        If StrComp(m_nodes(Vw).text, m_nodes(a).text,
+                        If StrComp(m_nodes(j).text, m_nodes(a).text,
                         CompareMethod.Text) = SortValue Then
-                            zdynNode = m_nodes(Vw)
-                            m_nodes(Vw) = m_nodes(a)
+                            zdynNode = m_nodes(j)
+                            m_nodes(j) = m_nodes(a)
                             m_nodes(a) = zdynNode
-                            Vw -= y
+                            j -= y
                         Else
                             Exit Do
                         End If
-                    Loop While Vw >= 0
+                    Loop While j >= 0
                 Next
             Loop While y <> 0
         End If

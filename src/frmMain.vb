@@ -615,7 +615,7 @@ Public Class frmMain
 
     Sub CopyToPathLV(ByRef Parent As dynNode, ByRef lvwObject As ListView)
         Dim iNum As Integer
-        Dim tmpTime As Long
+        Dim tmpSize As Long
         Dim lvItem As ListViewItem
 
         Try
@@ -651,9 +651,9 @@ Public Class frmMain
                 If myPathType.ClickColumn = ListViewColumnClick.ClickName Then
                     lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
 
-                    tmpTime = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, Long)
-                    If tmpTime <> 0 Then
-                        lvItem.SubItems.Add(Format((tmpTime - 1) \ 1024 + 1, "##,##") & " KB")
+                    tmpSize = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, Long)
+                    If tmpSize <> 0 Then
+                        lvItem.SubItems.Add(Format((tmpSize - 1) \ 1024 + 1, "##,##") & " KB")
                     Else
                         lvItem.SubItems.Add("0 KB")
                     End If
@@ -662,9 +662,9 @@ Public Class frmMain
                 ElseIf myPathType.ClickColumn = ListViewColumnClick.ClickSize Then
                     lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
 
-                    tmpTime = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Text, Long)
-                    If tmpTime <> 0 Then
-                        lvItem.SubItems.Add(Format((tmpTime - 1) \ 1024 + 1, "##,##") & " KB")
+                    tmpSize = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Text, Long)
+                    If tmpSize <> 0 Then
+                        lvItem.SubItems.Add(Format((tmpSize - 1) \ 1024 + 1, "##,##") & " KB")
                     Else
                         lvItem.SubItems.Add("0 KB")
                     End If
@@ -672,9 +672,9 @@ Public Class frmMain
                     lvItem.Checked = tempFileListView.Items.Item(iNum - 1).Checked
                 Else
                     lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(2).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
-                    tmpTime = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, Long)
-                    If tmpTime <> 0 Then
-                        lvItem.SubItems.Add(Format((tmpTime - 1) \ 1024 + 1, "##,##") & " KB")
+                    tmpSize = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, Long)
+                    If tmpSize <> 0 Then
+                        lvItem.SubItems.Add(Format((tmpSize - 1) \ 1024 + 1, "##,##") & " KB")
                     Else
                         lvItem.SubItems.Add("0 KB")
                     End If
@@ -690,7 +690,7 @@ Public Class frmMain
 
     Sub CopyToFileLV(ByRef Parent As dynNode, ByRef lvwObject As ListView)
         Dim iNum As Integer
-        Dim tmpTime As Long
+        Dim tmpSize As Long
         Dim lvItem As ListViewItem
 
         Try
@@ -725,9 +725,9 @@ Public Class frmMain
                 If myFileType.ClickColumn = ListViewColumnClick.ClickName Then
                     lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
 
-                    tmpTime = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, Long)
-                    If tmpTime <> 0 Then
-                        lvItem.SubItems.Add(Format((tmpTime - 1) \ 1024 + 1, "##,##") & " KB")
+                    tmpSize = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, Long)
+                    If tmpSize <> 0 Then
+                        lvItem.SubItems.Add(Format((tmpSize - 1) \ 1024 + 1, "##,##") & " KB")
                     Else
                         lvItem.SubItems.Add("0 KB")
                     End If
@@ -736,9 +736,9 @@ Public Class frmMain
                 ElseIf myFileType.ClickColumn = ListViewColumnClick.ClickSize Then
                     lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
 
-                    tmpTime = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Text, Long)
-                    If tmpTime <> 0 Then
-                        lvItem.SubItems.Add(Format((tmpTime - 1) \ 1024 + 1, "##,##") & " KB")
+                    tmpSize = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(0).Text, Long)
+                    If tmpSize <> 0 Then
+                        lvItem.SubItems.Add(Format((tmpSize - 1) \ 1024 + 1, "##,##") & " KB")
                     Else
                         lvItem.SubItems.Add("0 KB")
                     End If
@@ -746,9 +746,9 @@ Public Class frmMain
                     lvItem.Checked = tempFileListView.Items.Item(iNum - 1).Checked
                 Else
                     lvItem = lvwObject.Items.Add(tempFileListView.Items.Item(iNum - 1).Name, tempFileListView.Items.Item(iNum - 1).SubItems.Item(2).Text, tempFileListView.Items.Item(iNum - 1).ImageIndex)
-                    tmpTime = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, Long)
-                    If tmpTime <> 0 Then
-                        lvItem.SubItems.Add(Format((tmpTime - 1) \ 1024 + 1, "##,##") & " KB")
+                    tmpSize = CType(tempFileListView.Items.Item(iNum - 1).SubItems.Item(1).Text, Long)
+                    If tmpSize <> 0 Then
+                        lvItem.SubItems.Add(Format((tmpSize - 1) \ 1024 + 1, "##,##") & " KB")
                     Else
                         lvItem.SubItems.Add("0 KB")
                     End If
@@ -821,7 +821,7 @@ Public Class frmMain
     End Sub
 
     Private Sub tvPathRecover_BeforeExpand(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs) Handles tvPathRecover.BeforeExpand
-        Dim bSize As Boolean
+        Dim bClearClicked As Boolean
         Dim dn, Parent As dynNode
         Dim cNumNodes, iNum As Integer
         Dim iCr2 As Integer
@@ -837,9 +837,9 @@ Public Class frmMain
             tvNdSave = Nothing
             Parent = myPathType.RtNd.findKey(e.Node.Name)
             If myPathType.cNdClicked Is Parent Then
-                bSize = False
+                bClearClicked = False
             Else
-                bSize = True
+                bClearClicked = True
             End If
 
             For iNum = 1 To e.Node.GetNodeCount(False)
@@ -865,7 +865,7 @@ Public Class frmMain
                 End If
             Next
 
-            If bSize Then
+            If bClearClicked Then
                 myPathType.cNdClicked = Nothing
             Else
                 myPathType.cNdClicked = Parent
@@ -878,7 +878,7 @@ Public Class frmMain
     End Sub
 
     Private Sub tvFileRecover_BeforeExpand(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs) Handles tvFileRecover.BeforeExpand
-        Dim bSize As Boolean
+        Dim bClearClicked As Boolean
         Dim dn, Parent As dynNode
         Dim cNumNodes, iNum As Integer
         Dim iCr2 As Integer
@@ -895,9 +895,9 @@ Public Class frmMain
             Parent = Nothing
             Parent = myFileType.RtNd.findKey(e.Node.Name)
             If myFileType.cNdClicked Is Parent Then
-                bSize = False
+                bClearClicked = False
             Else
-                bSize = True
+                bClearClicked = True
             End If
 
             For iNum = 1 To e.Node.GetNodeCount(False)
@@ -923,7 +923,7 @@ Public Class frmMain
                 End If
             Next
 
-            If bSize Then
+            If bClearClicked Then
                 myFileType.cNdClicked = Nothing
             Else
                 myFileType.cNdClicked = Parent

@@ -680,10 +680,10 @@ Public Class frmProgress
         Dim cName, Msg As String
         Dim strDestination As String
         Dim i As Integer
-        Dim strLeft As String
+        Dim strExt As String
         Dim strRest As String
         Dim iCnt As Integer
-        Dim iSecondDash As Integer
+        Dim iLastDash As Integer
         Dim iLast As Integer
         Dim strCnt As String
 
@@ -766,29 +766,29 @@ Public Class frmProgress
                             ' becomes "my.dir\to_do_1", "a.b_c" becomes "a_1.b_c".
                             Do
                                 iLast = InStrRev(newDestination, ".")
-                                iSecondDash = InStrRev(newDestination, "_")
+                                iLastDash = InStrRev(newDestination, "_")
                                 If iLast > InStrRev(newDestination, "\") Then 'extension needed to be considered
-                                    strLeft = Mid(newDestination, iLast)
-                                    If iSecondDash > 0 And iSecondDash < iLast Then
-                                        strRest = Mid(newDestination, iSecondDash + 1, iLast - iSecondDash - 1)
+                                    strExt = Mid(newDestination, iLast)
+                                    If iLastDash > 0 And iLastDash < iLast Then
+                                        strRest = Mid(newDestination, iLastDash + 1, iLast - iLastDash - 1)
                                         If IsNumeric(strRest) Then
                                             iCnt = CInt(strRest)
                                             iCnt += 1
-                                            newDestination = Mid(newDestination, 1, iSecondDash) & CStr(iCnt) & strLeft
+                                            newDestination = Mid(newDestination, 1, iLastDash) & CStr(iCnt) & strExt
                                         ElseIf strRest.Length = 0 Then
-                                            newDestination = Mid(newDestination, 1, iLast - 1) & "1" & strLeft
+                                            newDestination = Mid(newDestination, 1, iLast - 1) & "1" & strExt
                                         Else
-                                            newDestination = Mid(newDestination, 1, iLast - 1) & "_1" & strLeft
+                                            newDestination = Mid(newDestination, 1, iLast - 1) & "_1" & strExt
                                         End If
                                     Else
-                                        newDestination = Mid(newDestination, 1, iLast - 1) & "_1" & strLeft
+                                        newDestination = Mid(newDestination, 1, iLast - 1) & "_1" & strExt
                                     End If
-                                ElseIf iSecondDash > 0 Then 'extension didn't exist, no need to consider 
-                                    strRest = Mid(newDestination, iSecondDash + 1)
+                                ElseIf iLastDash > 0 Then 'extension didn't exist, no need to consider 
+                                    strRest = Mid(newDestination, iLastDash + 1)
                                     If IsNumeric(strRest) Then
                                         iCnt = CInt(strRest)
                                         iCnt += 1
-                                        newDestination = Mid(newDestination, 1, iSecondDash) & CStr(iCnt)
+                                        newDestination = Mid(newDestination, 1, iLastDash) & CStr(iCnt)
                                     Else
                                         newDestination = newDestination & "_1"
                                     End If

@@ -17,7 +17,7 @@ Module modGDI
         FileDoc     'Doc 檔案
     End Enum
 
-    Private Const TenMillionBytesZIP As Integer = 8388608
+    Private Const EightMiBZIP As Integer = 8388608
     Public Const pgMaxim As Integer = 20000 '控制 Meter 最大值
     Public pgValue As Integer '控制 Meter 值
 
@@ -214,14 +214,14 @@ Module modGDI
     Public Sub SetPosition(ByVal picPanel As System.Windows.Forms.Control, ByVal picDisp As System.Windows.Forms.PictureBox)
         Try
             picDisp.Visible = False
-            Dim CntrWidth As Integer = CInt(picPanel.Width)
-            Dim CntrHeight As Integer = CInt(picPanel.Height)
+            Dim CntrWidth As Integer = picPanel.Width
+            Dim CntrHeight As Integer = picPanel.Height
             Dim DispWidth As Integer = picDisp.Image.Width
             Dim DispHeight As Integer = picDisp.Image.Height
             Dim NewLeft As Integer
             Dim NewTop As Integer
-            Dim CntrWidthPcNt As Integer
-            Dim CntrHeightPcNt As Integer
+            Dim NewWidth As Integer
+            Dim NewHeight As Integer
 
             ' An image that fits inside the panel is shown at its own size and is only centred.
             If (DispWidth <= CntrWidth And DispHeight <= CntrHeight) Then
@@ -240,12 +240,12 @@ Module modGDI
                 End If
             End If
 
-            CntrWidthPcNt = picDisp.Width
-            CntrHeightPcNt = picDisp.Height
+            NewWidth = picDisp.Width
+            NewHeight = picDisp.Height
             ' This centres the box in the panel. In the example, Top = (600 - 450) / 2 = 75 and
             ' Left = 0.
-            NewLeft = CInt((CntrWidth - CntrWidthPcNt) / 2.0)
-            NewTop = CInt((CntrHeight - CntrHeightPcNt) / 2.0)
+            NewLeft = CInt((CntrWidth - NewWidth) / 2.0)
+            NewTop = CInt((CntrHeight - NewHeight) / 2.0)
             picDisp.Left = NewLeft
             picDisp.Top = NewTop
             picDisp.Visible = True

@@ -74,7 +74,6 @@ Module modGDI
             ErrInfo &= "modGDI<displayPicture>: " & ex.ToString & vbCrLf
         End Try
         OutBuffer = Nothing
-        OutBuffer = Nothing
         ' This runs after both Try blocks, so the disk handle is closed even when extraction or
         ' display throws.
         If Not CloseDisk() Then
@@ -118,7 +117,6 @@ Module modGDI
             ErrInfo &= "modGDI<displayHTML>: " & ex.ToString & vbCrLf
         End Try
 
-        outBuffer = Nothing
         outBuffer = Nothing
         ' This runs after the Try, so the handle is closed even when extraction throws.
         If Not CloseDisk() Then
@@ -201,8 +199,6 @@ Module modGDI
         End Try
 
         OutBuffer = Nothing
-        OutBuffer = Nothing
-        ZipObjs = Nothing
         ZipObjs = Nothing
         If Not CloseDisk() Then
             ErrInfo &= "modGDI<displayZip>: Some errors have been occured while closing device handle" & vbCrLf

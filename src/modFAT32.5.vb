@@ -91,12 +91,12 @@ Partial Module modFAT32
                     fs.Write(bytFileBuff, 0, 2097152)
                     If bPathType Then
                         myPathType.accCopyFileSize += 2097152
-                        myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke
+                        myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg
                         tmpFSize += 2097152
                         frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
                     Else
                         myFileType.accCopyFileSize += 2097152
-                        myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke
+                        myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg
                         tmpFSize += 2097152
                         frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
                     End If
@@ -129,12 +129,12 @@ NextAnySectCopy:
                         fs.Write(bytChkAllocBuff, 0, trSize)
                         If bPathType Then
                             myPathType.accCopyFileSize += trSize
-                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke
+                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg
                             tmpFSize += trSize
                             frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
                         Else
                             myFileType.accCopyFileSize += trSize
-                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke
+                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg
                             tmpFSize += trSize
                             frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
                         End If
@@ -166,11 +166,11 @@ NextNoCluCopy:
                         fs.Write(bytFileBuff, 0, fSize - tmpFSize)
                         If bPathType Then
                             myPathType.accCopyFileSize += (fSize - tmpFSize)
-                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke
+                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg
                             frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
                         Else
                             myFileType.accCopyFileSize += (fSize - tmpFSize)
-                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke
+                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg
                             frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
                         End If
                         Exit Do
@@ -201,12 +201,12 @@ NextSectCopy:
                         fs.Write(bytChkAllocBuff, 0, trSize)
                         If bPathType Then
                             myPathType.accCopyFileSize += trSize
-                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke
+                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg
                             tmpFSize += trSize
                             frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myPathType.pProg / myPathType.tProg * 100, "00.00") + "%", True)
                         Else
                             myFileType.accCopyFileSize += trSize
-                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke
+                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg
                             tmpFSize += trSize
                             frmProgress.DisplayProgressBar(lanNTFS(0) + " " + CalculateSize, Format(myFileType.pProg / myFileType.tProg * 100, "00.00") + "%", False)
                         End If

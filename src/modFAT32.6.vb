@@ -93,17 +93,17 @@ Partial Module modFAT32
                 ' DisplayProgressBar.
                 If bPathType Then
                     myPathType.accCopyFileSize += 2097152
-                    ' pProg equals (accCopyFileSize - 1) \ Ke, since the + 1 - 1 cancel. With Ke =
+                    ' pProg equals (accCopyFileSize - 1) \ bytesPerProg, since the + 1 - 1 cancel. With bytesPerProg =
                     ' 1024 and 2,097,152 bytes copied, pProg is 2047. The bar shows pProg / tProg
                     ' as a percentage with two decimals.
-                    myPathType.pProg = CInt((myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1 - 1)
+                    myPathType.pProg = CInt((myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg + 1 - 1)
                     ' totalBytes counts only full chunks. The tail write size below is fileSize
                     ' minus this.
                     totalBytes += 2097152L
                     frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(CDbl(myPathType.pProg) / CDbl(myPathType.tProg) * 100, "00.00") + "%", True)
                 Else
                     myFileType.accCopyFileSize += 2097152
-                    myFileType.pProg = CInt((myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1 - 1)
+                    myFileType.pProg = CInt((myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg + 1 - 1)
                     totalBytes += 2097152L
                     frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(CDbl(myFileType.pProg) / CDbl(myFileType.tProg) * 100, "00.00") + "%", False)
                 End If
@@ -145,11 +145,11 @@ Partial Module modFAT32
                         outStream.Write(buffer, 0, CInt(fileSize - totalBytes))
                         If bPathType Then
                             myPathType.accCopyFileSize += fileSize - totalBytes
-                            myPathType.pProg = CInt((myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1 - 1)
+                            myPathType.pProg = CInt((myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg + 1 - 1)
                             frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(CDbl(myPathType.pProg) / CDbl(myPathType.tProg) * 100, "00.00") + "%", True)
                         Else
                             myFileType.accCopyFileSize += fileSize - totalBytes
-                            myFileType.pProg = CInt((myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1 - 1)
+                            myFileType.pProg = CInt((myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg + 1 - 1)
                             frmProgress.DisplayProgressBar(lanNTFS(0) + " " + fileName, Format(CDbl(myFileType.pProg) / CDbl(myFileType.tProg) * 100, "00.00") + "%", False)
                         End If
                     End If

@@ -1044,11 +1044,11 @@ Partial Module modNTFS
                 End Using
                 If bPathType = True Then
                     myPathType.accCopyFileSize = myPathType.accCopyFileSize + cNd.fileSize
-                    myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
+                    myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg + 1
                     frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myPathType.pProg / myPathType.tProg * 100, "0.00") & "%", True)
                 Else
                     myFileType.accCopyFileSize = myFileType.accCopyFileSize + cNd.fileSize
-                    myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1
+                    myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg + 1
                     frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myFileType.pProg / myFileType.tProg * 100, "0.00") & "%", False)
                 End If
                 'the file is no resident file
@@ -1359,13 +1359,13 @@ Partial Module modNTFS
                             ReadOutputFile.Write(extractByte, 0, 2 * 1024 * 1024)
                             If bPathType = True Then
                                 myPathType.accCopyFileSize = myPathType.accCopyFileSize + CLng(2 * 1024 * 1024)
-                                myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
+                                myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg + 1
                                 writedSizes = writedSizes + CLng(2 * 1024 * 1024)
                                 Application.DoEvents()
                                 frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myPathType.pProg / myPathType.tProg * 100, "0.00") & "%", True)
                             Else
                                 myFileType.accCopyFileSize = myFileType.accCopyFileSize + CLng(2 * 1024 * 1024)
-                                myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1
+                                myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg + 1
                                 writedSizes = writedSizes + CLng(2 * 1024 * 1024)
                                 Application.DoEvents()
                                 frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myFileType.pProg / myFileType.tProg * 100, "0.00") & "%", False)
@@ -1400,13 +1400,13 @@ Partial Module modNTFS
                         ReadOutputFile.Write(extractByte, 0, IntegerModLen10MBytes * CInt(lenBlock))
                         If bPathType = True Then
                             myPathType.accCopyFileSize = myPathType.accCopyFileSize + CLng(IntegerModLen10MBytes * lenBlock)
-                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
+                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg + 1
                             writedSizes = writedSizes + CLng(IntegerModLen10MBytes * CInt(lenBlock))
                             Application.DoEvents()
                             frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myPathType.pProg / myPathType.tProg * 100, "0.00") & "%", True)
                         Else
                             myFileType.accCopyFileSize = myFileType.accCopyFileSize + CLng(IntegerModLen10MBytes * lenBlock)
-                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1
+                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg + 1
                             writedSizes = writedSizes + CLng(IntegerModLen10MBytes * CInt(lenBlock))
                             Application.DoEvents()
                             frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myFileType.pProg / myFileType.tProg * 100, "0.00") & "%", False)
@@ -1448,13 +1448,13 @@ Partial Module modNTFS
                                 ReadOutputFile.Write(extractByte, 0, 2 * 1024 * 1024)
                                 If bPathType = True Then
                                     myPathType.accCopyFileSize = myPathType.accCopyFileSize + CLng(2 * 1024 * 1024)
-                                    myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
+                                    myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg + 1
                                     writedSizes = writedSizes + CLng(2 * 1024 * 1024)
                                     Application.DoEvents()
                                     frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myPathType.pProg / myPathType.tProg * 100, "0.00") & "%", True)
                                 Else
                                     myFileType.accCopyFileSize = myFileType.accCopyFileSize + CLng(2 * 1024 * 1024)
-                                    myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1
+                                    myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg + 1
                                     writedSizes = writedSizes + CLng(2 * 1024 * 1024)
                                     Application.DoEvents()
                                     frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myFileType.pProg / myFileType.tProg * 100, "0.00") & "%", False)
@@ -1488,12 +1488,12 @@ Partial Module modNTFS
                         ReadOutputFile.Write(extractByte, 0, CInt(fileRealSize - writedSizes))
                         If bPathType = True Then
                             myPathType.accCopyFileSize = myPathType.accCopyFileSize + CLng(fileRealSize - writedSizes)
-                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
+                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg + 1
                             Application.DoEvents()
                             frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myPathType.pProg / myPathType.tProg * 100, "0.00") & "%", True)
                         Else
                             myFileType.accCopyFileSize = myFileType.accCopyFileSize + CLng(fileRealSize - writedSizes)
-                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1
+                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg + 1
                             Application.DoEvents()
                             frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myFileType.pProg / myFileType.tProg * 100, "0.00") & "%", False)
                         End If
@@ -1529,13 +1529,13 @@ Partial Module modNTFS
                                 ReadOutputFile.Write(extractByte, 0, 2 * 1024 * 1024)
                                 If bPathType = True Then
                                     myPathType.accCopyFileSize = myPathType.accCopyFileSize + CLng(2 * 1024 * 1024)
-                                    myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
+                                    myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg + 1
                                     writedSizes = writedSizes + CLng(2 * 1024 * 1024)
                                     Application.DoEvents()
                                     frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myPathType.pProg / myPathType.tProg * 100, "0.00") & "%", True)
                                 Else
                                     myFileType.accCopyFileSize = myFileType.accCopyFileSize + CLng(2 * 1024 * 1024)
-                                    myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1
+                                    myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg + 1
                                     writedSizes = writedSizes + CLng(2 * 1024 * 1024)
                                     Application.DoEvents()
                                     frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myFileType.pProg / myFileType.tProg * 100, "0.00") & "%", False)
@@ -1567,12 +1567,12 @@ Partial Module modNTFS
                                 ReadOutputFile.Write(extractByte, 0, CInt(fileRealSize - writedSizes))
                                 If bPathType = True Then
                                     myPathType.accCopyFileSize = myPathType.accCopyFileSize + CLng(fileRealSize - writedSizes)
-                                    myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
+                                    myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg + 1
                                     Application.DoEvents()
                                     frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myPathType.pProg / myPathType.tProg * 100, "0.00") & "%", True)
                                 Else
                                     myFileType.accCopyFileSize = myFileType.accCopyFileSize + CLng(fileRealSize - writedSizes)
-                                    myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1
+                                    myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg + 1
                                     Application.DoEvents()
                                     frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myFileType.pProg / myFileType.tProg * 100, "0.00") & "%", False)
                                 End If

@@ -40,10 +40,10 @@ Module modProject
         Dim pProg As Integer
         Dim tProg As Integer
         ''' <summary>
-        ''' Ke is the number of bytes per progress unit and is set by InitCopy. tProg is the total
+        ''' bytesPerProg is the number of bytes per progress unit and is set by InitCopy. tProg is the total
         ''' in those units, and pProg starts at 0.
         ''' </summary>
-        Dim Ke As Integer
+        Dim bytesPerProg As Integer
         Dim mySortOrder As SortOrder                'Path类型列表视图是否排序以及为何种排序方式
         Dim ClickColumn As ListViewColumnClick      'Path类型列表视图排序的比较值
         Dim strFile As String                       'Path类型在下方显示的一条文件信息
@@ -82,7 +82,7 @@ Module modProject
             bBlockDblDisplay = False
             pProg = 0
             tProg = 0
-            Ke = 0
+            bytesPerProg = 0
 
             strFile = Nothing
             strFileSize = Nothing
@@ -141,7 +141,7 @@ Module modProject
         Dim bBlockDblDisplay As Boolean             'File类型禁止双击树形菜单弹出文件夹打开窗口
         Dim pProg As Integer
         Dim tProg As Integer
-        Dim Ke As Integer
+        Dim bytesPerProg As Integer
         Dim mySortOrder As SortOrder                               'File类型列表视图是否排序以及为何种排序方式
         Dim ClickColumn As ListViewColumnClick                      'File类型列表视图排序的比较值
         Dim strFile As String                                               'File类型文件路径
@@ -182,7 +182,7 @@ Module modProject
             bBlockDblDisplay = False
             pProg = 0
             tProg = 0
-            Ke = 0
+            bytesPerProg = 0
 
             strFile = Nothing
             strFileSize = Nothing
@@ -278,7 +278,7 @@ Module modProject
     Public CipherString As String = "PDR"                                 '压缩/解压文件的加密口令
     Public OSofComputer As String                               '记录客户端平台信息
     ''' <summary>
-    ''' The factor by which InitCopy grows Ke.
+    ''' The factor by which InitCopy grows bytesPerProg.
     ''' </summary>
     Public Const MOD_SKIP As Integer = 10
 
@@ -410,27 +410,27 @@ Module modProject
     Public Sub InitCopy(ByVal bPathType As Boolean)
         bExit = False
         If bPathType = True Then
-            myPathType.Ke = 1
-            ' Ke grows tenfold until the byte total divided by it is below Integer.MaxValue, so
+            myPathType.bytesPerProg = 1
+            ' bytesPerProg grows tenfold until the byte total divided by it is below Integer.MaxValue, so
             ' the CInt below cannot overflow. For 5,000,000,000 bytes one step is enough, giving
-            ' Ke = 10 and 500,000,000 units.
-            While (myPathType.tCopyFileSize \ myPathType.Ke >= Integer.MaxValue)
-                myPathType.Ke = myPathType.Ke * MOD_SKIP
+            ' bytesPerProg = 10 and 500,000,000 units.
+            While (myPathType.tCopyFileSize \ myPathType.bytesPerProg >= Integer.MaxValue)
+                myPathType.bytesPerProg = myPathType.bytesPerProg * MOD_SKIP
             End While
             myPathType.pProg = 0
             myPathType.accCopyFileSize = 0
-            ' tProg is the ceiling of tCopyFileSize / Ke, so a partly filled last unit still
-            ' counts. With 25 bytes and Ke = 10, (25 - 1) \ 10 + 1 = 3. With zero bytes, (0 - 1) \
+            ' tProg is the ceiling of tCopyFileSize / bytesPerProg, so a partly filled last unit still
+            ' counts. With 25 bytes and bytesPerProg = 10, (25 - 1) \ 10 + 1 = 3. With zero bytes, (0 - 1) \
             ' 1 + 1 = 0, so the total is 0.
-            myPathType.tProg = CInt((myPathType.tCopyFileSize - 1) \ myPathType.Ke + 1)
+            myPathType.tProg = CInt((myPathType.tCopyFileSize - 1) \ myPathType.bytesPerProg + 1)
         Else
-            myFileType.Ke = 1
-            While (myFileType.tCopyFileSize \ myFileType.Ke >= Integer.MaxValue)
-                myFileType.Ke = myFileType.Ke * MOD_SKIP
+            myFileType.bytesPerProg = 1
+            While (myFileType.tCopyFileSize \ myFileType.bytesPerProg >= Integer.MaxValue)
+                myFileType.bytesPerProg = myFileType.bytesPerProg * MOD_SKIP
             End While
             myFileType.pProg = 0
             myFileType.accCopyFileSize = 0
-            myFileType.tProg = CInt((myFileType.tCopyFileSize - 1) \ myFileType.Ke + 1)
+            myFileType.tProg = CInt((myFileType.tCopyFileSize - 1) \ myFileType.bytesPerProg + 1)
         End If
     End Sub
     ''' <summary>

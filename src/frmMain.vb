@@ -540,17 +540,17 @@ Public Class frmMain
                 ElseIf Not dNode.dirMark And lvwObject.Name = "tempFileListView" Then
                     If myPathType.ClickColumn = ListViewColumnClick.ClickName Then
                         lvItem = lvwObject.Items.Add(dNode.key, dNode.text, dNode.imgIndex)
-                        lvItem.SubItems.Add(Format(CType(dNode.fileSize, Long), "00000000"))
+                        lvItem.SubItems.Add(Format(dNode.fileSize, "00000000"))
                         lvItem.SubItems.Add(dNode.mTime)
                         lvItem.Checked = dNode.chkBoxChecked
                     ElseIf myPathType.ClickColumn = ListViewColumnClick.ClickSize Then
-                        lvItem = lvwObject.Items.Add(dNode.key, Format(CType(dNode.fileSize, Long), "0000000000000000000"), dNode.imgIndex)
+                        lvItem = lvwObject.Items.Add(dNode.key, Format(dNode.fileSize, "0000000000000000000"), dNode.imgIndex)
                         lvItem.SubItems.Add(dNode.text)
                         lvItem.SubItems.Add(dNode.mTime)
                         lvItem.Checked = dNode.chkBoxChecked
                     Else
                         lvItem = lvwObject.Items.Add(dNode.key, dNode.mTime, dNode.imgIndex)
-                        lvItem.SubItems.Add(Format(CType(dNode.fileSize, Long), "00000000"))
+                        lvItem.SubItems.Add(Format(dNode.fileSize, "00000000"))
                         lvItem.SubItems.Add(dNode.text)
                         lvItem.Checked = dNode.chkBoxChecked
                     End If
@@ -589,17 +589,17 @@ Public Class frmMain
                 ElseIf Not dNode.dirMark And lvwObject.Name = "tempFileListView" Then
                     If myFileType.ClickColumn = ListViewColumnClick.ClickName Then
                         lvItem = lvwObject.Items.Add(dNode.key, dNode.text, dNode.imgIndex)
-                        lvItem.SubItems.Add(Format(CType(dNode.fileSize, Long), "00000000"))
+                        lvItem.SubItems.Add(Format(dNode.fileSize, "00000000"))
                         lvItem.SubItems.Add(dNode.mTime)
                         lvItem.Checked = dNode.chkBoxChecked
                     ElseIf myFileType.ClickColumn = ListViewColumnClick.ClickSize Then
-                        lvItem = lvwObject.Items.Add(dNode.key, Format(CType(dNode.fileSize, Long), "0000000000000000000"), dNode.imgIndex)
+                        lvItem = lvwObject.Items.Add(dNode.key, Format(dNode.fileSize, "0000000000000000000"), dNode.imgIndex)
                         lvItem.SubItems.Add(dNode.text)
                         lvItem.SubItems.Add(dNode.mTime)
                         lvItem.Checked = dNode.chkBoxChecked
                     Else
                         lvItem = lvwObject.Items.Add(dNode.key, dNode.mTime, dNode.imgIndex)
-                        lvItem.SubItems.Add(Format(CType(dNode.fileSize, Long), "00000000"))
+                        lvItem.SubItems.Add(Format(dNode.fileSize, "00000000"))
                         lvItem.SubItems.Add(dNode.text)
                         lvItem.Checked = dNode.chkBoxChecked
                     End If
@@ -1073,8 +1073,7 @@ Public Class frmMain
                 ChangeLabelToFit()
                 lblHint.Visible = True
             Else
-                Dim szConPattern As String = Path.GetExtension(cNdClicked.text).ToUpper()
-                Select Case szConPattern
+                Select Case Path.GetExtension(cNdClicked.text).ToUpper()
                     Case ".BMP", ".ICO", ".WMF", ".JPG", ".JPEG", ".PNG", ".EMF", ".TIF", ".TIFF"
                         displayPicture(cNdClicked)
                     Case ".HTM", ".HTML"

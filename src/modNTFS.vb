@@ -1042,11 +1042,11 @@ Partial Module modNTFS
                 End Using
                 If bPathType = True Then
                     myPathType.accCopyFileSize = myPathType.accCopyFileSize + cNd.fileSize
-                    myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
+                    myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg + 1
                     frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myPathType.pProg / myPathType.tProg * 100, "0.00") & "%", True)
                 Else
                     myFileType.accCopyFileSize = myFileType.accCopyFileSize + cNd.fileSize
-                    myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1
+                    myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg + 1
                     frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myFileType.pProg / myFileType.tProg * 100, "0.00") & "%", False)
                 End If
                 'the file is no resident file
@@ -1357,13 +1357,13 @@ Partial Module modNTFS
                             ReadOutputFile.Write(extractByte, 0, 2 * 1024 * 1024)
                             If bPathType = True Then
                                 myPathType.accCopyFileSize = myPathType.accCopyFileSize + CLng(2 * 1024 * 1024)
-                                myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
+                                myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg + 1
                                 writedSizes = writedSizes + CLng(2 * 1024 * 1024)
                                 Application.DoEvents()
                                 frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myPathType.pProg / myPathType.tProg * 100, "0.00") & "%", True)
                             Else
                                 myFileType.accCopyFileSize = myFileType.accCopyFileSize + CLng(2 * 1024 * 1024)
-                                myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1
+                                myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg + 1
                                 writedSizes = writedSizes + CLng(2 * 1024 * 1024)
                                 Application.DoEvents()
                                 frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myFileType.pProg / myFileType.tProg * 100, "0.00") & "%", False)
@@ -1398,13 +1398,13 @@ Partial Module modNTFS
                         ReadOutputFile.Write(extractByte, 0, IntegerModLen2MBytes * lenBlock)
                         If bPathType = True Then
                             myPathType.accCopyFileSize = myPathType.accCopyFileSize + IntegerModLen2MBytes * lenBlock
-                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
+                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg + 1
                             writedSizes = writedSizes + IntegerModLen2MBytes * lenBlock
                             Application.DoEvents()
                             frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myPathType.pProg / myPathType.tProg * 100, "0.00") & "%", True)
                         Else
                             myFileType.accCopyFileSize = myFileType.accCopyFileSize + IntegerModLen2MBytes * lenBlock
-                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1
+                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg + 1
                             writedSizes = writedSizes + IntegerModLen2MBytes * lenBlock
                             Application.DoEvents()
                             frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myFileType.pProg / myFileType.tProg * 100, "0.00") & "%", False)
@@ -1446,13 +1446,13 @@ Partial Module modNTFS
                                 ReadOutputFile.Write(extractByte, 0, 2 * 1024 * 1024)
                                 If bPathType = True Then
                                     myPathType.accCopyFileSize = myPathType.accCopyFileSize + CLng(2 * 1024 * 1024)
-                                    myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
+                                    myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg + 1
                                     writedSizes = writedSizes + CLng(2 * 1024 * 1024)
                                     Application.DoEvents()
                                     frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myPathType.pProg / myPathType.tProg * 100, "0.00") & "%", True)
                                 Else
                                     myFileType.accCopyFileSize = myFileType.accCopyFileSize + CLng(2 * 1024 * 1024)
-                                    myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1
+                                    myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg + 1
                                     writedSizes = writedSizes + CLng(2 * 1024 * 1024)
                                     Application.DoEvents()
                                     frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myFileType.pProg / myFileType.tProg * 100, "0.00") & "%", False)
@@ -1486,12 +1486,12 @@ Partial Module modNTFS
                         ReadOutputFile.Write(extractByte, 0, CInt(fileRealSize - writedSizes))
                         If bPathType = True Then
                             myPathType.accCopyFileSize = myPathType.accCopyFileSize + CLng(fileRealSize - writedSizes)
-                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
+                            myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg + 1
                             Application.DoEvents()
                             frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myPathType.pProg / myPathType.tProg * 100, "0.00") & "%", True)
                         Else
                             myFileType.accCopyFileSize = myFileType.accCopyFileSize + CLng(fileRealSize - writedSizes)
-                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1
+                            myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg + 1
                             Application.DoEvents()
                             frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myFileType.pProg / myFileType.tProg * 100, "0.00") & "%", False)
                         End If
@@ -1527,13 +1527,13 @@ Partial Module modNTFS
                                 ReadOutputFile.Write(extractByte, 0, 2 * 1024 * 1024)
                                 If bPathType = True Then
                                     myPathType.accCopyFileSize = myPathType.accCopyFileSize + CLng(2 * 1024 * 1024)
-                                    myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
+                                    myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg + 1
                                     writedSizes = writedSizes + CLng(2 * 1024 * 1024)
                                     Application.DoEvents()
                                     frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myPathType.pProg / myPathType.tProg * 100, "0.00") & "%", True)
                                 Else
                                     myFileType.accCopyFileSize = myFileType.accCopyFileSize + CLng(2 * 1024 * 1024)
-                                    myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1
+                                    myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg + 1
                                     writedSizes = writedSizes + CLng(2 * 1024 * 1024)
                                     Application.DoEvents()
                                     frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myFileType.pProg / myFileType.tProg * 100, "0.00") & "%", False)
@@ -1565,12 +1565,12 @@ Partial Module modNTFS
                                 ReadOutputFile.Write(extractByte, 0, CInt(fileRealSize - writedSizes))
                                 If bPathType = True Then
                                     myPathType.accCopyFileSize = myPathType.accCopyFileSize + CLng(fileRealSize - writedSizes)
-                                    myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.Ke + 1
+                                    myPathType.pProg = (myPathType.accCopyFileSize - 1) \ myPathType.bytesPerProg + 1
                                     Application.DoEvents()
                                     frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myPathType.pProg / myPathType.tProg * 100, "0.00") & "%", True)
                                 Else
                                     myFileType.accCopyFileSize = myFileType.accCopyFileSize + CLng(fileRealSize - writedSizes)
-                                    myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.Ke + 1
+                                    myFileType.pProg = (myFileType.accCopyFileSize - 1) \ myFileType.bytesPerProg + 1
                                     Application.DoEvents()
                                     frmProgress.DisplayProgressBar(lanNTFS(0) & " " & fileName, Format(myFileType.pProg / myFileType.tProg * 100, "0.00") & "%", False)
                                 End If

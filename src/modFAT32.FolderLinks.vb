@@ -618,43 +618,43 @@ Partial Module modFAT32
     End Sub
 
     Private Sub GetDelFolderFileUnderDelNodeFAT32(ByRef foldersFAT32 As DEL_DIR_FAT32, ByRef cNdParent As dynNode, ByVal pPart As Integer)
-        Dim cNdLostChild As dynNode
+        Dim cNdDelChild As dynNode
         Dim I As Integer
         Try
             For I = 0 To foldersFAT32.nDelRecDir - 1
                 ' "DF" keys share the nRecKey counter with the "LF" keys.
-                cNdLostChild = cNdParent.nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, "DF" & myPathType.nRecKey, foldersFAT32.delRecDir(I).fNameLong)
-                cNdLostChild.dirMark = True
-                cNdLostChild.chkBoxChecked = True
-                cNdLostChild.mTime = foldersFAT32.delRecDir(I).fModifiedTime
-                cNdLostChild.startCluNumFAT32 = foldersFAT32.delRecDir(I).startCluNum
-                cNdLostChild.parCluNumFAT32 = foldersFAT32.parCluNum
-                cNdLostChild.imgIndex = ImageIndex.DeletedFolder
+                cNdDelChild = cNdParent.nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, "DF" & myPathType.nRecKey, foldersFAT32.delRecDir(I).fNameLong)
+                cNdDelChild.dirMark = True
+                cNdDelChild.chkBoxChecked = True
+                cNdDelChild.mTime = foldersFAT32.delRecDir(I).fModifiedTime
+                cNdDelChild.startCluNumFAT32 = foldersFAT32.delRecDir(I).startCluNum
+                cNdDelChild.parCluNumFAT32 = foldersFAT32.parCluNum
+                cNdDelChild.imgIndex = ImageIndex.DeletedFolder
                 ' Assock the folders noed to folder's structure.
-                foldersFAT32.delRecDir(I).cNdMy = cNdLostChild
+                foldersFAT32.delRecDir(I).cNdMy = cNdDelChild
                 myPathType.pProg = myPathType.pProg + 1
                 myPathType.nRecKey = myPathType.nRecKey + 1
                 If (myPathType.nRecKey Mod 10) = 0 Then
                     Application.DoEvents()
-                    frmProgress.DisplayProgressBar(lanNTFS(7) & ": " & cNdLostChild.text, Format((myPathType.pProg / myPathType.tProg) * 100, "00.00") & "%", True)
+                    frmProgress.DisplayProgressBar(lanNTFS(7) & ": " & cNdDelChild.text, Format((myPathType.pProg / myPathType.tProg) * 100, "00.00") & "%", True)
                 End If
             Next
 
             For I = 0 To foldersFAT32.nDelRecFile - 1
-                cNdLostChild = cNdParent.nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, "DF" & myPathType.nRecKey, foldersFAT32.delRecFile(I).fNameLong)
-                cNdLostChild.dirMark = False
-                cNdLostChild.chkBoxChecked = True
-                cNdLostChild.fileSize = foldersFAT32.delRecFile(I).fSize
-                cNdLostChild.mTime = foldersFAT32.delRecFile(I).fModifiedTime
-                cNdLostChild.startCluNumFAT32 = foldersFAT32.delRecFile(I).startCluNum
-                cNdLostChild.parCluNumFAT32 = foldersFAT32.parCluNum
-                cNdLostChild.pPart = pPart
-                cNdLostChild.imgIndex = ImageIndex.RecoverableFile
+                cNdDelChild = cNdParent.nodes.add(0L, dynNode.dynNodeRelationship.dynNodeChild, "DF" & myPathType.nRecKey, foldersFAT32.delRecFile(I).fNameLong)
+                cNdDelChild.dirMark = False
+                cNdDelChild.chkBoxChecked = True
+                cNdDelChild.fileSize = foldersFAT32.delRecFile(I).fSize
+                cNdDelChild.mTime = foldersFAT32.delRecFile(I).fModifiedTime
+                cNdDelChild.startCluNumFAT32 = foldersFAT32.delRecFile(I).startCluNum
+                cNdDelChild.parCluNumFAT32 = foldersFAT32.parCluNum
+                cNdDelChild.pPart = pPart
+                cNdDelChild.imgIndex = ImageIndex.RecoverableFile
                 myPathType.pProg = myPathType.pProg + 1
                 myPathType.nRecKey = myPathType.nRecKey + 1
                 If (myPathType.nRecKey Mod 10) = 0 Then
                     Application.DoEvents()
-                    frmProgress.DisplayProgressBar(lanNTFS(8) & ": " & cNdLostChild.text, Format((myPathType.pProg / myPathType.tProg) * 100, "00.00") & "%", True)
+                    frmProgress.DisplayProgressBar(lanNTFS(8) & ": " & cNdDelChild.text, Format((myPathType.pProg / myPathType.tProg) * 100, "00.00") & "%", True)
                 End If
                 CreateNodeFAT32(foldersFAT32.delRecFile(I), ImageIndex.DeletedFile, pPart)
             Next

@@ -1,4 +1,4 @@
-Partial Module modNTFS
+Module modNTFS
     'Return value of Length MFT information item
     Public Function GetFileRecordSectorsNTFS(ByVal fileRecordNum As Long, ByVal pointerMFT As Integer, ByVal pPartition As Integer) As Long
         Const functionReturnValueOnError As Long = -1
@@ -556,9 +556,9 @@ Partial Module modNTFS
                         Dim sourcePath As String = ""
                         Dim k As Integer
                         While dataBytes(header0X80 + ResidentHeaderLength + CInt(SI_INFO.OFFSET_HEADER_FILE_NAME) + 2S * k) <> 0S
-                            Dim hByte As Integer = header0X80 + ResidentHeaderLength + CInt(SI_INFO.OFFSET_HEADER_FILE_NAME) + 2S * k
-                            Dim lByte As Integer = hByte + 1S
-                            sourcePath = sourcePath + ChrW(dataBytes(hByte) + dataBytes(lByte) * 256)
+                            Dim posLowByte As Integer = header0X80 + ResidentHeaderLength + CInt(SI_INFO.OFFSET_HEADER_FILE_NAME) + 2S * k
+                            Dim posHighByte As Integer = posLowByte + 1S
+                            sourcePath = sourcePath + ChrW(dataBytes(posLowByte) + dataBytes(posHighByte) * 256)
                             k = k + 1S
                         End While
                         'Match name of actual file
@@ -622,11 +622,11 @@ Partial Module modNTFS
                             dataBytes(header0X80 + _
                             dataBytes(header0X80 + CInt(FILE_REC_NTFS.OFFSET_0X80_GET_RESIDENT_FILE_HEADER)) _
                             + CInt(INFO2_INFO.OFFSET_HEADER_OF_UNICODE) + (i + k) * CInt(INFO2_INFO.INFO2_RECORD_LENGTH) + 2S * pChar + 1S) = 0S)
-                                Dim hByte As Integer = header0X80 + _
+                                Dim posLowByte As Integer = header0X80 + _
                                 dataBytes(header0X80 + CInt(FILE_REC_NTFS.OFFSET_0X80_GET_RESIDENT_FILE_HEADER)) + _
                                 CInt(INFO2_INFO.OFFSET_HEADER_OF_UNICODE) + (i + k) * CInt(INFO2_INFO.INFO2_RECORD_LENGTH) + 2S * pChar
-                                Dim lByte As Integer = hByte + 1S
-                                fName = fName + ChrW(dataBytes(hByte) + dataBytes(lByte) * 256)
+                                Dim posHighByte As Integer = posLowByte + 1S
+                                fName = fName + ChrW(dataBytes(posLowByte) + dataBytes(posHighByte) * 256)
                                 pChar = pChar + 1S
                             End While
                             Dim previousName As String = ""
@@ -756,9 +756,9 @@ Partial Module modNTFS
                     Dim pChar As Integer = 0S
                     While Not (extractByte0X20INFO2(300S + (i + k) * CInt(INFO2_INFO.INFO2_RECORD_LENGTH) + 2S * pChar) = 0S And _
                     extractByte0X20INFO2(300S + (i + k) * CInt(INFO2_INFO.INFO2_RECORD_LENGTH) + 2S * pChar + 1S) = 0S)
-                        Dim hByte As Integer = 300S + (i + k) * CInt(INFO2_INFO.INFO2_RECORD_LENGTH) + 2S * pChar
-                        Dim lByte As Integer = hByte + 1S
-                        sourcePathINFO2 = sourcePathINFO2 + ChrW(extractByte0X20INFO2(hByte) + extractByte0X20INFO2(lByte) * 256)
+                        Dim posLowByte As Integer = 300S + (i + k) * CInt(INFO2_INFO.INFO2_RECORD_LENGTH) + 2S * pChar
+                        Dim posHighByte As Integer = posLowByte + 1S
+                        sourcePathINFO2 = sourcePathINFO2 + ChrW(extractByte0X20INFO2(posLowByte) + extractByte0X20INFO2(posHighByte) * 256)
                         pChar = pChar + 1S
                     End While
                     Dim previousFolderName As String = ""
@@ -2659,7 +2659,6 @@ errHandler:
         End Try
     End Function
 
-    Public tenMillionBytesToRecord As Integer
     'Define the MFT number
     Public Const MFTMirrRecordNum As Integer = 4
     'Length of a resident attribute's header: its content starts there

@@ -1,4 +1,4 @@
-Partial Module modScanDisk
+Module modScanDisk
     ''' <summary>
     ''' Scans diskSectorCapacity sectors from absoluteSectorsNum in 2 MiB blocks, then reads the
     ''' leftover sectors once. lastSectors and totalSectors only feed the progress bar.
